@@ -1,0 +1,66 @@
+Module Module1
+    Public ImageListAppo As ImageList
+    Public ss
+
+    Public ReadOnly Property context As BufferedGraphicsContext
+        Get
+            Return BufferedGraphicsManager.Current
+        End Get
+    End Property
+    Private startTick As Integer
+    Private runTick As Integer
+    Public Sub Tick(Optional ByVal TickName As String = "")
+        ' The first call sets both baselines, so its line logs 0 and 0.
+        Dim Aktuell As Integer = Math.Abs(Environment.TickCount)
+
+        If startTick = 0 Then
+            startTick = Aktuell
+            runTick = Aktuell
+        End If
+        SyteTra.Logging.WriteLine(Application.ProductName & ".TS_Planer-->" & Aktuell - startTick & ":!Timer:" & TickName & ": " & Aktuell - runTick)
+        runTick = Aktuell
+    End Sub
+
+    Public Function ColorBright(ByVal mColor As Color, ByVal Dark As Single) As Color
+
+        Dim tarka As Integer = mColor.R
+        Dim taraa As Integer = mColor.G
+        Dim tarab As Integer = mColor.B
+        ' Each channel is scaled and clamped to 0..255, and alpha is always 255. Example:
+        ' (200,100,50) times 1.5 gives (255,150,75).
+        tarka = tarka * Dark
+        taraa = taraa * Dark
+        tarab = tarab * Dark
+        If tarka > 255 Then tarka = 255
+        If taraa > 255 Then taraa = 255
+        If tarab > 255 Then tarab = 255
+        If tarka < 0 Then tarka = 0
+        If taraa < 0 Then taraa = 0
+        If tarab < 0 Then tarab = 0
+        Return Color.FromArgb(tarka, taraa, tarab)
+
+    End Function
+
+
+    Public Function ColorFromES(ByVal Value As Object, ByVal DefaultColor As Color) As Color
+        If Value Is Nothing Or Value = "" Then Return DefaultColor
+        Value = CInt(Value)
+        ' The low byte becomes the red channel of the result and the high byte becomes blue, so
+        ' &HFF gives pure red.
+        Dim red As Byte = (Value And &HFF0000) / &H10000
+        Dim green As Byte = (Value And &HFF00) / &H100
+        Dim blue As Byte = (Value And &HFF)
+        Return Color.FromArgb(blue, green, red)
+    End Function
+
+    Public Function TimeRound(ByVal Value As Date, ByVal RoundMinutes As Integer) As Date
+        Dim ret As Integer
+        ret = Value.Hour * 60 + Value.Minute
+        ' Floors the minutes since midnight to a multiple of RoundMinutes, which must be positive,
+        ' and drops the date part. Example: 10:37 with 15 gives 637, then 630, which is 10:30.
+        ret = Int(ret / RoundMinutes) * RoundMinutes
+
+        Return TimeSerial(0, ret, 0)
+    End Function
+
+End Module

@@ -1,0 +1,10 @@
+using System.Runtime.InteropServices;
+
+namespace TALVAVAN
+{
+	/// <summary>
+	/// Handler for DispId 13; it has no parameters.
+	/// </summary>
+	[ComVisible(false)]
+	public delegate void IAgentPhoneEvents_OnServiceInitiatedEventHandler();
+}

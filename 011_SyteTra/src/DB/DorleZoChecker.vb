@@ -1,0 +1,10 @@
+Namespace DB
+	''' <summary>
+	''' Holds only a table name; the class defines no behavior.
+	''' </summary>
+	Public Class DorleZoChecker
+		Public TableName As String
+
+	End Class
+
+End Namespace

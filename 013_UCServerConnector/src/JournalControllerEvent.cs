@@ -1,0 +1,6 @@
+using UCServerConnector.EventingArgs;
+
+namespace UCServerConnector
+{
+	public delegate void JournalControllerEvent(object o, JournalChangeArgs e);
+}

@@ -1,0 +1,6 @@
+using UCServerConnector.EventingArgs;
+
+namespace UCServerConnector
+{
+	public delegate void TaskControllerEvent(object o , TaskChangeArgs e);
+}
