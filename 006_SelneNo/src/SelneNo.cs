@@ -289,7 +289,7 @@ namespace SelneNo {
     [System.Runtime.InteropServices.GuidAttribute("65BB4B9C-272C-431C-9F7E-03F879496A5E")]
     [System.Runtime.InteropServices.ClassInterfaceAttribute(System.Runtime.InteropServices.ClassInterfaceType.None)]
     [System.Runtime.InteropServices.ComSourceInterfacesAttribute("SelneNo._IApplicationEvents\0\0")]
-    public class ApplicationClass : IApplication, Application, _IApplicationEvents_Event {
+    public partial class ApplicationClass : IApplication, Application, _IApplicationEvents_Event {
         
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
         [System.Runtime.InteropServices.DispIdAttribute(1)]

@@ -18,7 +18,7 @@ namespace TALVAVAN
 	[TypeLibType(TypeLibTypeFlags.FCanCreate)]
 	[ClassInterface(ClassInterfaceType.None)]
 	[ComSourceInterfaces(typeof(IAgentPhoneEvents))]
-	public class AgentPhoneClass : IAgentPhone, AgentPhone, IAgentPhoneEvents_Event
+	public partial class AgentPhoneClass : IAgentPhone, AgentPhone, IAgentPhoneEvents_Event
 	{
 		/// <summary>
 		/// PreserveSig means the bool is the native result as returned, so callers must test it. A

@@ -10,7 +10,7 @@ namespace TALVAVAN {
     [ System.Runtime.InteropServices.TypeLibTypeAttribute(System.Runtime.InteropServices.TypeLibTypeFlags.FCanCreate)]
     [ System.Runtime.InteropServices.ComSourceInterfacesAttribute((string)"TALVAVAN.ILineEvents\0\0") ]
     [ System.Runtime.InteropServices.ComImportAttribute()]
-    public class LineClass :
+    public partial class LineClass :
         ILine, Line, ILineEvents_Event {
 
         /// <summary>
@@ -265,7 +265,7 @@ namespace TALVAVAN {
     [ System.Runtime.InteropServices.TypeLibTypeAttribute(System.Runtime.InteropServices.TypeLibTypeFlags.FCanCreate)]
     [ System.Runtime.InteropServices.ComSourceInterfacesAttribute((string)"TALVAVAN.INiceRecorderEvents\0\0") ]
     [ System.Runtime.InteropServices.ComImportAttribute()]
-    public class NiceRecorderClass :
+    public partial class NiceRecorderClass :
         INiceRecorder, NiceRecorder, INiceRecorderEvents_Event {
 
         [System.Runtime.CompilerServices.MethodImplAttribute(System.Runtime.CompilerServices.MethodImplOptions.PreserveSig | System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]

@@ -9,7 +9,7 @@ namespace TALVAVAN
     /// ComSourceInterfaces string is the required list terminator.
     /// </summary>
     [ComImport, Guid("B99E63F2-8F09-11D1-9072-006008719609"), TypeLibType(TypeLibTypeFlags.FCanCreate), ClassInterface(ClassInterfaceType.None), ComSourceInterfaces("TALVAVAN.ICCAOleServEvents\0\0")]
-    public class TALVAVANOleServClass : ICCAOleServ, TALVAVANOleServ, ICCAOleServEvents_Event
+    public partial class TALVAVANOleServClass : ICCAOleServ, TALVAVANOleServ, ICCAOleServEvents_Event
     {
         // Methods
         [DispId(100), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
@@ -68,7 +68,7 @@ namespace TALVAVAN
     /// halves.
     /// </summary>
     [ComImport, Guid("34457141-B842-11D3-923D-0008C799EBB1"), ComSourceInterfaces("TALVAVAN.IHistoricEvents\0\0"), ClassInterface(ClassInterfaceType.None), TypeLibType(TypeLibTypeFlags.FCanCreate)]
-    public class HistoricClass : IHistoric, Historic, IHistoricEvents_Event
+    public partial class HistoricClass : IHistoric, Historic, IHistoricEvents_Event
     {
         // Methods
         [DispId(4), MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
