@@ -1072,9 +1072,10 @@ namespace ENetCLRLib
                     return lRetVal = ROSE_REJECT_MISTYPEDARGUMENT;
                 }
 
-                // Only the invoke ID is set here. The encoded value in resultBuffer is not
-                // attached to the ReturnResultPDU.
+                // The encoded value is taken out of resultBuffer as the result, together with
+                // the operation code.
                 ReturnResultPDU returnResultPDU = new ReturnResultPDU(invokeID);
+                returnResultPDU.aSeq = new ReturnResultPDU_aSeq(new Asn1Integer(iOperationID), new Asn1OpenType(resultBuffer));
 
                 RosePDU resultPDU = new RosePDU();
 

@@ -201,6 +201,9 @@ namespace ENetCLRLib
             {
 
                 int bytesRead = ReceiveCallback(asyn);
+                // Taken before the data is handed on: a PrepareStartTLS(true) made while OnData
+                // runs applies to the next read (the answer to the StartTLS request).
+                bool bSuspendListen = m_SuspendListen;
 
                 if (m_Log.IsDebugEnabled)
                 {
@@ -215,11 +218,16 @@ namespace ENetCLRLib
 
                     m_DataSink.OnData(data);
                 }
+                else if (!m_StopReceiveThread)
+                {
+                    // A read of 0 bytes means the peer closed the connection.
+                    RaiseOnDisconnect(m_TcpSocket);
+                }
 
                 // Continue listening
                 if (!m_StopReceiveThread)
                 {
-                    if (!m_SuspendListen)
+                    if (!bSuspendListen)
                     {
                         Listen();
                     }

@@ -21,6 +21,7 @@ namespace Jallavik.Shared.Common
             var sSIPAddress = sSipAddress.Trim().ToLower();
             // Check if thr string contains a protocol - if not prepend it.
             if (sSIPAddress.IndexOf("sip:", StringComparison.InvariantCultureIgnoreCase) < 0 && 
+                sSIPAddress.IndexOf("sips:", StringComparison.InvariantCultureIgnoreCase) < 0 && 
                 sSIPAddress.IndexOf("xmpp:", StringComparison.InvariantCultureIgnoreCase) < 0)
             {
                 sSIPAddress = "sip:" + sSIPAddress;
