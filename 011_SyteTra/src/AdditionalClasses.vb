@@ -56,7 +56,7 @@ Public Class FormSettingSaver
                     End If
                 Else 'überprüfung, ob form auf irgend einem vorhandenen screen wäre
                     Dim RightScreen As Screen = Nothing
-                    For Each Screen In Screen.AllScreens
+                    For Each Screen As Screen In System.Windows.Forms.Screen.AllScreens
                         Dim Area As Object = Screen.WorkingArea
                         ' Shrinking each area by 40 pixels means a form overlapping a screen only
                         ' in a thin edge strip does not count as being on that screen.
@@ -163,7 +163,7 @@ Public Class FormSettingSaver
 
     Private Function GetKey(ByVal Name As String, ByVal DefaultValue As Object) As Object
         Dim RegKey As RegistryKey
-        RegKey = Registry.CurrentUser.OpenSubKey(Base_KeyName & Form_Name)
+        RegKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(Base_KeyName & Form_Name)
         If RegKey IsNot Nothing Then
             Return RegKey.GetValue(Name, DefaultValue)
         Else
@@ -173,15 +173,15 @@ Public Class FormSettingSaver
 
     Private Sub SetKey(ByVal Name As String, ByVal Value As Object)
         Dim RegKey As RegistryKey
-        RegKey = Registry.CurrentUser.OpenSubKey(Base_KeyName & Form_Name, True)
+        RegKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(Base_KeyName & Form_Name, True)
         Try
             If RegKey IsNot Nothing Then
                 RegKey.SetValue(Name, Value)
             Else
                 ' Creates the missing path and then reopens it writable, because the key returned
                 ' by CreateSubKey is not used.
-                Registry.CurrentUser.CreateSubKey(Base_KeyName & Form_Name, RegistryKeyPermissionCheck.ReadWriteSubTree)
-                RegKey = Registry.CurrentUser.OpenSubKey(Base_KeyName & Form_Name, True)
+                Microsoft.Win32.Registry.CurrentUser.CreateSubKey(Base_KeyName & Form_Name, RegistryKeyPermissionCheck.ReadWriteSubTree)
+                RegKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(Base_KeyName & Form_Name, True)
                 RegKey.SetValue(Name, Value)
             End If
         Catch ex As Exception
@@ -354,7 +354,7 @@ Public Class HotKeys
     End Function
 
     Sub New()
-        Dim cp As New CreateParams
+        Dim cp As New CreateParams With {.Caption = ""}
         ' The handle must exist before any registration, since hotkeys are bound to it.
         CreateHandle(cp)
     End Sub

@@ -81,7 +81,7 @@ Partial Class Button_PropertyControl
         '
         'EnabledCheckBox
         '
-        Me.EnabledCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("CheckState", Me.ButtonBindingSource, "Enabled", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
+        Me.EnabledCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("Checked", Me.ButtonBindingSource, "Enabled", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
         Me.EnabledCheckBox.Location = New System.Drawing.Point(114, 158)
         Me.EnabledCheckBox.Margin = New System.Windows.Forms.Padding(4, 5, 4, 5)
         Me.EnabledCheckBox.Name = "EnabledCheckBox"
@@ -95,7 +95,7 @@ Partial Class Button_PropertyControl
         '
         'VisibleCheckBox
         '
-        Me.VisibleCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("CheckState", Me.ButtonBindingSource, "Visible", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
+        Me.VisibleCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("Checked", Me.ButtonBindingSource, "Visible", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
         Me.VisibleCheckBox.Location = New System.Drawing.Point(114, 128)
         Me.VisibleCheckBox.Margin = New System.Windows.Forms.Padding(4, 5, 4, 5)
         Me.VisibleCheckBox.Name = "VisibleCheckBox"
@@ -153,7 +153,6 @@ Partial Class Button_PropertyControl
         '
         Me.TextBox1.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.TextBox1.DataBindings.Add(New System.Windows.Forms.Binding("Text", Me.ButtonBindingSource, "Font", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
         Me.TextBox1.Location = New System.Drawing.Point(164, 85)
         Me.TextBox1.Margin = New System.Windows.Forms.Padding(4, 5, 4, 5)
         Me.TextBox1.Name = "TextBox1"

@@ -96,7 +96,7 @@ Partial Class GroupBox_PropertyControl
         '
         'VisibleCheckBox
         '
-        Me.VisibleCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("CheckState", Me.GroupBoxBindingSource, "Visible", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
+        Me.VisibleCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("Checked", Me.GroupBoxBindingSource, "Visible", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
         Me.VisibleCheckBox.Location = New System.Drawing.Point(80, 30)
         Me.VisibleCheckBox.Name = "VisibleCheckBox"
         Me.VisibleCheckBox.Size = New System.Drawing.Size(32, 24)
@@ -109,7 +109,7 @@ Partial Class GroupBox_PropertyControl
         '
         'EnabledCheckBox
         '
-        Me.EnabledCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("CheckState", Me.GroupBoxBindingSource, "Enabled", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
+        Me.EnabledCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("Checked", Me.GroupBoxBindingSource, "Enabled", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
         Me.EnabledCheckBox.Location = New System.Drawing.Point(80, 10)
         Me.EnabledCheckBox.Name = "EnabledCheckBox"
         Me.EnabledCheckBox.Size = New System.Drawing.Size(32, 24)
@@ -136,7 +136,6 @@ Partial Class GroupBox_PropertyControl
         '
         Me.txt_Font.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.txt_Font.DataBindings.Add(New System.Windows.Forms.Binding("Text", Me.GroupBoxBindingSource, "Font", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
         Me.txt_Font.Location = New System.Drawing.Point(118, 15)
         Me.txt_Font.Name = "txt_Font"
         Me.txt_Font.ReadOnly = True

@@ -261,7 +261,7 @@ Public Class PopUpManager
                     Dim LPopupInfo As PopupInfo = ListOfControls(CType(sender, Control))
                     ' PopupMode is a set of flags. A popup opens on click only when the
                     ' OnMouseClick bit is set.
-                    If (LPopupInfo.PopupMode And PopupInfo.PopupModes.OnMouseClick) <> 0 Then
+                    If (LPopupInfo.PopupMode And SyteTra.PopupInfo.PopupModes.OnMouseClick) <> 0 Then
                         ShowPopupForm(LPopupInfo, Control.MousePosition, False)
                     End If
                 Catch ex As System.Exception
@@ -274,7 +274,7 @@ Public Class PopUpManager
             If ListOfControls.ContainsKey(CType(sender, Control)) Then
                 Try
                     Dim LPopupInfo As PopupInfo = ListOfControls(CType(sender, Control))
-                    If (LPopupInfo.PopupMode And PopupInfo.PopupModes.OnMouseHover) <> 0 _
+                    If (LPopupInfo.PopupMode And SyteTra.PopupInfo.PopupModes.OnMouseHover) <> 0 _
                             And (_SuspendHoverPopupTime < Now) Then
                         ShowPopupForm(LPopupInfo, Control.MousePosition, False)
                     End If

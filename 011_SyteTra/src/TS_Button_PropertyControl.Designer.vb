@@ -106,7 +106,7 @@ Partial Class TS_Button_PropertyControl
         '
         'EnabledCheckBox
         '
-        Me.EnabledCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("CheckState", Me.TS_ButtonBindingSource, "Enabled", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
+        Me.EnabledCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("Checked", Me.TS_ButtonBindingSource, "Enabled", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
         Me.EnabledCheckBox.Location = New System.Drawing.Point(114, 242)
         Me.EnabledCheckBox.Margin = New System.Windows.Forms.Padding(4, 5, 4, 5)
         Me.EnabledCheckBox.Name = "EnabledCheckBox"
@@ -120,7 +120,7 @@ Partial Class TS_Button_PropertyControl
         '
         'VisibleCheckBox
         '
-        Me.VisibleCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("CheckState", Me.TS_ButtonBindingSource, "Visible", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
+        Me.VisibleCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("Checked", Me.TS_ButtonBindingSource, "Visible", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
         Me.VisibleCheckBox.Location = New System.Drawing.Point(114, 211)
         Me.VisibleCheckBox.Margin = New System.Windows.Forms.Padding(4, 5, 4, 5)
         Me.VisibleCheckBox.Name = "VisibleCheckBox"
@@ -185,7 +185,6 @@ Partial Class TS_Button_PropertyControl
         '
         Me.TextBox1.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.TextBox1.DataBindings.Add(New System.Windows.Forms.Binding("Text", Me.TS_ButtonBindingSource, "Font", True))
         Me.TextBox1.Location = New System.Drawing.Point(164, 177)
         Me.TextBox1.Margin = New System.Windows.Forms.Padding(4, 5, 4, 5)
         Me.TextBox1.Name = "TextBox1"

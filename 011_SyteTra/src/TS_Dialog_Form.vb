@@ -440,7 +440,7 @@ Public Class TS_Dialog_Form
         Dim tabind As Object = Wiz_Control.TabPages.IndexOf(Wiz_Control.SelectedTab)
         If tabind < Wiz_Control.TabPages.Count - 1 Then
             Dim Forward As Boolean = True
-            Dim nextpage As TabPage = WIZ_GetNextPage(Wiz_Control.SelectedTab, Wiz_Control.TabPages(tabind + 1), Forward)
+            Dim nextpage As TabPage = WIZ_GetNextPage(Wiz_Control.SelectedTab, (Wiz_Control.TabPages(tabind + 1)), Forward)
             ' Hidden pages are skipped in tab order, starting from the page WIZ_GetNextPage
             ' returned. The default WIZ_HidePage returns False.
             While WIZ_HidePage(nextpage) = True

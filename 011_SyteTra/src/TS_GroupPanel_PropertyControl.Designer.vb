@@ -200,7 +200,7 @@ Partial Class TS_GroupPanel_PropertyControl
         '
         'AutoScrollCheckBox
         '
-        Me.AutoScrollCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("CheckState", Me.TS_GroupPanelBindingSource, "AutoScroll", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
+        Me.AutoScrollCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("Checked", Me.TS_GroupPanelBindingSource, "AutoScroll", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
         Me.AutoScrollCheckBox.Location = New System.Drawing.Point(80, 50)
         Me.AutoScrollCheckBox.Name = "AutoScrollCheckBox"
         Me.AutoScrollCheckBox.Size = New System.Drawing.Size(32, 24)
@@ -209,7 +209,7 @@ Partial Class TS_GroupPanel_PropertyControl
         '
         'VisibleCheckBox
         '
-        Me.VisibleCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("CheckState", Me.TS_GroupPanelBindingSource, "Visible", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
+        Me.VisibleCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("Checked", Me.TS_GroupPanelBindingSource, "Visible", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
         Me.VisibleCheckBox.Location = New System.Drawing.Point(80, 30)
         Me.VisibleCheckBox.Name = "VisibleCheckBox"
         Me.VisibleCheckBox.Size = New System.Drawing.Size(32, 24)
@@ -218,7 +218,7 @@ Partial Class TS_GroupPanel_PropertyControl
         '
         'EnabledCheckBox
         '
-        Me.EnabledCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("CheckState", Me.TS_GroupPanelBindingSource, "Enabled", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
+        Me.EnabledCheckBox.DataBindings.Add(New System.Windows.Forms.Binding("Checked", Me.TS_GroupPanelBindingSource, "Enabled", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
         Me.EnabledCheckBox.Location = New System.Drawing.Point(80, 10)
         Me.EnabledCheckBox.Name = "EnabledCheckBox"
         Me.EnabledCheckBox.Size = New System.Drawing.Size(32, 24)

@@ -201,7 +201,7 @@ Public Class TS_TreeView
                             ' through that gap, so the node looks like it has no check box.
                             bnd.Offset(-ItemHeight, 0)
                             e.Graphics.FillRectangle(Brushes.White, bnd)
-                            e.Graphics.DrawLine(New Pen(Me.LineColor, 1), bnd.Left - Me.Indent + 12, bnd.Top + bnd.Height / 2, bnd.Left + bnd.Width, bnd.Top + bnd.Height / 2)
+                            e.Graphics.DrawLine(New Pen(Me.LineColor, 1), bnd.Left - Me.Indent + 12, bnd.Top + bnd.Height \ 2, bnd.Left + bnd.Width, bnd.Top + bnd.Height \ 2)
 
                     End Select
                     '

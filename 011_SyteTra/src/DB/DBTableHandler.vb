@@ -100,7 +100,7 @@ Public Class DBTableHandler
 	Public TableID As Int32
 
 	Public Sub FillSchema(Optional ByVal ChangeDate As String = "")
-		If DBConnection(False) = False Then
+		If DBConnection.IsOpen(False) = False Then
 			Return
 		End If
 
@@ -143,7 +143,7 @@ Public Class DBTableHandler
 	Public Overridable Function Fill(ByVal Table As DataTable, Optional ByVal Filter As String = "-1") As Exception
 		Dim Exception As Exception = Nothing
 
-		If DBConnection(False) = False Then
+		If DBConnection.IsOpen(False) = False Then
 			Return Exception
 		End If
 
@@ -482,7 +482,7 @@ Public Class DBTableHandler
 
 			Dim t As Object = GetSelectCommandTextLoad(LoadFilter)
 
-			If DBConnection(False) = True Then
+			If DBConnection.IsOpen(False) = True Then
 
 				If DataAdapter.SelectCommand.CommandText <> t Then
 					DataAdapter.SelectCommand.CommandText = t
@@ -529,7 +529,7 @@ Public Class DBTableHandler
 		If Key = "" Then Return Nothing
 
 		Try
-			If (Me.DBConnection IsNot Nothing) AndAlso (DBConnection(False) = True) Then
+			If (Me.DBConnection IsNot Nothing) AndAlso (DBConnection.IsOpen(False) = True) Then
 
 				Dim Row As DataRow = Nothing
 

@@ -4,6 +4,16 @@ Imports System.Security.Cryptography
 Namespace Licensing
 Public Class LicInfo
 
+    ''' <summary>
+    ''' Results of LoadLicenseKeyAtClient that LicenseManager.Check tells apart: 0 for a valid
+    ''' key with an amount (no licence limit), 16 for a valid key without amount (demo, counted
+    ''' from the key's date).
+    ''' </summary>
+    Public Enum LicenseStateDef
+        NoLicense = 0
+        DemoMode = 16
+    End Enum
+
     Private m_Mac As Byte() = New Byte(5) {}
     Private m_CustomerID As Integer = 0
     Private m_ItemID As Integer = 0

@@ -282,8 +282,8 @@ Public Class LicenseManager
 
             If String.IsNullOrEmpty(tx) = False Then
 
-                _CurrentLicFileInfo = xml_Serializer.Deserializer(tx, GetType(Manager.LicFileInfo))
-                _UsedLicFileInfo = xml_Serializer.Deserializer(tx, GetType(Manager.LicFileInfo))
+                _CurrentLicFileInfo = xml_Serializer.Deserializer(tx, GetType(Manager.LicFileInfo), True)
+                _UsedLicFileInfo = xml_Serializer.Deserializer(tx, GetType(Manager.LicFileInfo), True)
 
             Else
                 Logging.TraceError("Lizenzinformation ungültig!")

@@ -350,6 +350,7 @@ Public Class TraceMessage
         MsgBox
         Notifier
         Log_Only
+        StatusBar
     End Enum
     Public DisplayType As DisplayTypes = TraceMessage.DisplayTypes.Notifier
     Public CreateDate As Date

@@ -1,5 +1,5 @@
 Imports System.Configuration.Install
-Imports SyteTra.Configuration
+Imports SyteTra.Setup.Configuration
 
 Namespace Setup
     ''' <summary>

@@ -596,7 +596,7 @@ Public Class TCP_Client
             Else
                 Dim localHostentry As IPHostEntry = Nothing
                 Try
-                    localHostentry = Dns.GetHostEntry(remoteAddr)
+                    localHostentry = System.Net.Dns.GetHostEntry(remoteAddr)
                 Catch ex1 As Exception
                     TraceError("Error", "Cannot resolve host", ex1, Log.TraceMessage.DisplayTypes.Log_Only)
                 End Try

@@ -70,7 +70,7 @@ Public Class TCP_Server
                             Threading.Thread.Sleep(10)
                         Else
                             If myListener IsNot Nothing Then
-                                myListener.BeginAcceptTcpClient(AddressOf BeginAcceptCallback, myListener)   'Delagates
+                                myListener.BeginAcceptTcpClient(AddressOf BeginAcceptCallback, myListener).AsyncWaitHandle.WaitOne()   'Delagates; waits until this connection is taken, so it is accepted once
                             End If
                         End If
                     End If

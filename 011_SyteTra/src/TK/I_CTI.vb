@@ -56,6 +56,8 @@ Namespace TK
             IDLE = 17
             ONHOLDPENDCONF = 18
             ONHOLDPENDTRANSFER = 19
+            SubCall_failed = 20
+            incomingABrandTransferRequest = 21
         End Enum
 
         ''' <summary>
@@ -163,6 +165,8 @@ Namespace TK
         ''' properties take none.
         ''' </summary>
         ReadOnly Property IsReleaseCallPossible(ByVal CallID As String) As Boolean
+        ReadOnly Property IsReleaseCallPossible() As Boolean
+        ReadOnly Property IsTakeCallPossible() As Boolean
         ReadOnly Property IsConferenceCallPossible() As Boolean
         ReadOnly Property IsSwapHoldPossible() As Boolean
         ReadOnly Property IsHoldPossible() As Boolean
@@ -173,6 +177,7 @@ Namespace TK
         ReadOnly Property ActiveCall() As I_Call
 
         ReadOnly Property Calls(ByVal CallID As String) As I_Call
+        ReadOnly Property Calls() As List(Of I_Call)
 
         Property TK_Settings() As I_TKSetting
 

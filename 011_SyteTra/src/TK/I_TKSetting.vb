@@ -38,6 +38,7 @@ Namespace TK
         ''' The rules object used per call direction; see IFormattingRule.ApplyRules.
         ''' </summary>
         Property FormattingRules() As IFormattingRule
+        Default ReadOnly Property TextOfCallState(ByVal CallState As I_CTI.CallStates) As String
 
 #End Region
 

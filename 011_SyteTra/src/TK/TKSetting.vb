@@ -155,7 +155,7 @@ Public Class TKSetting : Implements I_TKSetting
     ''' Display text for a call state. Any state not listed here, including ones added to CallStates
     ''' later, shows "Unbekannt".
     ''' </summary>
-    ReadOnly Property [TextOfCallState](ByVal CallState As I_CTI.CallStates) As String
+    Default ReadOnly Property [TextOfCallState](ByVal CallState As I_CTI.CallStates) As String Implements I_TKSetting.TextOfCallState
         Get
             Select Case CallState
                 Case I_CTI.CallStates.BLOCKED : Return "Blockiert"

@@ -1,5 +1,4 @@
 Imports SyteTra.xml_Serializer
-Imports System.Windows.Forms
 Imports System.ComponentModel
 Imports SyteTra.Names
 Imports SyteTra.Base

@@ -62,7 +62,7 @@ ByVal Handler As System.EventHandler, ByVal RelatedObject As Object)
             End Get
         End Property
 
-        Public Property ClickedNode As Tree.TS_TreeNode
+        Public Property ClickedNode As TS_TreeNode
 
         Property Add_Image As Image
             Set(value As Image)

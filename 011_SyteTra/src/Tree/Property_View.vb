@@ -241,7 +241,7 @@ Public Class Property_View
 
         ' After a grid edit the sub-nodes are rebuilt for the node currently selected in the tree,
         ' so child nodes follow the changed values.
-        Node.CreateSubNodes(TS_TreeNode.CacheModes.Min)
+        Node.CreateSubNodes(1)
         Node.Refresh(False)
 
       End If

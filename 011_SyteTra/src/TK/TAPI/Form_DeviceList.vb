@@ -49,7 +49,7 @@ Friend Class Form_DeviceList
                 ' Refresh returns Nothing on success; a device that fails is left out of the list.
                 If D.Refresh(T_Line._LineApp, D.DeviceID) Is Nothing Then
                     ' Only devices whose bearer modes include voice or speech are listed.
-                    If (D.BearerModes And (Public_Enums.LINEBEARERMODE.LINEBEARERMODE_VOICE Or Public_Enums.LINEBEARERMODE.LINEBEARERMODE_SPEECH)) Then
+                    If (D.BearerModes And (Public_Enums.LINEBEARERMODE.VOICE Or Public_Enums.LINEBEARERMODE.SPEECH)) Then
                         Dim Add As New Line_AddressCaps()
                         ' Address 0's capabilities are read only when AddressMode is above zero;
                         ' otherwise the address column shows Add's default.

@@ -1,4 +1,4 @@
-Imports SyteTra.TK.TAPI.HelpFunctions
+Imports SyteTra.TK.TAPI.TAPI32
 Imports System.Diagnostics
 Imports SyteTra.TK.TAPI
 

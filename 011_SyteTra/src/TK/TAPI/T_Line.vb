@@ -73,7 +73,7 @@ Public Class T_Line
                 If _ActiveCall.Call_Status Is Nothing Then
                     _ActiveCall = Nothing
                 Else
-                    If _ActiveCall.Call_Status.CallState = ECSTA.Public_Enums.LINECALLSTATE.IDLE Then
+                    If _ActiveCall.Call_Status.CallState = Public_Enums.LINECALLSTATE.IDLE Then
                         _ActiveCall = Nothing
                     End If
                 End If
@@ -90,7 +90,7 @@ Public Class T_Line
     ''' Status is tested bitwise, so several LINECALLSTATE flags may be combined, and the first
     ''' match in list order wins. A Nothing list means all calls of this line.
     ''' </summary>
-    Friend Function FindCallInState(ByVal Status As ECSTA.Public_Enums.LINECALLSTATE, ByVal List As List(Of I_Call)) As T_CALL
+    Friend Function FindCallInState(ByVal Status As Public_Enums.LINECALLSTATE, ByVal List As List(Of I_Call)) As T_CALL
         If List Is Nothing Then List = Calls
 
         For Each aCall As T_CALL In List
@@ -116,15 +116,15 @@ Public Class T_Line
                 Return Nothing
             End If
         ElseIf theLIst.Count > 1 Then
-            Dim aCall As T_CALL = FindCallInState(ECSTA.Public_Enums.LINECALLSTATE.CONNECTED, theLIst)
+            Dim aCall As T_CALL = FindCallInState(Public_Enums.LINECALLSTATE.CONNECTED, theLIst)
             If aCall Is Nothing Then
-                aCall = FindCallInState(ECSTA.Public_Enums.LINECALLSTATE.CONFERENCED, theLIst)
+                aCall = FindCallInState(Public_Enums.LINECALLSTATE.CONFERENCED, theLIst)
             End If
             If aCall Is Nothing Then
-                aCall = FindCallInState(ECSTA.Public_Enums.LINECALLSTATE.RINGBACK, theLIst)
+                aCall = FindCallInState(Public_Enums.LINECALLSTATE.RINGBACK, theLIst)
             End If
             If aCall Is Nothing Then
-                aCall = FindCallInState(ECSTA.Public_Enums.LINECALLSTATE.OFFERING, theLIst)
+                aCall = FindCallInState(Public_Enums.LINECALLSTATE.OFFERING, theLIst)
             End If
             Return aCall
         Else
@@ -178,7 +178,7 @@ Public Class T_Line
     ''' Each read returns a new list holding only this line's calls that have a status and are
     ''' neither BLOCKED nor IDLE. A call that throws while being checked is logged and left out.
     ''' </summary>
-    Public ReadOnly Property Calls As List(Of I_Call)
+    Public ReadOnly Property Calls As List(Of I_Call) Implements I_CTI.Calls
         Get
             Dim form As New List(Of I_Call)
             If ListOfAllCalls IsNot Nothing Then
@@ -434,14 +434,14 @@ Public Class T_Line
     Public ReadOnly Property IsMakeCallPossible As Boolean Implements I_CTI.IsMakeCallPossible
         Get
             If ActiveCall Is Nothing Then
-                Return (DevCaps.LineFeatures And (ECSTA.Public_Enums.LINEFEATURE.DEVSPECIFICFEAT Or ECSTA.Public_Enums.LINEFEATURE.MAKECALL)) <> 0
+                Return (DevCaps.LineFeatures And (Public_Enums.LINEFEATURE.DEVSPECIFICFEAT Or Public_Enums.LINEFEATURE.MAKECALL)) <> 0
             Else
                 Return ActiveCall.IsMakeCallPossible
             End If
         End Get
     End Property
 
-    Public ReadOnly Property IsReleaseCallPossible As Boolean
+    Public ReadOnly Property IsReleaseCallPossible As Boolean Implements I_CTI.IsReleaseCallPossible
         Get
             If ActiveCall IsNot Nothing Then
                 Return ActiveCall.IsReleaseCallPossible
@@ -462,9 +462,9 @@ Public Class T_Line
         End Get
     End Property
 
-    Public ReadOnly Property IsTakeCallPossible As Boolean
+    Public ReadOnly Property IsTakeCallPossible As Boolean Implements I_CTI.IsTakeCallPossible
         Get
-            Dim aCall As T_CALL = FindCallInState(ECSTA.Public_Enums.LINECALLSTATE.OFFERING, Nothing)
+            Dim aCall As T_CALL = FindCallInState(Public_Enums.LINECALLSTATE.OFFERING, Nothing)
             If aCall IsNot Nothing Then
                 Return aCall.IsTakeCallPossible
             Else
@@ -557,7 +557,7 @@ Public Class T_Line
                     ' Refreshes DevStatus and AddressStatus so the feature check below uses
                     ' current values.
                     UpdateLineStates()
-                    If (AddressStatus.AddressFeatures And ECSTA.Public_Enums.LINEADDRFEATURE.MAKECALL) <> 0 Or (DevStatus.LineFeatures And ECSTA.Public_Enums.LINEFEATURE.MAKECALL) <> 0 Then
+                    If (AddressStatus.AddressFeatures And Public_Enums.LINEADDRFEATURE.MAKECALL) <> 0 Or (DevStatus.LineFeatures And Public_Enums.LINEFEATURE.MAKECALL) <> 0 Then
                         ' With recording, the call is placed to RecordingSuffix instead of N, and
                         ' N is kept in RecordingToExternalNumber.
                         If StartVoiceRecording Then
@@ -593,7 +593,7 @@ Public Class T_Line
                         ' SETUPTRANSFER.
                         Dim theCall As T_CALL = ActiveCall
                         If theCall IsNot Nothing Then
-                            If (theCall.Call_Status.CallFeatures And ECSTA.Public_Enums.LINECALLFEATURE.SETUPTRANSFER) <> 0 Then
+                            If (theCall.Call_Status.CallFeatures And Public_Enums.LINECALLFEATURE.SETUPTRANSFER) <> 0 Then
                                 theCall.TranferSetup(N)
                             End If
                             ' Same as above: TAPI events wait for these 500 ms.
@@ -666,11 +666,11 @@ Public Class T_Line
                 End If
             Else
                 Dim P As T_CALL
-                P = FindCallInState(ECSTA.Public_Enums.LINECALLSTATE.OFFERING, Nothing)
+                P = FindCallInState(Public_Enums.LINECALLSTATE.OFFERING, Nothing)
                 If P IsNot Nothing Then
                     P.TakeCall()
                 Else
-                    P = FindCallInState(ECSTA.Public_Enums.LINECALLSTATE.ONHOLD, Nothing)
+                    P = FindCallInState(Public_Enums.LINECALLSTATE.ONHOLD, Nothing)
                     If P IsNot Nothing Then
                         Logging.TraceInformation("Unhold Posible")
                         P.UnHold()
@@ -740,7 +740,7 @@ Public Class T_Line
                 Dim theCall As T_CALL = Calls(CallId)
                 If theCall IsNot Nothing Then theCall.UnHold()
             Else
-                Dim theCall As T_CALL = FindCallInState(ECSTA.Public_Enums.LINECALLSTATE.ONHOLD, Nothing)
+                Dim theCall As T_CALL = FindCallInState(Public_Enums.LINECALLSTATE.ONHOLD, Nothing)
                 If theCall IsNot Nothing Then
                     theCall.UnHold()
                 Else
@@ -879,7 +879,7 @@ Public Class T_Line
     End Sub
 
     Private _RecordingNumber As String = ""
-    Public Property RecordingNumber As String Implements SyteTra.TK.TAPI.I_CTI.RecordingNumber
+    Public Property RecordingNumber As String Implements SyteTra.TK.I_CTI.RecordingNumber
         Get
             Return _RecordingNumber
         End Get
@@ -976,7 +976,7 @@ Public Class T_Line
         If (DevCaps.BearerModes And TAPI32.LINEBEARERMODE.VOICE) = 0 Then
             Return New Exception("Das ausgewählte Gerät unterstüzt keine Sprache!")
         End If
-        If (DevCaps.LineFeatures And ECSTA.Public_Enums.LINEFEATURE.MAKECALL) = 0 Then
+        If (DevCaps.LineFeatures And Public_Enums.LINEFEATURE.MAKECALL) = 0 Then
             Return New Exception("Das ausgewählte Gerät unterstüzt keinen Rufaufbau!")
         End If
         If (DevCaps.MediaModes And 4) = 0 Then
@@ -1438,7 +1438,7 @@ Public Class T_Line
                     ' Calls untouched for more than 500 ms that are IDLE or BLOCKED are removed
                     ' from the shared dictionary and disposed here.
                     If Now.Subtract(_call.UpdateTime).TotalMilliseconds > 500 Then
-                        If _call.State = I_CTI.CallStates.IDLE Or _call.State = I_CTI.CallStates.BLOCKED Or _call.Call_Status.CallState = ECSTA.Public_Enums.LINECALLSTATE.IDLE Then
+                        If _call.State = I_CTI.CallStates.IDLE Or _call.State = I_CTI.CallStates.BLOCKED Or _call.Call_Status.CallState = Public_Enums.LINECALLSTATE.IDLE Then
                             If _call.Line IsNot Nothing Then
                                 _call.Line.UpdateLineStates()
                             End If

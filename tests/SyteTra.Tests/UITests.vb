@@ -1,0 +1,374 @@
+Imports SyteTra
+Imports SyteTra.Tree
+Imports Folder = SyteTra.Tests.SyteTraTests.Folder
+
+''' <summary>
+''' The forms, views and controls of the base library, shown and used as the program parts use them.
+''' </summary>
+Public Class UITests
+
+    ''' <summary>Processes window messages (timers, layout, paint) for Milliseconds.</summary>
+    Private Shared Sub Pump(Milliseconds As Integer)
+        Dim Until = Date.Now.AddMilliseconds(Milliseconds)
+        Do
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop While Date.Now < Until
+    End Sub
+
+#Region "Tree and property view"
+    <Fact>
+    Public Sub SelectingANodeShowsItsObjectInThePropertyView()
+        Dim Root As New Folder("Kunden", New Folder("Nord"), New Folder("Süd"))
+        Using F As New Form With {.Size = New System.Drawing.Size(600, 400)}
+            Dim Tree As New TS_TreeView With {.Dock = DockStyle.Left}
+            Dim View As New Property_View With {.Dock = DockStyle.Fill}
+            F.Controls.Add(View)
+            F.Controls.Add(Tree)
+            View.TreeView = Tree
+            Dim Node As New TS_TreeNode(Root)
+            Node.CreateSubNodes(2)
+            Tree.Nodes.Add(Node)
+            F.Show()
+            Tree.SelectedNode = Node.Nodes(1)
+            Pump(400)
+
+            Assert.Same(Node.Nodes(1), View.SelectetNode)
+            Dim Editor = Assert.IsType(Of Property_Control)(View.ActivePropertyControl)
+            Assert.Same(Root.Children(1), Editor.SelectetObject)
+            Assert.Same(View, Editor.Parent.Parent.Parent.Parent)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ContextMenuOfATreeNodeAddsAChildObject()
+        Dim Root As New Folder("Kunden", New Folder("Nord"))
+        Using F As New Form
+            Dim Tree As New TS_TreeView With {.Dock = DockStyle.Fill}
+            F.Controls.Add(Tree)
+            Dim Node As New TS_TreeNode(Root)
+            Node.CreateSubNodes(2)
+            Tree.Nodes.Add(Node)
+            F.Show()
+            Tree.SelectedNode = Node
+            Dim Menu As New Tree_ContextMenue With {.TreeView = Tree}
+
+            Dim Items = Menu.GetContextMenuList()
+            Dim Add = Items.OfType(Of ToolStripMenuItem).First(Function(i) i.Text = "Ordner hinzufügen")
+            Add.PerformClick()
+
+            Assert.Equal(2, Root.Children.Count)
+            Assert.Same(Root, Root.Children(1).Parent)
+            Assert.True(Menu.PerformKey("COLLAPS"))
+            Assert.False(Node.IsExpanded)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SearchDialogSelectsTheObjectNamedAndReturnsTheTickedOnes()
+        Dim List As New List(Of Folder) From {New Folder("Nord"), New Folder("Süd")}
+        Using F As New Form_SearchForTreeObject("Ordner wählen", GetType(Folder), List, "Süd")
+            F.Show()
+            Pump(100)
+            Assert.Same(List(1), F.SelectedNodeObject)
+            F.CheckBoxes = True
+            Assert.Empty(F.CheckedNodeObjects)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FilterJoinsItsActiveItems()
+        Dim Filter As New TS_Filter
+        Filter.Add("Name", "Name", "Meier", "=", True, "'")
+        Filter.Add("Ort", "Ort", "Kiel")
+        Filter.SetActive("Ort", False)
+        Assert.Equal("Name='Meier'", Filter.Value)
+        Assert.Equal("Name='Meier' AND Aktiv=1", Filter.Item_Filter("name", "Aktiv=1"))
+    End Sub
+#End Region
+
+#Region "Form designer"
+    ''' <summary>Raises a mouse event of Target as a user's mouse would.</summary>
+    Private Shared Sub Mouse(Target As Control, EventName As String, Button As MouseButtons, X As Integer, Y As Integer)
+        GetType(Control).GetMethod("On" & EventName, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Target, {New MouseEventArgs(Button, 1, X, Y, 0)})
+    End Sub
+
+    ''' <summary>A window with a panel that holds a button, as the edited screen of a caller.</summary>
+    Private Shared Function NewScreen(ByRef Panel As Panel, ByRef Button As Button) As Form
+        Dim F As New Form With {.Size = New System.Drawing.Size(500, 400), .StartPosition = FormStartPosition.Manual, .Location = New System.Drawing.Point(300, 0)}
+        Panel = New Panel With {.Name = "Panel1", .Dock = DockStyle.Fill}
+        Button = New Button With {.Name = "Button1", .Text = "OK", .Location = New System.Drawing.Point(40, 40), .Size = New System.Drawing.Size(80, 24)}
+        Panel.Controls.Add(Button)
+        F.Controls.Add(Panel)
+        F.Show()
+        Return F
+    End Function
+
+    ''' <summary>Selecting the button with the mouse and dragging the mover of the selection frame moves it.</summary>
+    Private Shared Sub DragWithTheSelectionFrame(Panel As Panel, Button As Button)
+        Mouse(Button, "MouseDown", MouseButtons.Left, 5, 5)
+        Mouse(Button, "MouseUp", MouseButtons.Left, 5, 5)
+        Pump(100)
+        Dim Mover = Panel.Controls.OfType(Of Desiner.HelpControl).First(Function(c) c.Width > 1 AndAlso c.Height > 1)
+        Mouse(Mover, "MouseDown", MouseButtons.Left, 0, 0)
+        Mouse(Mover, "MouseMove", MouseButtons.Left, 17, 18)
+        Mouse(Mover, "MouseUp", MouseButtons.Left, 17, 18)
+        Pump(100)
+    End Sub
+
+    <Fact>
+    Public Sub DesignerMovesAControlAndWritesItAsCode()
+        Dim Panel As Panel = Nothing, Button As Button = Nothing
+        Using Screen = NewScreen(Panel, Button)
+            Dim Designer = Form_Edit_Control.Show(Panel, Nothing, "", Nothing, Nothing)
+            Try
+                Mouse(Button, "MouseDown", MouseButtons.Left, 5, 5)
+                Mouse(Button, "MouseMove", MouseButtons.Left, 25, 15)
+                Mouse(Button, "MouseUp", MouseButtons.Left, 25, 15)
+
+                Assert.Equal(New System.Drawing.Point(60, 48), Button.Location)
+                Dim Code = Designer.DesignerCode
+                Assert.Contains("Button1", Code)
+                Assert.Contains("New System.Drawing.Point(60,48)", Code)
+            Finally
+                Designer.Close()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Designer2MovesTheSelectedControl()
+        Dim Panel As Panel = Nothing, Button As Button = Nothing
+        Using Screen = NewScreen(Panel, Button)
+            Dim Designer = Form_Edit_Control2.Show(Panel, Nothing, "", Nothing, Nothing)
+            Try
+                DragWithTheSelectionFrame(Panel, Button)
+                Assert.Equal(New System.Drawing.Point(60, 48), Button.Location)
+                Assert.Contains("New System.Drawing.Point(60,48)", Designer.DesignerCode)
+            Finally
+                Designer.Close()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Designer5MovesTheSelectedControl()
+        Dim Panel As Panel = Nothing, Button As Button = Nothing
+        Using Screen = NewScreen(Panel, Button)
+            Dim Designer = Form_Edit_ControlV5.Show(Panel, Nothing, "", Nothing, Nothing)
+            Try
+                DragWithTheSelectionFrame(Panel, Button)
+                Assert.Equal(New System.Drawing.Point(60, 48), Button.Location)
+                Assert.Contains("New System.Drawing.Point(60,48)", Designer.DesignerCode)
+            Finally
+                Designer.Close()
+            End Try
+        End Using
+    End Sub
+#End Region
+
+#Region "Property editors"
+    <Fact>
+    Public Sub ButtonEditorWritesItsFieldsToTheButton()
+        Dim Target As New Button With {.Text = "Alt", .Enabled = True}
+        Using F As New Form
+            Dim Editor As New Button_PropertyControl(Target) With {.Dock = DockStyle.Fill}
+            F.Controls.Add(Editor)
+            F.Show()
+            Pump(100)
+            Dim TextBox = CType(Editor.Controls.Find("TextTextBox", True)(0), TextBox)
+            Dim Enabled = CType(Editor.Controls.Find("EnabledCheckBox", True)(0), CheckBox)
+            Assert.Equal("Alt", TextBox.Text)
+            Assert.True(Enabled.Checked)
+
+            TextBox.Text = "Neu"
+            Enabled.Checked = False
+            Assert.Equal("Neu", Target.Text)
+            Assert.False(Target.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DockAnchorControlTogglesTheAnchorSides()
+        Using F As New Form
+            Dim Editor As New DockAnchorStyleControl
+            F.Controls.Add(Editor)
+            F.Show()
+            Editor.AnchorStyles = AnchorStyles.Top Or AnchorStyles.Left
+            Dim Right = Editor.Controls.Find("PicRight", True)(0)
+            GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Right, {EventArgs.Empty})
+            Assert.Equal(AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right, Editor.AnchorStyles)
+            Editor.DockStyle = DockStyle.Bottom
+            Assert.Equal(DockStyle.Bottom, Editor.DockStyle)
+        End Using
+    End Sub
+#End Region
+
+#Region "Pop-ups, notices and help"
+    <Fact>
+    Public Sub ClickOnALinkedControlOpensItsPopup()
+        Dim Opened As PopupForm_EventArgs = Nothing
+        Dim Handler As PopUpManager.OpenEventHandler = Sub(s, e) Opened = e
+        AddHandler PopUpManager.Open, Handler
+        Using F As New Form
+            Dim Target As New Button With {.Name = "Kunde"}
+            F.Controls.Add(Target)
+            F.Show()
+            Dim Info As New PopupInfo("Kunde Meier", "Rückruf um 10 Uhr")
+            PopUpManager.Add(Target, Info)
+            Mouse(Target, "MouseClick", MouseButtons.Left, 5, 5)
+            Pump(300)
+
+            Assert.NotNull(Opened)
+            Assert.Same(Info, Opened.PopupInfo)
+            Assert.True(Opened.PopUpForm.Visible)
+            PopUpManager.Remove(Target)
+        End Using
+        RemoveHandler PopUpManager.Open, Handler
+    End Sub
+
+    <Fact>
+    Public Sub NotifierShowsAndHidesItsTrayNotice()
+        Notifier.Notify("Anruf", "Meier ruft an")
+        Assert.True(Notifier.ErrorNotifiery.Visible)
+        Assert.Equal("Meier ruft an", Notifier.ErrorNotifiery.BalloonTipText)
+        Notifier.Notify("Anruf", "")
+        Assert.False(Notifier.ErrorNotifiery.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub HelpMappingFindsTheEntryOfTheNearestParentControl()
+        Dim Folder = Path.Combine(Path.GetTempPath(), "SyteTraHelp_" & Guid.NewGuid.ToString("N"), "a", "b")
+        Directory.CreateDirectory(Folder)
+        TS_Help.Helper.HelpFile_Name = Path.Combine(Folder, "Hilfe")
+        Dim Mapping = TS_Help.Helper.Mapping
+        Mapping.Add(New TS_Help.MapItem With {.ID = "Form_Main.Panel1", .Link = "kunden.htm"})
+        Mapping.Save()
+
+        Dim Loaded As New TS_Help.Mapping
+        Dim Item = Loaded.FindMapItemById("Form_Main.Panel1.Button1")
+        Assert.Equal("kunden.htm", Item.Link)
+        Assert.Null(Loaded.FindMapItemById("Form_Other.Button1"))
+    End Sub
+#End Region
+
+#Region "Dialogs and controls"
+    ''' <summary>A wizard of three pages as the program's dialogs derive it; the middle page is skipped.</summary>
+    Private Class Wizard
+        Inherits TS_Dialog_Form
+        Public Pages As New TabControl
+        Public Sub New()
+            For Each PageName As String In {"Verbindung", "Optional", "Fertig"}
+                Pages.TabPages.Add(New TabPage(PageName))
+            Next
+            Controls.Add(Pages)
+        End Sub
+        Public Overrides Function WIZ_HidePage(ByRef Page As TabPage) As Boolean
+            Return Page.Text = "Optional"
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub WizardLeadsThroughItsPagesAndBack()
+        Using F As New Wizard
+            F.Show()
+            F.Wiz_Control = F.Pages
+            F.WIZ_Start()
+            Assert.Equal("Verbindung", F.Caption)
+            Assert.Equal(TS_Dialog_Form.ButtonStyles.ForwardCancel, F.ButtonsVisible)
+
+            F.WIZ_NextPage_Click()
+            Assert.Equal("Fertig", F.Caption)
+            Assert.Equal(TS_Dialog_Form.ButtonStyles.Finished, F.ButtonsVisible)
+
+            F.WIZ_PrePage_Click()
+            Assert.Same(F.Pages.TabPages(0), F.Pages.SelectedTab)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DiagramBarPaintsEachValueAsItsShareOfTheWidth()
+        Dim Bar As New DiagramBar With {.MaxValue = 100, .Orientation = Orientation.Horizontal}
+        Bar.Add("Frei", System.Drawing.Color.Green)
+        Bar.Add("Besetzt", System.Drawing.Color.Red)
+        Bar("Frei") = 25
+        Bar("besetzt") = 25
+        Using Image As New System.Drawing.Bitmap(202, 12)
+            Using G = System.Drawing.Graphics.FromImage(Image)
+                Bar.Paint(G, New System.Drawing.Rectangle(0, 0, 202, 12))
+            End Using
+            Dim Green = Image.GetPixel(25, 10), Red = Image.GetPixel(75, 10), Empty = Image.GetPixel(150, 10)
+            Assert.True(Green.G > 100 AndAlso Green.R < 50, Green.ToString)
+            Assert.True(Red.R > 200 AndAlso Red.G < 50, Red.ToString)
+            Assert.True(Empty.R = Empty.G AndAlso Empty.G = Empty.B, Empty.ToString)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BgrColorPacksBlueHighest()
+        Assert.Equal(&H1000FF, New TS_BGRColor(255, 0, 16).BGR)
+        Assert.Equal(&H1000FF, TS_BGRColor.BGRFromARGB(System.Drawing.Color.FromArgb(255, 0, 16)))
+    End Sub
+#End Region
+
+#Region "Windows"
+    <Fact>
+    Public Sub FormSettingSaverRestoresTheWindowPosition()
+        Dim Key = "UITests_" & Guid.NewGuid.ToString("N")
+        Using First As New Form With {.StartPosition = FormStartPosition.Manual, .Bounds = New System.Drawing.Rectangle(100, 120, 400, 300)}
+            Dim Saver As New FormSettingSaver(First, Key)
+            First.Show()
+            First.Bounds = New System.Drawing.Rectangle(140, 160, 420, 310)
+            Pump(100)
+            First.Close()
+        End Using
+        Using Second As New Form With {.StartPosition = FormStartPosition.CenterScreen, .Size = New System.Drawing.Size(200, 200)}
+            Dim Saver As New FormSettingSaver(Second, Key)
+            Assert.Equal(FormStartPosition.Manual, Second.StartPosition)
+            Assert.Equal(New System.Drawing.Rectangle(140, 160, 420, 310), Second.Bounds)
+        End Using
+    End Sub
+#End Region
+
+    <Fact>
+    Public Sub VBSourceFormatIndentsAndColoursCode()
+        Dim Box As New RichTextBox With {.Text = "Sub Test()" & vbLf & "Dim x As Integer ' Zaehler" & vbLf & "End Sub" & vbLf}
+        Dim Format As New VBSourceformat(Box, 4)
+        Format.DoFormatNow()
+
+        Assert.Equal("    Dim x As Integer ' Zaehler", Box.Lines(1))
+        Box.Select(Box.Text.IndexOf("Dim"), 3)
+        Dim Keyword = Box.SelectionColor
+        Box.Select(Box.Text.IndexOf("Zaehler"), 7)
+        Dim Comment = Box.SelectionColor
+        Box.Select(Box.Text.IndexOf(" x ") + 1, 1)
+        Dim Name = Box.SelectionColor
+        Assert.NotEqual(Name, Keyword)
+        Assert.NotEqual(Name, Comment)
+        Assert.NotEqual(Keyword, Comment)
+    End Sub
+
+#Region "Runtime code and RTF"
+    <Fact>
+    Public Sub RtfIsConvertedToPlainText()
+        Dim Box As New RichTextBox With {.Text = "Rückruf bei Meier"}
+        Assert.Equal("Rückruf bei Meier", RTF_Converter.GetText(Box.Rtf).TrimEnd())
+        Assert.Equal("kein RTF", RTF_Converter.GetText("kein RTF"))
+    End Sub
+
+    <Fact>
+    Public Sub RtfEditorShowsTheTextItIsGiven()
+        Using F As New Form_RTFEditor
+            F.Show()
+            Pump(100)
+            F.rtf.Text = "Notiz"
+            F.rtf.SelectAll()
+            F.rtf.SelectionFont = New System.Drawing.Font(F.rtf.Font, System.Drawing.FontStyle.Bold)
+            Dim Manager As New TS_RTF_Textmanager_old With {.RTF = F.rtf.Rtf}
+            Assert.Equal("Notiz", Manager.Text.TrimEnd())
+            Assert.Contains("\b", Manager.RTF)
+        End Using
+    End Sub
+#End Region
+
+End Class
