@@ -2,7 +2,6 @@ using System;
 using System.Xml.Linq;
 using Com.Garlabex.Asn1.Runtime;
 
-using Utils;
 
 using NLog;
 

@@ -4,7 +4,6 @@ using UCServerConnector.EventingArgs;
 using UCServerConnector.Model;
 using NLog;
 using UCServerConnector.Eventing;
-using UCServerConnector.Log;
 
 namespace UCServerConnector
 {

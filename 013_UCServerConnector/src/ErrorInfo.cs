@@ -26,7 +26,7 @@ namespace UCServerConnector
         public ErrorInfo(long lResult,
             long lErrorCode,
             string sError,
-            E_ERRORSOURCE eErrorSource)
+            E_ERRORSOURCE eErrorSource = E_ERRORSOURCE.PUBLIC)
         {
             this.m_lError = lResult;
             this.m_lErrorDetail = lErrorCode;

@@ -4,12 +4,10 @@ using System.Net.Sockets;
 using System.Security.Principal;
 using System.Text;
 using System.Threading;
-using ENetASN1;
 using ENetASNLibV4;
 using ENetCLRLib;
 using Jallavik.Shared.Common;
 using UCServerConnector.Model;
-using UMRoseInterface;
 
 namespace UCServerConnector
 {

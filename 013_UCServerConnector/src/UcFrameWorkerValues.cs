@@ -1,5 +1,4 @@
 using System;
-using ENetCLRLib.Data;
 using UCServerConnector.Model;
 
 namespace UCServerConnector

@@ -1502,18 +1502,13 @@ namespace UCServerConnector
         // The handler is attached before the request is sent, so a fast server reply is not
         // missed.
         MyContactChange += GetMyRightChallengeRequests;
+        waitEvent = new AutoResetEvent(false);
 
         // we must inform the server to send his rights ...
         // we do this by using the normal WebService-Interface for sending a setmy right request
         // if there are no right changes at client-side, nothing would be done by the lib, so we would get no response
         if (AskServerForRightChallenge())
         {
-          // The wait event is only created after the request has returned. A reply that arrives
-          // before this line finds waitEvent null or stale, and the wait then runs until the
-          // timeout.
-          waitEvent = new AutoResetEvent(false);
-          waitEvent.Reset();
-
           // wait for response ...
           var bVal = waitEvent.WaitOne(millisecondsTimeout);
           if (bVal)

@@ -1,8 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using Common;
-using ENetLib;
 using Jallavik.Shared.Common;
 using System.Timers;
 using UCServerConnector.Eventing;
@@ -76,7 +74,7 @@ namespace UCServerConnector.Admin
                 return false;
             }
 
-            client._AdminController = new Controller.AdminController(client);
+            client._AdminController = new AdminController(client);
             client._AppointmentController = new Controller.AppointmentController(client);
             client._ActivityController = new Controller.ActivityController(client);
             client._ClientCapabilitiesController = new Controller.ClientCapabilitiesController(client);
@@ -340,7 +338,7 @@ namespace UCServerConnector.Admin
             // to remove; the other fields keep their defaults.
             var p = new UserProfile();
             p.sSIPUri = sSIPaddress.ToLower();
-            p.sUserName = Common.Common.GetUsernameFromSIPAdresss(sSIPaddress);
+            p.sUserName = Common.GetUsernameFromSIPAdresss(sSIPaddress);
             p.bEnabled = true;
 
             bool bresult = _AdminController.RemoveUserProfile(p, null, out error);

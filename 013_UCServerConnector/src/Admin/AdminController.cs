@@ -5,7 +5,6 @@ using NLog;
 
 using Jallavik.Shared.Common;
 using UCServerConnector.Controller;
-using UCServerConnector.Common;
 using ENetCLRLib;
 using ENetASNLibV4;
 using UCServerConnector.EventingArgs;

@@ -6,7 +6,6 @@ using System.Linq;
 using System.Xml.Linq;
 using ENetASNLibV4;
 using Jallavik.Shared.Common;
-using Jallavik.Shared.Interfaces;
 using NLog;
 using UCServerConnector.EventingArgs;
 using UCServerConnector.Model;

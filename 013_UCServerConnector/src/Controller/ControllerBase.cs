@@ -10,6 +10,8 @@ namespace UCServerConnector.Controller
 	internal class ControllerBase : IDisposable
 	{
 		private static Logger m_Log = LogManager.GetCurrentClassLogger();
+		/// <summary>Time-out for requests that wait for the server's answer however long it takes.</summary>
+		protected const int _JOB_WAITTIME_INFINITE = int.MaxValue;
 		protected volatile Object _syncroot;
 
 		protected volatile Client m_Client;

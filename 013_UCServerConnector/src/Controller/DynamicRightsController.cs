@@ -43,7 +43,7 @@ namespace UCServerConnector.Controller
         /// <summary>
         /// get the list from global rights
         /// </summary>
-        internal UCServerConnector.Model.DynamicRightProviderDatas _DynamicUserRightsData
+        internal UCServerConnector.DynamicRightProviderDatas _DynamicUserRightsData
         {
             get
             {
@@ -436,7 +436,7 @@ namespace UCServerConnector.Controller
         /// <returns>
         /// if the server action was successful it is true, less error message
         /// </returns>
-        internal bool ReloadDynamicRightsFromServer(out UCServerConnector.Model.ErrorInfo error4User)
+        internal bool ReloadDynamicRightsFromServer(out UCServerConnector.ErrorInfo error4User)
         {
             UCServerConnector.Model.UserDynamicRights globalRights = null;
 

@@ -101,17 +101,17 @@ namespace UCServerConnector.Controller
             // two would disagree until the next forced request.
             switch (eventArgs.JournalEntry.eJournalCalltype)        // new value
             {
-                case E_JOURNAL_CALLTYPE.JCT_TEL: 
+                case E_JOURNAL_CALLTYPE.callTypePBX: 
                     counterType = E_JOURNAL_COUNTER_TYPES.PBXCalls;
                     break;
 
-                case E_JOURNAL_CALLTYPE.JCT_PREDICTIVE:
-                case E_JOURNAL_CALLTYPE.JCT_VIDEO:
-                case E_JOURNAL_CALLTYPE.JCT_AUDIO:
+                case E_JOURNAL_CALLTYPE.callTypeAudioVideoChat:
+                case E_JOURNAL_CALLTYPE.callTypeVideoChat:
+                case E_JOURNAL_CALLTYPE.callTypeAudioChat:
                     counterType = E_JOURNAL_COUNTER_TYPES.AVCalls;
                     break;
 
-                case E_JOURNAL_CALLTYPE.JCT_MCT_CHAT:
+                case E_JOURNAL_CALLTYPE.callTypeIMChat:
                     counterType = E_JOURNAL_COUNTER_TYPES.IMTextChats;
                     break;
 
@@ -573,23 +573,23 @@ namespace UCServerConnector.Controller
 
                 switch (call.eJournalCalltype)
                 {
-                    case E_JOURNAL_CALLTYPE.JCT_TEL:
+                    case E_JOURNAL_CALLTYPE.callTypePBX:
                         {
                             missedPbxCalls.Add(call);
 
                             break;
                         }
 
-                    case E_JOURNAL_CALLTYPE.JCT_PREDICTIVE:
-                    case E_JOURNAL_CALLTYPE.JCT_VIDEO:
-                    case E_JOURNAL_CALLTYPE.JCT_AUDIO:
+                    case E_JOURNAL_CALLTYPE.callTypeAudioVideoChat:
+                    case E_JOURNAL_CALLTYPE.callTypeVideoChat:
+                    case E_JOURNAL_CALLTYPE.callTypeAudioChat:
 
                         {
                             missedAVCalls.Add(call);
                             break;
                         }
 
-                    case E_JOURNAL_CALLTYPE.JCT_MCT_CHAT:
+                    case E_JOURNAL_CALLTYPE.callTypeIMChat:
                         {
                             missedTextChats.Add(call);
                             break;

@@ -5,7 +5,6 @@ using NLog;
 using System;
 using System.Collections.Generic;
 using UCServerConnector.Model;
-using UCServerConnector.Util;
 
 namespace UCServerConnector.Controller
 {

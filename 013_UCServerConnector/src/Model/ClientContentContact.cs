@@ -1,5 +1,4 @@
 using Jallavik.Shared.Common;
-using NLogFx40.Logger;
 using System;
 using System.Collections.Generic;
 using System.Linq;

@@ -6,7 +6,6 @@ using System.IO;
 using ENetCLRLib;
 using ENetASNLibV4;
 using System.Xml.Linq;
-using Common;
 
 namespace UCServerConnector.Model 
 {

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using Com.Garlabex.Asn1.Runtime;
 
-using UCServerConnector.Model.EventData;
 
 namespace UCServerConnector.Model
 {
@@ -531,20 +530,19 @@ namespace UCServerConnector.Model
             E_CONTACT_STATE_PRIMARY state = Common.GetContactPresenceState(currentPresenceState);
             switch (state)
             {
-                case E_CONTACT_STATE_PRIMARY.Absent:
+                case E_CONTACT_STATE_PRIMARY.ABSENT:
                     pState = E_ABSENTSTATE.OUTOFOFFICE;
                     break;
-                case E_CONTACT_STATE_PRIMARY.Available:
+                case E_CONTACT_STATE_PRIMARY.AVAILABLE:
                     pState = E_ABSENTSTATE.NOTABSENT;// Contact can be called ignore setting in Contactinfo
                     break;
-                case E_CONTACT_STATE_PRIMARY.Busy:
+                case E_CONTACT_STATE_PRIMARY.BUSY:
                     pState = E_ABSENTSTATE.BUSY;
                     break;
-                case E_CONTACT_STATE_PRIMARY.DoNotDisturb:
+                case E_CONTACT_STATE_PRIMARY.DONOTDISTURB:
                     pState = E_ABSENTSTATE.DONOTDISTURB;
                     break;
-                case E_CONTACT_STATE_PRIMARY.NOTSET:
-                case E_CONTACT_STATE_PRIMARY.UNDEFINED:
+                case E_CONTACT_STATE_PRIMARY.UNCONTROLLED:
                 default:
                     pState = E_ABSENTSTATE.NOTSET;
                     break;

@@ -85,8 +85,8 @@ namespace UCServerConnector.Model
             iActiveDirectoryHostPort = -1;
             switch (eSelectedUMMode)
             {
-                case E_USERMANAGER_INTERFACETYPE.UM_ACTIVEDIRECTORY: 
-                case E_USERMANAGER_INTERFACETYPE.UM_LDAPSERVER:
+                case E_USERMANAGER_INTERFACETYPE.ACTIVEDIRECTORY: 
+                case E_USERMANAGER_INTERFACETYPE.LDAP:
                     {
                         OptionalParamValue optionalParamValue;
 

@@ -1,0 +1,124 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Text;
+using System.Xml.Linq;
+using UCServerConnector.EventingArgs;
+using UCServerConnector.Model;
+using UCServerStandIn;
+using Xunit;
+
+namespace UCServerConnector.Tests
+{
+    /// <summary>Jobs 5, 8, 9 and 10: buddy list and favourites, tasks and appointments, AV signalling, chat.</summary>
+    public class PersonalJobTests : JobTestBase
+    {
+        [Fact]
+        public void FavouritesGroupsAndTheXmlStoreAreKeptOnTheServer()
+        {
+            UCUser ivy = NewUser("ivy"), jay = NewUser("jay");
+            User ivyUser = LogOn(ivy);
+
+            ContactGroupList favourites = ivyUser.ClientContent.GetGroupLists().First();
+            var team = new ContactGroup { GroupName = "Team" };
+            Assert.True(ivyUser.ClientContent.AddGroup(favourites, ref team), ivyUser.LastError?.sError);
+            var card = (NetDatabaseContact)ivyUser.Contacts.Find(jay.DisplayName.Split(' ')[1]).Single();
+            Assert.NotNull(ivyUser.ClientContent.AddContact(ivyUser.ClientContent.GetGroups().Single(g => g.GroupName == "Team"), card));
+            string stored = Encoding.UTF8.GetString(ivy.Content.osXMLContent.mValue);
+            Assert.Contains("Team", stored);
+            Assert.Contains(jay.ContactId, stored);
+
+            // The XML store: one transaction at a time, writes get a new revision.
+            ClientContentXML xml = ivyUser.ClientContentXML;
+            Assert.True(xml.StartTransaction());
+            Assert.False(xml.StartTransaction());
+            Assert.True(xml.GetClientXmlContent(out XDocument document));
+            document.Root.SetAttributeValue("checked", "yes");
+            Assert.True(xml.SetClientXmlContent(document, out string revision), ivyUser.LastError?.sError);
+            Assert.Equal(ivy.ContentRevision.ToString(), revision);
+            Assert.True(xml.RevertTransaction());
+            Assert.False(xml.IsInTransaction);
+            Assert.Contains("checked=\"yes\"", Encoding.UTF8.GetString(ivy.Content.osXMLContent.mValue));
+        }
+
+        [Fact]
+        public void TasksAppointmentsAndActivitiesAreStored()
+        {
+            UCUser kai = NewUser("kai"), lou = NewUser("lou");
+            User kaiUser = LogOn(kai), louUser = LogOn(lou);
+
+            string id = kaiUser.Tasks.Add(new NetDatabaseTask { sSubject = "Send offer", sOwner = kai.Name, eState = E_TASK_STATE.NOT_STARTED, dateStartDate = DateTime.UtcNow });
+            Assert.False(string.IsNullOrEmpty(id), kaiUser.LastError?.sError);
+            Assert.True(kaiUser.Tasks.SetState(E_TASK_STATE.IN_PROGRESS, id));
+            Assert.True(kaiUser.Tasks.SetReminder(id, true, DateTime.UtcNow.AddHours(1)));
+            NetDatabaseTask task = kaiUser.Tasks.GetEntries(new NetDatabaseTaskFindExtendedOptions()).Single();
+            Assert.Equal(E_TASK_STATE.IN_PROGRESS, task.eState);
+            Assert.True(task.bReminderActive);
+            Assert.Equal(1, kaiUser.Tasks.GetEntriesCount(new NetDatabaseTaskFindOptions()));
+            Assert.True(kaiUser.Tasks.Remove(id));
+            Assert.Empty(kai.Tasks);
+
+            var meeting = new AppointmentEntry { sEntryID = "apt-review", sSubject = "Review", sOwner = kai.Name, bIsValid = true, dateStart = DateTime.UtcNow.AddMinutes(-5), dateEnd = DateTime.UtcNow.AddMinutes(55), lDuration = 60 };
+            Assert.True(kaiUser.Appointments.SetEntry(meeting), kaiUser.LastError?.sError);
+            Assert.Equal("Review", kaiUser.Appointments.GetAllEntriesForUser(kai.Name, new AppointmentEntryFindExtendedOptions()).Single().sSubject);
+            Assert.Single(kaiUser.Appointments.GetActualEntriesForUser(kai.Name, new AppointmentEntryFindExtendedOptions()));
+            Assert.True(kaiUser.Appointments.RemoveEntry("apt-review"), kaiUser.LastError?.sError);
+            Assert.Empty(kai.Appointments);
+
+            // An activity source pushes content to a user.
+            var pushes = new List<GetActivityContentPushArgs>();
+            louUser.Activities.GetEvents();
+            louUser.Activities.SourceContentPush += (o, e) => { lock (pushes) pushes.Add(e); };
+            Assert.False(kaiUser.Activities.SetContentPush(lou.ContactId, Encoding.UTF8.GetBytes("hello"), "text/plain"));
+            Assert.True(kaiUser.Admin.Login("admin", "admin", "127.0.0.1", Server.Port), kaiUser.LastError?.sError);
+            Assert.True(kaiUser.Admin.RegisterAsActivitySource("crm"), kaiUser.LastError?.sError);
+            Assert.True(kaiUser.Activities.SetContentPush(lou.ContactId, Encoding.UTF8.GetBytes("hello"), "text/plain"), kaiUser.LastError?.sError);
+            Assert.True(Eventually(() => { lock (pushes) return pushes.Count == 1; }), "push");
+            Assert.True(kaiUser.Activities.SetEntryList(1, kai.Name, "crm", new List<ActivityEntry> { new ActivityEntry { sId = "a1", sContentText = "Offer sent", dateStart = DateTime.UtcNow } }), kaiUser.LastError?.sError);
+            Assert.Equal("Offer sent", Server.Activities.Single(a => a.u8sId.mValue == "a1").u8sContentText.mValue);
+        }
+
+        [Fact]
+        public void AvCallIsSignalledAndStunTurnConfigured()
+        {
+            UCUser max = NewUser("max"), ned = NewUser("ned");
+            User maxUser = LogOn(max), nedUser = LogOn(ned);
+            var events = new List<AVCallEventArgs>();
+            nedUser.AVCall.AVConversationEvent += (o, e) => { lock (events) events.Add(e); };
+
+            var call = new AVCallAndConnectionId();
+            Assert.True(maxUser.AVCall.AVMakeCall(new AVMakeCallArgument { sUriFrom = max.ContactId, sUriTo = ned.ContactId, sContentType = "application/sdp", lCallType = 1 }, ref call), maxUser.LastError?.sError);
+            Assert.False(string.IsNullOrEmpty(call.sCallId));
+            Assert.True(Eventually(() => { lock (events) return events.Any(e => e.EventType == E_AV_EVENTTYPE.AV_NEWCALL); }));
+
+            Assert.True(maxUser.AVCall.RaiseAVAlertEvent(new AVAlertArgument { sCallId = call.sCallId, sUriTo = ned.ContactId, sContentType = "application/sdp", endpointIdFrom = new AVEndpointId("max-ep", ""), endpointIdTo = new AVEndpointId(call.sEndpointId, "") }), maxUser.LastError?.sError);
+            Assert.True(Eventually(() => { lock (events) return events.Any(e => e.EventType == E_AV_EVENTTYPE.AV_ALERT); }));
+
+            Assert.True(maxUser.AVCall.AskServerForSTUNandTURNConfig(5000, true, out List<STUNandTURNData> config));
+            Assert.Equal("stun:127.0.0.1:3478", config.Single().URIList.Single());
+            Assert.Equal("turnuser", config.Single().sUsername);
+        }
+
+        [Fact]
+        public void ChatConversationIsCreatedWrittenReadAndLogged()
+        {
+            UCUser oli = NewUser("oli"), pia = NewUser("pia");
+            User oliUser = LogOn(oli), piaUser = LogOn(pia);
+            var received = new List<ConversationEventArgs>();
+            piaUser.Conversation.ConversationEvent += (o, e) => { lock (received) received.Add(e); };
+
+            string conversation = null;
+            Assert.True(oliUser.Conversation.Create(new ConversationParty(pia.ContactId), ref conversation), oliUser.LastError?.sError);
+            Assert.True(oliUser.Conversation.SendMessage(conversation, "m1", "Lunch?"), oliUser.LastError?.sError);
+            Assert.True(Eventually(() => { lock (received) return received.Any(e => e.MessageInfo != null && e.MessageInfo.sMessageBody == "Lunch?"); }));
+
+            Assert.Equal(1, piaUser.Conversation.GetUnreadMessageCount(true));
+            Assert.True(piaUser.Conversation.SendMessageReadStatus(conversation, "m1"), piaUser.LastError?.sError);
+            Assert.Equal(0, piaUser.Conversation.GetUnreadMessageCount(true));
+
+            ConversationLog log = piaUser.Conversation.GetLog(conversation, null, null).Single();
+            Assert.Equal("Lunch?", log.listMessages.Single().sMessageBody);
+            Assert.Equal(2, log.listAllConversationParties.Count);
+        }
+    }
+}
