@@ -20,7 +20,7 @@ Public Class TS_OlapCubeFilter
     ''' supplied by the caller. If the filter is neither kind, FilterType keeps its default
     ''' ByCondition with an empty Expression, so the SQL expression comes out empty.
     ''' </summary>
-    Friend Sub New(ByVal Title As String, ByVal Field As Field, ByVal fieldTypeValue As enTS_OlapCubeFieldType, ByVal IncludedValues As Hashtable)
+    Friend Sub New(ByVal Title As String, ByVal Field As Field, ByVal fieldTypeValue As enTS_OlapCubeFieldType, Optional ByVal IncludedValues As Hashtable = Nothing)
         name = Title
         FieldType = fieldTypeValue
         FieldExpression = Field.Expression

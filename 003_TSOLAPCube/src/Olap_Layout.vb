@@ -73,7 +73,7 @@ Public Class TS_OLAPCubeLayout
     ''' The filters are the only child list, shown under the caption "Filter hinzufügen".
     ''' </summary>
     Public Overrides Function GetSubNodeClasses() As List(Of SyteTra.Tree.NodeBindable_ObjectList)
-        Return New List(Of NodeBindable_ObjectList) From {New NodeBindable_ObjectList(OlapFilters, "Filter hinzufügen")}
+        Return New List(Of NodeBindable_ObjectList) From {New NodeBindable_ObjectList(OlapFilters, "Filter hinzufügen", Nothing)}
     End Function
 
     Public Overrides ReadOnly Property Image1 As System.Drawing.Image

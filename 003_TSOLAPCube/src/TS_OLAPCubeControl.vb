@@ -71,7 +71,8 @@ Public Class TS_OLAPCubeControl
                 End With
             Else
                 With cboGenerateContactHandler
-                    .DropDown = Nothing
+                    ' Detaches only an attached drop-down (Mono's DropDown setter cannot take Nothing).
+                    If .DropDown Is GenerateContactHandlersdropDown Then .DropDown = Nothing
                     .Visible = value
                 End With
             End If
@@ -551,7 +552,7 @@ Public Class TS_OLAPCubeControl
         newCubeLayout.Layout = SaveCubeLayout()
         newCubeLayout.OlapFilters = GetOlapFilters()
         _frmSaveAs.CubeLayoutBindingSource.DataSource = newCubeLayout
-        If _frmSaveAs.ShowDialog = Windows.Forms.DialogResult.OK Then
+        If _frmSaveAs.ShowDialog = System.Windows.Forms.DialogResult.OK Then
             ' Dictionary.Add throws if the title already exists or is Nothing.
             CubeLayouts.Add(newCubeLayout.LayoutTitle, newCubeLayout)
             RaiseEvent LayoutAdded(newCubeLayout)

@@ -73,14 +73,14 @@ Public Class TS_ChartViewer
             ' Reading with an empty stream writes the DefaultChart.cmk resource into the viewer
             ' first.
             If ChartViewer1.ChartStream = "" Then
-                ChartViewer1.ChartStream = My.Resources.ResourceManager.GetStream("DefaultChart.cmk").ToString()
+                ChartViewer1.ChartStream = New IO.StreamReader(My.Resources.ResourceManager.GetStream("DefaultChart.cmk")).ReadToEnd()
             End If
             Return ChartViewer1.ChartStream
         End Get
         Set(ByVal Value As String)
             ' Setting an empty string applies the same DefaultChart.cmk fallback as the getter.
             If Value = "" Then
-                ChartViewer1.ChartStream = My.Resources.ResourceManager.GetStream("DefaultChart.cmk").ToString()
+                ChartViewer1.ChartStream = New IO.StreamReader(My.Resources.ResourceManager.GetStream("DefaultChart.cmk")).ReadToEnd()
             Else
                 ChartViewer1.ChartStream = Value
             End If

@@ -405,7 +405,7 @@ Public Class TS_ReportManager
                 ' Compared case-insensitively, so "C:\out\sales.PDF" is kept as it is and
                 ' "C:\out\sales" becomes "C:\out\sales.pdf". Right returns the whole string when
                 ' it is shorter than the extension.
-                If Right(ExportFullpath, Filter.GetFilterFileExtension.Length).ToLower <> Filter.GetFilterFileExtension.ToLower Then
+                If Right(ExportFullpath, Filter.GetFilterFileExtension.Length + 1).ToLower <> "." & Filter.GetFilterFileExtension.ToLower Then
                     ExportFullpath = ExportFullpath & "." & Filter.GetFilterFileExtension
                 End If
 
@@ -543,13 +543,6 @@ Public Class TS_ReportManager
         RaiseEvent Report_RenderingError(sender, e)
     End Sub
 
-    Private Sub TS_ReportManager_Report_RenderingError(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Report_RenderingError
-        Try
-            RaiseEvent Report_RenderingError(sender, e)
-        Catch ex As Exception
-
-        End Try
-    End Sub
 #End Region
 
 #Region "TS_ReportEngine"

@@ -316,7 +316,7 @@ Public Class TS_ReportViewer
     ''' This path raises GetParameter on whatever thread ReportManager uses, unlike
     ''' StartGetParameter.
     ''' </summary>
-    Private Sub ReportManager_GetParameter(ByVal sender As Object, ByVal e As PerpetuumSoft.Reporting.Components.GetReportParameterEventArgs) Handles ReportManager.GetParameter
+    Private Sub ReportManager_GetParameter(ByVal sender As Object, ByVal e As GetReportParameterEventArgs) Handles ReportManager.GetParameter
 
         RaiseEvent GetParameter(Me, e)
     End Sub

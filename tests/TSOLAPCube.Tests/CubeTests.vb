@@ -1,0 +1,100 @@
+Imports TS_OLAPCube
+Imports PerpetuumSoft.Olap.Windows.Forms
+
+Public Class CubeTests
+
+    Private Shared Function Calls() As DataTable
+        Dim t As New DataTable("Calls")
+        t.Columns.Add("Agent", GetType(String))
+        t.Columns.Add("Day", GetType(String))
+        t.Columns.Add("Calls", GetType(Integer))
+        t.Rows.Add("Alice", "Mo", 3)
+        t.Rows.Add("Alice", "Di", 4)
+        t.Rows.Add("Bob", "Mo", 5)
+        t.Rows.Add("Bob", "Mo", 1)
+        t.Rows.Add("Carl", "Di", 2)
+        Return t
+    End Function
+
+    ''' <summary>A caller's layout: agents as rows, days as columns, calls summed.</summary>
+    Private Shared Function Layout(Optional xml As String = "<DataCube><Field Area=""Y"" Expression=""Agent"" /><Field Area=""X"" Expression=""Day"" /><Field Area=""Fact"" Expression=""Calls"" /></DataCube>") As TS_OLAPCubeLayout
+        Return New TS_OLAPCubeLayout With {.Name = "Agents", .Layout = xml}
+    End Function
+
+    Private Shared Function Grid(ctl As TS_OLAPCubeControl) As DataCubeGrid
+        Return ctl.Controls.OfType(Of DataCubeGrid)().Single()
+    End Function
+
+    Private Shared Sub ClickToolbar(ctl As TS_OLAPCubeControl, name As String)
+        ctl.Controls.OfType(Of ToolStrip)().Single().Items(name).PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub Cube_over_a_DataTable_is_pivoted_by_the_layouts_row_and_column_fields()
+        Dim ctl As New TS_OLAPCubeControl
+        ctl.CubeLayouts.Add("Agents", Layout())
+        ctl.CreateControl(Calls())
+
+        Dim r = Grid(ctl).Result
+        Assert.Equal({"Alice", "Bob", "Carl"}, r.Rows.Select(Function(k) k(0).ToString()).ToArray())
+        Assert.Equal({"Di", "Mo"}, r.Columns.Select(Function(k) k(0).ToString()).ToArray())
+        Assert.Equal(6.0, r.GetValue(1, 1))       ' Bob, Mo: 5 + 1
+        Assert.Equal(0.0, r.GetValue(2, 1))       ' Carl, Mo
+        Assert.Equal(15.0, r.GetValue(-1, -1))
+    End Sub
+
+    <Fact>
+    Public Sub Filters_of_a_layout_narrow_the_cube_and_are_saved_with_their_SQL_expression()
+        Dim lay = Layout()
+        Dim excluded As New Hashtable From {{"Bob", "Bob"}}
+        lay.OlapFilters.Add(New TS_OlapCubeFilter With {.FieldExpression = "Agent", .FieldType = enTS_OlapCubeFieldType.YDimension,
+                            .FilterType = enTS_OlapCubeFilterType.ByValue, .ExcludedValues = SyteTra.bin_Serializer.SerializeHashTableToString(excluded)})
+        lay.OlapFilters.Add(New TS_OlapCubeFilter With {.FieldExpression = "Calls", .FieldType = enTS_OlapCubeFieldType.Fact,
+                            .FilterType = enTS_OlapCubeFilterType.ByCondition, .Expression = "Calls > 2"})
+        Dim ctl As New TS_OLAPCubeControl
+        ctl.CubeLayouts.Add("Agents", lay)
+        ctl.CreateControl(Calls(), True)
+
+        Dim r = Grid(ctl).Result
+        Assert.Equal({"Alice"}, r.Rows.Select(Function(k) k(0).ToString()).ToArray())
+        Assert.Equal(7.0, r.GetValue(-1, -1))
+
+        ' Save captures the grid's filters again (value filter with its included values, condition filter)
+        ClickToolbar(ctl, "btnSave")
+        Dim saved = ctl.CubeLayouts("Agents").OlapFilters
+        Assert.Equal(2, saved.Count)
+        Assert.Equal("Agent NOT IN ('Bob') ", saved(0).GetSQLFilterExpression(enTS_FilterByValType.Auto))
+        Assert.Matches("^Agent IN \('(Alice|Carl)','(Alice|Carl)'\) $", saved(0).GetSQLFilterExpression(enTS_FilterByValType.Included))
+        Assert.Equal(enTS_OlapCubeFilterType.ByCondition, saved(1).FilterType)
+        Assert.Equal("Calls > 2", saved(1).GetSQLFilterExpression())
+    End Sub
+
+    <Fact>
+    Public Sub Layout_changed_in_the_grid_is_saved_and_loads_in_another_cube()
+        Dim ctl As New TS_OLAPCubeControl
+        ctl.CubeLayouts.Add("Agents", Layout("<DataCube><Field Area=""Y"" Expression=""Agent"" /><Field Area=""Fact"" Expression=""Calls"" /></DataCube>"))
+        ctl.CreateControl(Calls(), True)
+        Assert.Single(Grid(ctl).Result.Columns)
+
+        ' the user puts Day on the columns and saves
+        Dim cube = Grid(ctl).Source
+        Dim day = cube.InactiveFields.First(Function(f) f.Expression = "Day")
+        cube.InactiveFields.Remove(day)
+        cube.XDimensions.Add(day)
+        ClickToolbar(ctl, "btnSave")
+
+        Dim other As New TS_OLAPCubeControl
+        other.CubeLayouts.Add("Agents", ctl.CubeLayouts("Agents"))
+        other.CreateControl(Calls())
+        Dim r = Grid(other).Result
+        Assert.Equal({"Di", "Mo"}, r.Columns.Select(Function(k) k(0).ToString()).ToArray())
+        Assert.Equal(4.0, r.GetValue(0, 0))       ' Alice, Di
+    End Sub
+
+    <Fact>
+    Public Sub Layout_offers_its_filter_list_to_the_tree()
+        Dim lay = Layout()
+        Dim subNodes = lay.GetSubNodeClasses()
+        Assert.Same(lay.OlapFilters, subNodes.Single().ObjectList)
+    End Sub
+End Class
