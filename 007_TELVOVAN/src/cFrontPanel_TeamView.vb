@@ -171,8 +171,30 @@ Public Class cFrontPanel_TeamView
             Logging.TraceInformation(ex)
         End Try
     End Sub
+    ''' <summary>
+    ''' Hands the marked time to the host as a new appointment of the row's person, as the
+    ''' calendar's front panel does.
+    ''' </summary>
     Private Sub NewTaskLabel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles NewTaskLabel.Click
+        Try
+            If Row Is Nothing OrElse Row.Person Is Nothing Then Exit Sub
+            Dim App As New Appointment
+            App.Personal_Key = Row.Person.ID
+            App.StartDate = NewTaskStart
+            App.EndDate = NewTaskEnd
+            App.ShowInPlaner = True
 
+            Dim OEA As New AppointmentSelectArgs
+            OEA.Appointment = App
+            OEA.StartDate = NewTaskStart
+            OEA.EndDate = NewTaskEnd
+            OEA.SelectedPerson = Row.Person.DBObject
+            OEA.SelectType = AppointmentSelectArgs.SelectTypes.OpenAsNew
+
+            MainClass.SendAppointmentSelected(Me, OEA)
+        Catch ex As Exception
+            Logging.TraceError(ex)
+        End Try
     End Sub
 
     Private Sub NewTaskLabel_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles NewTaskLabel.MouseMove

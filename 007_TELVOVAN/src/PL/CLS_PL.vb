@@ -294,6 +294,11 @@ Namespace PL
             End Set
         End Property
 
+        ''' <summary>
+        ''' Kurzzeichen, das die Teamansicht in der Namensspalte zeigt
+        ''' </summary>
+        Public Property Matchcode As String
+
         Public Property TabelName As String
             Get
                 Return _TabelName

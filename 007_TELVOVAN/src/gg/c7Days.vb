@@ -951,7 +951,7 @@ Partial Public Class c7Days
                         AddText = Microsoft.VisualBasic.Format(day.DayDate, "ddd dd.MM") & " KW "
                     End If
 
-                    g.DrawString(AddText & GetKW(day.DayDate), New Font("Arial", sngFontSize), objBrush, _
+                    g.DrawString(AddText & DateTime_Functions.GetKW(day.DayDate), New Font("Arial", sngFontSize), objBrush, _
                                  New Rectangle(New Point(day.Left, 10) _
                                  , New Size(day.Width, 50)), sf)
                 End If

@@ -543,8 +543,29 @@ Public Class cTeamView
 
     End Sub
 
+    ''' <summary>
+    ''' Puts each appointment into the person row of every day it spans, as c7Days does. The
+    ''' list is kept, because Refresh hands it in again in the order view.
+    ''' </summary>
     Public Sub AddTaskRange(Tasks() As TELVOVAN.PL.Appointment) Implements IPlanerView.AddTaskRange
-
+        If Tasks Is Nothing OrElse Me.Days Is Nothing Then Exit Sub
+        _Tasks = Tasks
+        Try
+            For Each Day1 As cDay In Me.Days
+                For Each Person1 As cPerson In Me.Persons
+                    Me.PersonsColumn(Day1.DayDate, Person1.ID, "").ResetColumn()
+                Next
+            Next
+            For Each Appointment1 As TELVOVAN.PL.Appointment In Tasks
+                If Appointment1.ShowInPlaner Then
+                    For Idx As Integer = 0 To Appointment1.EndDate.Subtract(Appointment1.StartDate).Days
+                        Me.PersonsColumn(Appointment1.StartDate.AddDays(Idx), Appointment1.Personal_Key, "").AddAppointment(Appointment1)
+                    Next
+                End If
+            Next
+        Catch ex As Exception
+            SyteTra.Logging.TraceError(ex)
+        End Try
     End Sub
 
 
@@ -659,7 +680,7 @@ Public Class cTeamView
     ReadOnly Property HourX(ByVal Time As DateTime) As Integer
         Get
             Dim Hour1 As cHour = Me.Hour(Time.Hour)
-            Dim RC As Integer = Hour1.Left + (Hour1.Height / 60 * Time.Minute)
+            Dim RC As Integer = Hour1.Left + (Hour1.Width / 60 * Time.Minute)
             Return RC
         End Get
     End Property
