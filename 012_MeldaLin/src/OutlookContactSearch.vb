@@ -176,6 +176,7 @@ Public Class OutlookContactSearch : Implements IDisposable
                 Throw New Exception("Outlook connection is not initialized")
             End If
 
+            Me.GetFolders()
             For Each entryID In Me.folders.Keys
                 If Me.folders.Item(entryID).ToLower = name.ToLower Then
 
@@ -281,7 +282,7 @@ Public Class OutlookContactSearch : Implements IDisposable
 
                     Items = eineordner.Items.Restrict(filter)
                     For Each item As Outlook.ContactItem In Items
-                        Dim htmlBody As New Text.StringBuilder
+                        Dim htmlBody As New System.Text.StringBuilder
                         htmlBody.AppendLine("####################--->")
                         htmlBody.AppendLine(eineordner.Name)
                         htmlBody.AppendLine(item.Subject)

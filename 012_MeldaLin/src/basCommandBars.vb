@@ -1,6 +1,38 @@
 Imports Microsoft.Office.Core
 
 Module basCommandBars
+#Region "CommandBar Button CreateCBB"
+    Public Function CreateCBB(ByRef strProgId As String, _
+                             ByRef objCommandBar As CommandBar, _
+                             ByRef strCaption As String, _
+                             ByRef strTag As String, _
+                             ByRef strTip As String, _
+                             ByRef intFaceID As Short, _
+                             ByRef blnBeginGroup As Boolean, _
+                             ByRef intStyle As Short, _
+                             Optional ByRef intBefore As Short = 0) _
+                             As CommandBarButton
+        Dim objCommandBarButton As CommandBarButton = Nothing
+
+        On Error Resume Next
+        ' The tag is also passed as the button's Parameter, which the click handlers switch on.
+        objCommandBarButton = objCommandBar.Controls.Add(MsoControlType.msoControlButton, , strTag, , True)
+
+        With objCommandBarButton
+            .Caption = strCaption
+            .Tag = strTag
+            If intStyle <> 2 Then
+                .FaceId = intFaceID
+            End If
+            .Style = intStyle
+            .TooltipText = strTip
+            .BeginGroup = blnBeginGroup
+            .OnAction = "<!" & strProgId & ">"
+        End With
+
+        Return objCommandBarButton
+    End Function
+#End Region
 #Region "CommandBar Button CreateCBBxPopp"
     Public Function CreateCBBxPopp(ByRef strProgId As String, _
                              ByRef objCommandBar As CommandBarPopup, _

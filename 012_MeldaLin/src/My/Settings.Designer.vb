@@ -55,6 +55,15 @@ Namespace My
                 Me("EWSCalenderSyncState") = value
             End Set
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://localhost/EWS/Exchange.asmx")>  _
+        Public ReadOnly Property EWSUrl() As String
+            Get
+                Return CType(Me("EWSUrl"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
