@@ -141,7 +141,7 @@ Public Class FormSettings
 
 	Public Overrides Sub WIZ_Buttons_Valid(ByRef Page As System.Windows.Forms.TabPage, ByRef VisibleButtons As TS_Dialog_Form.ButtonStyles, ByRef Valid As Boolean)
 		If Page Is TabPage_WIZ Then
-			VisibleButtons = TS_Dialog_Form.ButtonStyles.bsOK Or TS_Dialog_Form.ButtonStyles.bsCancel  'nicht Next anbieten, wenn nichts offensichlich einzustellen ist
+			VisibleButtons = TS_Dialog_Form.ButtonStyles.OKCancel  'nicht Next anbieten, wenn nichts offensichlich einzustellen ist
 		End If
 		MyBase.WIZ_Buttons_Valid(Page, VisibleButtons, Valid)
 	End Sub

@@ -105,7 +105,7 @@ Public Class Form_Main_AgentPanel
 
             Dim CurrentAddressFamilieMode As SyteTra.TCP.TCP_Client.AddressFamilieModes
 
-            CurrentAddressFamilieMode = SyteTra.TCP.TCP_Client.AddressFamilieModes.InterNetworkV6
+            CurrentAddressFamilieMode = SyteTra.TCP.TCP_Client.AddressFamilieModes.IP6_IP4
 
             ' LogonType 0 connects with automatic log-on. 1, 2, 4 and 5 show the login dialog; 1
             ' and 4 prefill the Windows user name, and 4 and 5 show the password field. 3 takes
@@ -390,6 +390,7 @@ Public Class Form_Main_AgentPanel
         DefaultFormMain.TopMost = ImmerImVordergundToolStripMenuItem.Checked
         If My.Application.RTS_Client.RTS_Client_Config IsNot Nothing Then
             ' Marks the settings as changed; the blink timer or FormClosing sends them.
+            My.Application.RTS_Client.RTS_Client_Config.UserSetting.MainFormSettings.TopMost = DefaultFormMain.TopMost
             My.Application.RTS_Client.RTS_Client_Config.UserSetting.Modified = True
         End If
     End Sub
@@ -406,7 +407,7 @@ Public Class Form_Main_AgentPanel
             Server.Presence.PresenceFunctions.InsertPresenceMenu(MAIN_ContextMenuStrip, My.Application._RTS_Client.myActiveQueueMonitor, True, , True)
 
         Catch ex As Exception
-            Logging.TraceError("Error", "MAIN_ContextMenuStrip_Opening", ex, Log.TraceMessage.DisplayTypes.MessageBox)
+            Logging.TraceError("Error", "MAIN_ContextMenuStrip_Opening", ex, Log.TraceMessage.DisplayTypes.MsgBox)
         End Try
     End Sub
 
@@ -706,7 +707,7 @@ Public Class Form_Main_AgentPanel
     Private Sub HOTKeyHandler_KeyPressed(ByVal sender As Object, ByVal e As HotKeys.KeyPressedEvenArgs) Handles HOTKeyHandler.KeyPressed
         ' Hotkey 1 during a ringing incoming call answers it. With a number in Info, an already
         ' handled press dials at once; otherwise the make-call form opens.
-        If e.ID = 1 And TK.TK_Handler.CTI.ActiveCall IsNot Nothing AndAlso TK.TK_Handler.CTI.ActiveCall.State = SyteTra.TK.I_CTI.CallStates.Ringing_In Then
+        If e.ID = 1 And TK.TK_Handler.CTI.ActiveCall IsNot Nothing AndAlso TK.TK_Handler.CTI.ActiveCall.State = SyteTra.TK.I_CTI.CallStates.OFFERING Then
             'Anruf annehmen
 
             TK.TK_Handler.CTI.TakeCall(TK.TK_Handler.CTI.ActiveCall.CallId)

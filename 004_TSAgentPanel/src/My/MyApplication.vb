@@ -140,7 +140,7 @@ Partial Friend Class MyApplication
 
         Application_Updater = New Application_Updater(My.Settings.UpdatePath, My.Settings.UpdateServer, My.Settings.AutoUpdate)
 
-        If Application_Updater.UpdateAtApplicationStartup = Application_Updater.UpdateResults.ReStarting Then
+        If Application_Updater.UpdateAtApplicationStartup = Application_Updater.UpdateResults.NeedRestart Then
             e.Cancel = True
             Return
         End If
@@ -274,7 +274,7 @@ Partial Friend Class MyApplication
                 Application_Updater.UpdatePath = My.Settings.UpdatePath
                 Application_Updater.UpdateServer = My.Settings.UpdateServer
                 Application_Updater.AutoUpdate = My.Settings.AutoUpdate
-                If Application_Updater.UpdateAtApplicationStartup = Application_Updater.UpdateResults.ReStarting Then
+                If Application_Updater.UpdateAtApplicationStartup = Application_Updater.UpdateResults.NeedRestart Then
                     If Form_Main_AgentPanel.DefaultFormMain IsNot Nothing Then
                         Form_Main_AgentPanel.DefaultFormMain.Close()
                     End If
@@ -405,7 +405,7 @@ Partial Friend Class MyApplication
         Select Case e.InfoType
 
             Case WF.Server.RTS.ServerInformation_EventArgs.InfoTyps.LoginError
-                Logging.TraceWarning("Anmeldung fehlgeschlagen :" & e.Info, Nothing, Log.TraceMessage.DisplayTypes.AllwaysMessageBox)
+                Logging.TraceWarning("Anmeldung fehlgeschlagen :" & e.Info, Nothing, SyteTra.Log.TraceMessage.DisplayTypes.MsgBox)
                 LogInFailed += 1
                 SetInfoText(e.Info, False)
 
@@ -614,7 +614,7 @@ Partial Friend Class MyApplication
                     Logging.TraceInformation("Memory used before GC-collection: " & System.GC.GetTotalMemory(False))
                     GC.Collect(2)
                 Catch ex As Exception
-                    Logging.TraceError("GarbageCollector", "GarbageCollector", ex, Log.TraceMessage.DisplayTypes.AllwaysMessageBox)
+                    Logging.TraceError("GarbageCollector", "GarbageCollector", ex, SyteTra.Log.TraceMessage.DisplayTypes.MsgBox)
                 End Try
                 Logging.TraceInformation(String.Format("Memory used after full GC-collection: {0}", System.GC.GetTotalMemory(True)))
             Else
@@ -637,7 +637,7 @@ Partial Friend Class MyApplication
                 If myProcess IsNot Nothing Then
                     myProcess.Refresh()
                     If myProcess.WorkingSet64 > MaxWorkingSet64 * 0.80 Then
-                        Logging.TraceWarning("M: " & myProcess.PagedMemorySize64 & " VM: " & myProcess.WorkingSet64, Nothing, Log.TraceMessage.DisplayTypes.AllwaysMessageBox)
+                        Logging.TraceWarning("M: " & myProcess.PagedMemorySize64 & " VM: " & myProcess.WorkingSet64, Nothing, SyteTra.Log.TraceMessage.DisplayTypes.MsgBox)
                     End If
                     If Not DisplayedWaning AndAlso
                         myProcess.WorkingSet64 > MaxWorkingSet64 * 0.90 Then

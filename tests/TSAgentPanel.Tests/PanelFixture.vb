@@ -1,0 +1,84 @@
+Imports TS_AgentPanel
+Imports TS_CC_ADM
+
+''' <summary>
+''' Starts the TS server stand-in and the panel as its start does (TCP_Handler, My.Application's
+''' RTS_Client, the tray form whose Load connects and logs on with LogonType 3), on a UI thread of
+''' its own. It logs on with a wrong password first, then with the right one.
+''' </summary>
+Public Class PanelFixture
+    Implements IDisposable
+
+    Public Const Port As Integer = 18999
+    Public Server As Process
+    Friend App As TS_AgentPanel.My.MyApplication
+    Public ErrorShown As String
+    Public WindowShown As Boolean
+    Private UI As Threading.Thread
+
+    Public Sub New()
+        Dim Dir = AppDomain.CurrentDomain.BaseDirectory
+        Server = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" {1} ""{2}""", Path.Combine(Dir, "TSServer.exe"), Port, Path.Combine(Dir, "data"))) With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True})
+        Server.BeginOutputReadLine()
+        WaitFor(Function()
+                    Try
+                        Using C As New Net.Sockets.TcpClient("127.0.0.1", Port)
+                            Return True
+                        End Using
+                    Catch ex As Exception
+                        Return False
+                    End Try
+                End Function)
+
+        Dim Ready As New Threading.ManualResetEvent(False)
+        UI = New Threading.Thread(Sub()
+                                      SyteTra.Logging.LogWriter.DisablePopUpWarnings = True
+                                      DB.Global_Settings._Setting.TS_CCO_Name = "127.0.0.1"
+                                      DB.Global_Settings._Setting.TS_CCO_Port = Port
+                                      TCP_Agent_Sender.TCP = New TCP_Handler(New SyteTra.TCP.TCP_Client())
+                                      App = TS_AgentPanel.My.MyProject.Application
+                                      App.TCP_Handler = TCP_Agent_Sender.TCP
+                                      App.RTS_Client = App.TCP_Handler.RTS
+                                      App.RTS_Client.UserName = "agent1"
+                                      App.RTS_Client.Password = "wrong"
+                                      Dim Tray = Form_Main_AgentPanel.SharedInstance
+                                      Ready.Set()
+                                      Application.Run()
+                                  End Sub)
+        UI.SetApartmentState(Threading.ApartmentState.STA)
+        UI.IsBackground = True
+        UI.Start()
+        Ready.WaitOne()
+
+        WaitFor(Function() OnUI(Function() Form_Main_AgentPanel.DefaultFormMain.Label1.Text) <> "")
+        ErrorShown = OnUI(Function() Form_Main_AgentPanel.DefaultFormMain.Label1.Text)
+        OnUI(Function()
+                 App.RTS_Client.Password = "secret"
+                 Return App.RTS_Client.LogOn()
+             End Function)
+        WaitFor(Function() OnUI(Function() Form_Main_AgentPanel.DefaultFormMain.Visible))
+        WindowShown = OnUI(Function() Form_Main_AgentPanel.DefaultFormMain.Visible)
+    End Sub
+
+    ''' <summary>Runs F on the panel's UI thread.</summary>
+    Public Function OnUI(Of T)(ByVal F As Func(Of T)) As T
+        Return CType(Form_Main_AgentPanel.SharedInstance.Invoke(F), T)
+    End Function
+
+    Public Shared Function WaitFor(ByVal Condition As Func(Of Boolean), Optional ByVal Seconds As Integer = 15) As Boolean
+        Dim Until = Now.AddSeconds(Seconds)
+        Do Until Now > Until
+            If Condition() Then Return True
+            Threading.Thread.Sleep(100)
+        Loop
+        Return False
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            TCP_Agent_Sender.TCP.Client.Disconnect()
+        Catch ex As Exception
+        End Try
+        If Not Server.HasExited Then Server.Kill()
+    End Sub
+End Class
