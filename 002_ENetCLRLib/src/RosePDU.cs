@@ -95,33 +95,21 @@ namespace ENetCLRLib
     }
 
     /// <summary>
-    /// The answer to an invoke: its invocation id and, optionally, the operation code with the
-    /// result, whose encoding is kept as is.
+    /// A SEQUENCE of SimpleROSE: its own tag and length when explicitly tagged, the end-of-contents
+    /// marker of the indefinite form, and printing, around the elements each subclass holds.
     /// </summary>
-    public class ReturnResultPDU : Asn1Type
+    public abstract class RoseSequence : Asn1Type
     {
-        public InvokeIDType invokeID;
-        public ReturnResultPDU_aSeq aSeq;
+        /// <summary>Clears all fields, so that a reused object keeps no value from an earlier decode.</summary>
+        public abstract void Init();
 
-        public ReturnResultPDU() {
-            SetKey(_SimpleROSEValues._rtkey);
-        }
+        protected abstract void DecodeElements(Asn1BerDecodeBuffer buffer, Asn1BerDecodeContext _context, IntHolder lenHolder);
 
-        public ReturnResultPDU(InvokeIDType invokeID_) {
-            invokeID = invokeID_;
-            SetKey(_SimpleROSEValues._rtkey);
-        }
+        /// <summary>Encodes the elements last to first, as the buffer fills from the back.</summary>
+        protected abstract int EncodeElements(Asn1BerEncodeBuffer buffer);
 
-        public ReturnResultPDU(InvokeIDType invokeID_, ReturnResultPDU_aSeq aSeq_) {
-            invokeID = invokeID_;
-            aSeq = aSeq_;
-            SetKey(_SimpleROSEValues._rtkey);
-        }
-
-        public void Init() {
-            invokeID = null;
-            aSeq = null;
-        }
+        /// <summary>The elements in order, by name; null ones print nothing.</summary>
+        protected abstract (string, Asn1Type)[] Elements { get; }
 
         public override void Decode(Asn1BerDecodeBuffer buffer, bool explicitTagging,
             int implicitLength) {
@@ -131,55 +119,87 @@ namespace ENetCLRLib
                     implicitLength;
 
             Init();
-            Asn1BerDecodeContext _context =
-                new Asn1BerDecodeContext(buffer, elemLen);
-            IntHolder lenHolder = new IntHolder();
-
-            if (_context.MatchElemTag(0, 0, 2, lenHolder, false)) {
-                invokeID = new InvokeIDType();
-                invokeID.Decode(buffer, true, lenHolder.mValue);
-            } else
-                throw new Asn1MissingRequiredException(buffer);
-
-            if (_context.MatchElemTag(0, 32, 16, lenHolder, false)) {
-                aSeq = new ReturnResultPDU_aSeq();
-                aSeq.Decode(buffer, true, lenHolder.mValue);
-            }
+            DecodeElements(buffer, new Asn1BerDecodeContext(buffer, elemLen), new IntHolder());
 
             if (explicitTagging && elemLen == Asn1BerDecodeBuffer.INDEFLEN)
                 MatchTag(buffer, Asn1Tag.EOC);
         }
 
         public override int Encode(Asn1BerEncodeBuffer buffer, bool explicitTagging) {
-            int encodedLength = 0;
-
-            if (null != aSeq)
-                encodedLength += aSeq.Encode(buffer, true);
-
-            encodedLength += invokeID.Encode(buffer, true);
-
-            if (explicitTagging) {
-                encodedLength +=
-                    buffer.EncodeTagAndLength(Asn1Tag.SEQUENCE, encodedLength);
-            }
-
-            return encodedLength;
+            return AddTag(buffer, explicitTagging, Asn1Tag.SEQUENCE, EncodeElements(buffer));
         }
 
         public override void Print(TextWriter _out, string _varName, int _level) {
             Indent(_out, _level);
             _out.WriteLine(_varName + " {");
-            if (invokeID != null)
-                invokeID.Print(_out, "invokeID", _level + 1);
-            if (aSeq != null)
-                aSeq.Print(_out, "aSeq", _level + 1);
+            foreach (var (name, value) in Elements)
+                if (value != null)
+                    value.Print(_out, name, _level + 1);
             Indent(_out, _level);
             _out.WriteLine("}");
         }
+
+        /// <summary>Decodes a required INTEGER element, or throws when it is missing.</summary>
+        protected static T DecodeInteger<T>(Asn1BerDecodeBuffer buffer, Asn1BerDecodeContext _context,
+            IntHolder lenHolder) where T : Asn1Integer, new() {
+            if (!_context.MatchElemTag(0, 0, 2, lenHolder, false))
+                throw new Asn1MissingRequiredException(buffer);
+            T value = new T();
+            value.Decode(buffer, true, lenHolder.mValue);
+            return value;
+        }
+    }
+
+    /// <summary>
+    /// The answer to an invoke: its invocation id and, optionally, the operation code with the
+    /// result, whose encoding is kept as is.
+    /// </summary>
+    public class ReturnResultPDU : RoseSequence
+    {
+        public InvokeIDType invokeID;
+        public ReturnResultPDU_aSeq aSeq;
+
+        public ReturnResultPDU() {
+            SetKey(_SimpleROSEValues._rtkey);
+        }
+
+        public ReturnResultPDU(InvokeIDType invokeID_) : this() {
+            invokeID = invokeID_;
+        }
+
+        public ReturnResultPDU(InvokeIDType invokeID_, ReturnResultPDU_aSeq aSeq_) : this(invokeID_) {
+            aSeq = aSeq_;
+        }
+
+        public override void Init() {
+            invokeID = null;
+            aSeq = null;
+        }
+
+        protected override void DecodeElements(Asn1BerDecodeBuffer buffer, Asn1BerDecodeContext _context, IntHolder lenHolder) {
+            invokeID = DecodeInteger<InvokeIDType>(buffer, _context, lenHolder);
+
+            if (_context.MatchElemTag(0, 32, 16, lenHolder, false)) {
+                aSeq = new ReturnResultPDU_aSeq();
+                aSeq.Decode(buffer, true, lenHolder.mValue);
+            }
+        }
+
+        protected override int EncodeElements(Asn1BerEncodeBuffer buffer) {
+            int encodedLength = 0;
+
+            if (null != aSeq)
+                encodedLength += aSeq.Encode(buffer, true);
+
+            return encodedLength + invokeID.Encode(buffer, true);
+        }
+
+        protected override (string, Asn1Type)[] Elements => new (string, Asn1Type)[] {
+            ("invokeID", invokeID), ("aSeq", aSeq) };
     }
 
     /// <summary>The operation code and the result of a ReturnResultPDU.</summary>
-    public class ReturnResultPDU_aSeq : Asn1Type
+    public class ReturnResultPDU_aSeq : RoseSequence
     {
         public Asn1Integer operationValue;
         public Asn1OpenType result;
@@ -188,70 +208,39 @@ namespace ENetCLRLib
             SetKey(_SimpleROSEValues._rtkey);
         }
 
-        public ReturnResultPDU_aSeq(Asn1Integer operationValue_, Asn1OpenType result_) {
+        public ReturnResultPDU_aSeq(Asn1Integer operationValue_, Asn1OpenType result_) : this() {
             operationValue = operationValue_;
             result = result_;
-            SetKey(_SimpleROSEValues._rtkey);
         }
 
-        public override void Decode(Asn1BerDecodeBuffer buffer, bool explicitTagging,
-            int implicitLength) {
-            int elemLen =
-                explicitTagging ?
-                    MatchTag(buffer, Asn1Tag.SEQUENCE) :
-                    implicitLength;
-
+        public override void Init() {
             operationValue = null;
             result = null;
-            Asn1BerDecodeContext _context =
-                new Asn1BerDecodeContext(buffer, elemLen);
-            IntHolder lenHolder = new IntHolder();
+        }
 
-            if (_context.MatchElemTag(0, 0, 2, lenHolder, false)) {
-                operationValue = new Asn1Integer();
-                operationValue.Decode(buffer, true, lenHolder.mValue);
-            } else
-                throw new Asn1MissingRequiredException(buffer);
+        protected override void DecodeElements(Asn1BerDecodeBuffer buffer, Asn1BerDecodeContext _context, IntHolder lenHolder) {
+            operationValue = DecodeInteger<Asn1Integer>(buffer, _context, lenHolder);
 
             if (false == _context.Expired()) {
                 result = new Asn1OpenType();
                 result.Decode(buffer, true, 0);
             } else
                 throw new Asn1MissingRequiredException(buffer);
-
-            if (explicitTagging && elemLen == Asn1BerDecodeBuffer.INDEFLEN)
-                MatchTag(buffer, Asn1Tag.EOC);
         }
 
-        public override int Encode(Asn1BerEncodeBuffer buffer, bool explicitTagging) {
-            int encodedLength = result.Encode(buffer, true);
-            encodedLength += operationValue.Encode(buffer, true);
-
-            if (explicitTagging) {
-                encodedLength +=
-                    buffer.EncodeTagAndLength(Asn1Tag.SEQUENCE, encodedLength);
-            }
-
-            return encodedLength;
+        protected override int EncodeElements(Asn1BerEncodeBuffer buffer) {
+            return result.Encode(buffer, true) + operationValue.Encode(buffer, true);
         }
 
-        public override void Print(TextWriter _out, string _varName, int _level) {
-            Indent(_out, _level);
-            _out.WriteLine(_varName + " {");
-            if (operationValue != null)
-                operationValue.Print(_out, "operationValue", _level + 1);
-            if (result != null)
-                result.Print(_out, "result", _level + 1);
-            Indent(_out, _level);
-            _out.WriteLine("}");
-        }
+        protected override (string, Asn1Type)[] Elements => new (string, Asn1Type)[] {
+            ("operationValue", operationValue), ("result", result) };
     }
 
     /// <summary>
     /// An error answer to an invoke: its invocation id, an optional error code [0] and an
     /// optional parameter, whose encoding is kept as is.
     /// </summary>
-    public class ReturnErrorPDU : Asn1Type
+    public class ReturnErrorPDU : RoseSequence
     {
         public InvokeIDType invokeID;
         public Asn1Integer errorValue;
@@ -261,36 +250,20 @@ namespace ENetCLRLib
             SetKey(_SimpleROSEValues._rtkey);
         }
 
-        public ReturnErrorPDU(InvokeIDType invokeID_, Asn1Integer errorValue_, Asn1OpenType parameter_) {
+        public ReturnErrorPDU(InvokeIDType invokeID_, Asn1Integer errorValue_, Asn1OpenType parameter_) : this() {
             invokeID = invokeID_;
             errorValue = errorValue_;
             parameter = parameter_;
-            SetKey(_SimpleROSEValues._rtkey);
         }
 
-        public void Init() {
+        public override void Init() {
             invokeID = null;
             errorValue = null;
             parameter = null;
         }
 
-        public override void Decode(Asn1BerDecodeBuffer buffer, bool explicitTagging,
-            int implicitLength) {
-            int elemLen =
-                explicitTagging ?
-                    MatchTag(buffer, Asn1Tag.SEQUENCE) :
-                    implicitLength;
-
-            Init();
-            Asn1BerDecodeContext _context =
-                new Asn1BerDecodeContext(buffer, elemLen);
-            IntHolder lenHolder = new IntHolder();
-
-            if (_context.MatchElemTag(0, 0, 2, lenHolder, false)) {
-                invokeID = new InvokeIDType();
-                invokeID.Decode(buffer, true, lenHolder.mValue);
-            } else
-                throw new Asn1MissingRequiredException(buffer);
+        protected override void DecodeElements(Asn1BerDecodeBuffer buffer, Asn1BerDecodeContext _context, IntHolder lenHolder) {
+            invokeID = DecodeInteger<InvokeIDType>(buffer, _context, lenHolder);
 
             if (_context.MatchElemTag(128, 0, 0, lenHolder, true)) {
                 errorValue = new Asn1Integer();
@@ -301,12 +274,9 @@ namespace ENetCLRLib
                 parameter = new Asn1OpenType();
                 parameter.Decode(buffer, true, 0);
             }
-
-            if (explicitTagging && elemLen == Asn1BerDecodeBuffer.INDEFLEN)
-                MatchTag(buffer, Asn1Tag.EOC);
         }
 
-        public override int Encode(Asn1BerEncodeBuffer buffer, bool explicitTagging) {
+        protected override int EncodeElements(Asn1BerEncodeBuffer buffer) {
             int encodedLength = 0, tmpLen;
 
             if (null != parameter)
@@ -318,28 +288,11 @@ namespace ENetCLRLib
                 encodedLength += buffer.EncodeTagAndLength(128, 0, 0, tmpLen);
             }
 
-            encodedLength += invokeID.Encode(buffer, true);
-
-            if (explicitTagging) {
-                encodedLength +=
-                    buffer.EncodeTagAndLength(Asn1Tag.SEQUENCE, encodedLength);
-            }
-
-            return encodedLength;
+            return encodedLength + invokeID.Encode(buffer, true);
         }
 
-        public override void Print(TextWriter _out, string _varName, int _level) {
-            Indent(_out, _level);
-            _out.WriteLine(_varName + " {");
-            if (invokeID != null)
-                invokeID.Print(_out, "invokeID", _level + 1);
-            if (errorValue != null)
-                errorValue.Print(_out, "errorValue", _level + 1);
-            if (parameter != null)
-                parameter.Print(_out, "parameter", _level + 1);
-            Indent(_out, _level);
-            _out.WriteLine("}");
-        }
+        protected override (string, Asn1Type)[] Elements => new (string, Asn1Type)[] {
+            ("invokeID", invokeID), ("errorValue", errorValue), ("parameter", parameter) };
     }
 
     /// <summary>

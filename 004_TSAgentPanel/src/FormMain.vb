@@ -23,8 +23,16 @@ Public Class FormMain
         End With
     End Sub
 
-    ''' <summary>Lists the contacts found; True as the window shows them itself.</summary>
+    ''' <summary>True while a search typed in the number box waits for its result.</summary>
+    Private SearchPending As Boolean
+
+    ''' <summary>
+    ''' Lists the contacts found for the search typed in the number box (True); a result this window
+    ''' did not ask for is left to FormSearchResult (False).
+    ''' </summary>
     Public Function ShowSearchResult(ByVal SearchResult As TS_CC_ADM.WF.Server.Contact.SearchResult) As Boolean
+        If Not SearchPending Then Return False
+        SearchPending = False
         TS_FlowPanelContacts.Controls.Clear()
         For Each Contact In SearchResult.Contacts
             TS_FlowPanelContacts.Controls.Add(New TS_CC_ADM.WF.Server.RTS.ContactDetail_Control With {.Contact = Contact})
@@ -101,6 +109,6 @@ Public Class FormMain
     Private Sub Timer_KeyClick_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Timer_KeyClick.Tick
         Timer_KeyClick.Stop()
         Dim Text = ToolStripButtonMakeCallPhoneNumber.Text.Trim
-        If Text.Length >= 2 Then TCP_Agent_Sender.Send("SEARCH " & Text.Replace(";", " "))
+        If Text.Length >= 2 Then SearchPending = TCP_Agent_Sender.Send("SEARCH " & Text.Replace(";", " "))
     End Sub
 End Class

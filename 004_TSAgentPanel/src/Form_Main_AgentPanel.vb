@@ -646,12 +646,13 @@ Public Class Form_Main_AgentPanel
     Private Sub CTI_Line_CallStateChanged(ByVal CTI As TK.I_CTI, ByVal _Call As TK.I_Call) Handles CTI_Line.CallStateChanged
         Try
             ' A failed outgoing sub-call goes through the new-call popup path. When a call ends
-            ' with no other active call, unread journal items are checked.
+            ' with no other active call, unread journal items are checked (011's line keeps a lone
+            ' disconnected call as its active call until it is dropped).
             If _Call IsNot Nothing AndAlso _Call.Incoming = False AndAlso _Call.State = TK.I_CTI.CallStates.SubCall_failed Then
                 If Me.Created Then
                     Me.BeginInvoke(New DELEGATE_CTI_Line_NewCall(AddressOf INVOKE_CTI_Line_NewCall), CTI, _Call)
                 End If
-            ElseIf _Call IsNot Nothing AndAlso _Call.State = TK.I_CTI.CallStates.Disconnected AndAlso CTI.ActiveCall Is Nothing Then
+            ElseIf _Call IsNot Nothing AndAlso _Call.State = TK.I_CTI.CallStates.Disconnected AndAlso (CTI.ActiveCall Is Nothing OrElse CTI.ActiveCall Is _Call) Then
                 TCP_Agent_Sender.TCP.RTS.CheckUnreadJournalItmesIn(3000)
             End If
         Catch ex As Exception

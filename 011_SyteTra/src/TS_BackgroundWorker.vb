@@ -55,6 +55,7 @@ Public Class TS_BackgroundWorker
             If _ProgressForm IsNot Nothing Then
                 ' Disposing the window ends the ShowDialog call in the tick handler, where IsBusy
                 ' is by then false.
+                _ProgressForm.Close()
                 _ProgressForm.Dispose()
                 _ProgressForm = Nothing
             End If

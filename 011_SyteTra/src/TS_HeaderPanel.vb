@@ -19,6 +19,7 @@ Public Class TS_HeaderPanel
             _LogoImage = value
             ' Forces the control to be created before repainting.
             Me.CreateControl()
+            If grafx IsNot Nothing Then DrawBackground(grafx.Graphics)
             Me.Refresh()
 
         End Set
@@ -31,6 +32,7 @@ Public Class TS_HeaderPanel
         Set(value As Image)
             _BackgroundImage = value
             Me.CreateControl()
+            If grafx IsNot Nothing Then DrawBackground(grafx.Graphics)
             Me.Refresh()
 
         End Set
@@ -43,6 +45,7 @@ Public Class TS_HeaderPanel
         Set(value As Integer)
             _LogoRightOffset = value
             Me.CreateControl()
+            If grafx IsNot Nothing Then DrawBackground(grafx.Graphics)
             Me.Refresh()
 
         End Set
@@ -55,6 +58,7 @@ Public Class TS_HeaderPanel
         Set(value As Integer)
             _LogoLeftOffset = value
             Me.CreateControl()
+            If grafx IsNot Nothing Then DrawBackground(grafx.Graphics)
             Me.Refresh()
 
         End Set
@@ -134,6 +138,8 @@ Public Class TS_HeaderPanel
 
         Dim Sbounds As Rectangle = Me.Bounds
         Sbounds.Inflate(-2, -2)
+        ' The buffer starts empty and is reused, so what the images leave uncovered gets BackColor.
+        Graphics.Clear(Me.BackColor)
         ' Stretches the background to the panel width at the image's own height.
         Graphics.DrawImage(_BackgroundImage, New Rectangle(0, 0, Me.Width, _BackgroundImage.Height))
 

@@ -23,6 +23,7 @@ Public Class TS_HeaderPanel2 : Inherits Panel
         Set(ByVal value As Image)
             _LogoImage = value
             MyBase.CreateControl()
+            If grafx IsNot Nothing Then DrawBackground(grafx.Graphics)
             MyBase.Refresh()
         End Set
     End Property
@@ -34,6 +35,7 @@ Public Class TS_HeaderPanel2 : Inherits Panel
         Set(ByVal value As Int32)
             _LogoRightOffset = value
             MyBase.CreateControl()
+            If grafx IsNot Nothing Then DrawBackground(grafx.Graphics)
             MyBase.Refresh()
         End Set
     End Property

@@ -320,7 +320,9 @@ Public Class VBSourceformat
         strCodeRTF = ""
         ClearRTFFormat()
         With rtb
-            strCodeRTF = .Text
+            ' RTF is 7-bit: backslashes and braces of the code are escaped, other characters
+            ' (umlauts) become \u escapes with "?" as the fallback that \uc1 declares.
+            strCodeRTF = Regex.Replace(Regex.Replace(.Text, "[\\{}]", "\$0"), "[^\x00-\x7F]", Function(c) "\u" & AscW(c.Value) & "?")
 
             ' Keywords are coloured first. The string and comment passes then strip those \cf
             ' codes inside their matches, so keywords inside literals and comments keep the string

@@ -7,7 +7,8 @@
  * calls them. Asynchronous requests return a positive request ID and a LINE_REPLY whose
  * dwParam3 carries the new call handle. A remote party answers an outgoing call after
  * TAPISTUB_ANSWER_MS (default 1500 ms) of ringing.
- * For tests: tapistub_offer(caller, called) offers an incoming call and returns its handle. */
+ * For tests: tapistub_offer(caller, called) offers an incoming call and returns its handle;
+ * tapistub_hangup(hCall) lets the remote party hang up (DISCONNECTED until the agent drops it). */
 #include <pthread.h>
 #include <stdlib.h>
 #include <string.h>
@@ -445,4 +446,13 @@ int tapistub_offer(const char *caller, const char *called) {
     set_state(c, S_OFFERING, 0);
     post(c->h, LINE_CALLINFO, I_CALLERID | I_CALLEDID | I_ORIGIN, 0, 0, 0);
     DONE(c->h);
+}
+
+/* ----- test hook: the remote party hangs up; as on a real line the call stays DISCONNECTED
+ * until the agent drops it (lineDrop: IDLE). Returns 0, or a LINEERR. ----- */
+int tapistub_hangup(int hcall) {
+    BEGIN(hcall);
+    if (c->state & (S_IDLE | S_DISCONNECTED)) REFUSE(ERR_INVALCALLSTATE);
+    post(c->h, LINE_CALLSTATE, S_DISCONNECTED, 1 /* LINEDISCONNECTMODE_NORMAL */, 0, 0);
+    DONE(0);
 }

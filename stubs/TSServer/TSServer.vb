@@ -9,6 +9,7 @@
 ' Lines typed on its console push messages to every panel logged on:
 '   chat <partner> <text> | media|automedia <from> <subject> | click Show|ShowJournal | settings
 '   ums PickUp|PickUpError <callid> | callbacks [clear]   (sends callbacks.txt again, or none)
+'   search <text>   (a contact search's result the panel did not ask for)
 ' Usage: mono TSServer.exe [port] [datafolder]     (port 8999, data beside the exe)
 Imports System.Net
 Imports System.Net.Sockets
@@ -186,6 +187,8 @@ Module TSServer
                             S.Send("RTS.ClickSettings")
                         Case "ums"
                             S.Send("RTS.SetUMSCommand " & W(1) & ";" & W(2))
+                        Case "search"
+                            Search(S, W(1), "Contact")
                     End Select
                 Next
             End SyncLock

@@ -1,25 +1,127 @@
 /*
- * Stand-in for the Windows DLLs user32, kernel32 and dnsapi, answering the declarations of
- * 011_SyteTra (WinAPI.vb; HotKeys in AdditionalClasses.vb) under Mono on Linux.
+ * Stand-in for the Windows DLLs user32, kernel32, shell32 and dnsapi, answering the declarations of
+ * 011_SyteTra (WinAPI.vb; HotKeys in AdditionalClasses.vb; TS_DockedForm) under Mono on Linux.
  * SyteTra.dll.config maps those DLL names to this library (libwinapi.so beside SyteTra.dll).
  *
- * There is no Windows window manager here: the window calls change nothing and return FALSE,
- * the answer Windows gives for a call it did not carry out, and no global hotkey can be
- * registered. GetCurrentThreadId gives the thread ID of the system. DnsQuery_W is not
+ * There is no Windows window manager here. SetWindowPos, MoveWindow and GetWindowRect move and
+ * measure the X window that Mono's WinForms made for the handle (its frame, the parent of the
+ * client window the handle names), through a connection of their own to the X display; Mono
+ * takes the new place from the ConfigureNotify the server sends it. Z-order and show flags are
+ * not carried out. The other window calls change nothing and return FALSE, the answer Windows
+ * gives for a call it did not carry out, and no global hotkey can be registered.
+ * GetSystemMetrics reads the screen size from the X display.
+ * SHAppBarMessage keeps the shell's list of app bars: a docked bar reserves its rectangle at its
+ * screen edge, and a bar asking for a position on an edge gets the strip beside the bars already
+ * there. GetCurrentThreadId gives the thread ID of the system. DnsQuery_W is not
  * answered (Dns.GetSrvRecords only calls it on Windows), so there is never a record list
  * for DnsRecordListFree to free.
  */
 #define _GNU_SOURCE
 #include <unistd.h>
 #include <sys/syscall.h>
+#include <stdlib.h>
+
+/* the few Xlib calls used (linked against libX11.so.6, no headers needed) */
+typedef struct _XDisplay Display;
+extern Display *XOpenDisplay(const char *name);
+extern int XDefaultScreen(Display *dpy);
+extern int XDisplayWidth(Display *dpy, int screen);
+extern int XDisplayHeight(Display *dpy, int screen);
+typedef unsigned long Window;
+typedef int (*XErrorHandler)(Display *dpy, void *event);
+extern XErrorHandler XSetErrorHandler(XErrorHandler handler);
+extern int XQueryTree(Display *dpy, Window w, Window *root, Window *parent, Window **children, unsigned int *n);
+extern int XFree(void *data);
+extern int XGetGeometry(Display *dpy, Window w, Window *root, int *x, int *y, unsigned int *width,
+                        unsigned int *height, unsigned int *border, unsigned int *depth);
+extern int XTranslateCoordinates(Display *dpy, Window src, Window dest, int x, int y, int *dx, int *dy, Window *child);
+extern int XMoveWindow(Display *dpy, Window w, int x, int y);
+extern int XResizeWindow(Display *dpy, Window w, unsigned int width, unsigned int height);
+extern int XSync(Display *dpy, int discard);
+
+static Display *display(void)
+{
+    static Display *dpy;
+    if (!dpy) dpy = XOpenDisplay(getenv("DISPLAY"));
+    return dpy;
+}
+
+/* An unknown window must not end the process (Xlib's default), so errors are counted while a call runs. */
+static int x_failed;
+static XErrorHandler x_previous;
+static int x_ignore(Display *dpy, void *event) { (void)dpy; (void)event; x_failed = 1; return 0; }
+static Display *x_begin(void)
+{
+    Display *dpy = display();
+    if (dpy) { x_failed = 0; x_previous = XSetErrorHandler(x_ignore); }
+    return dpy;
+}
+static int x_end(Display *dpy)
+{
+    XSync(dpy, 0);
+    XSetErrorHandler(x_previous);
+    return !x_failed;
+}
+
+/* The frame of a handle: Mono's handle is the client window; its parent is the window that is moved.
+ * Without a window manager Mono gives a form's frame the size of its client area and the client
+ * window the size of the whole form, so for a top-level window (frame on the root) the sizes
+ * differ by dw, dh: the form's bounds are the frame's place with the client window's size. */
+static Window frame(Display *dpy, Window w, int *dw, int *dh)
+{
+    Window root = 0, parent = 0, grand = 0, *children = 0, r;
+    unsigned int n, fw = 0, fh = 0, hw = 0, hh = 0, b, d;
+    int x, y;
+    *dw = *dh = 0;
+    if (!XQueryTree(dpy, w, &root, &parent, &children, &n)) return w;
+    if (children) XFree(children);
+    if (!parent || parent == root) return w;
+    children = 0;
+    if (XQueryTree(dpy, parent, &root, &grand, &children, &n) && grand == root) {
+        XGetGeometry(dpy, parent, &r, &x, &y, &fw, &fh, &b, &d);
+        XGetGeometry(dpy, w, &r, &x, &y, &hw, &hh, &b, &d);
+        *dw = (int)hw - (int)fw; *dh = (int)hh - (int)fh;
+    }
+    if (children) XFree(children);
+    return parent;
+}
+
+static int place(int hWnd, int move, int X, int Y, int size, int cx, int cy)
+{
+    Display *dpy = x_begin();
+    if (!dpy) return 0;
+    int dw, dh;
+    Window f = frame(dpy, (Window)(unsigned int)hWnd, &dw, &dh);
+    if (move) XMoveWindow(dpy, f, X, Y);
+    if (size && cx - dw > 0 && cy - dh > 0) XResizeWindow(dpy, f, cx - dw, cy - dh);
+    return x_end(dpy);
+}
 
 /* user32 */
 int SetForegroundWindow(void *hWnd) { (void)hWnd; return 0; }
 int ShowWindow(void *hWnd, int nCmdShow) { (void)hWnd; (void)nCmdShow; return 0; }
 int SetWindowPos(int hWnd, int hWndInsertAfter, int X, int Y, int cx, int cy, int uFlags)
 {
-    (void)hWnd; (void)hWndInsertAfter; (void)X; (void)Y; (void)cx; (void)cy; (void)uFlags;
-    return 0;
+    (void)hWndInsertAfter;
+    return place(hWnd, !(uFlags & 2 /* SWP_NOMOVE */), X, Y, !(uFlags & 1 /* SWP_NOSIZE */), cx, cy);
+}
+int MoveWindow(int hWnd, int X, int Y, int nWidth, int nHeight, int bRepaint)
+{
+    (void)bRepaint;
+    return place(hWnd, 1, X, Y, 1, nWidth, nHeight);
+}
+typedef struct { int left, top, right, bottom; } RECT;
+int GetWindowRect(int hWnd, RECT *rc)
+{
+    Display *dpy = x_begin();
+    if (!dpy) return 0;
+    int dw, dh, x = 0, y = 0;
+    Window f = frame(dpy, (Window)(unsigned int)hWnd, &dw, &dh), root = 0, child;
+    unsigned int w = 0, h = 0, border, depth;
+    XGetGeometry(dpy, f, &root, &x, &y, &w, &h, &border, &depth);
+    if (root) XTranslateCoordinates(dpy, f, root, 0, 0, &x, &y, &child);
+    rc->left = x; rc->top = y; rc->right = x + (int)w + dw; rc->bottom = y + (int)h + dh;
+    return x_end(dpy);
 }
 int RegisterHotKey(int hWnd, int id, int fsModifiers, int vk)
 {
@@ -27,6 +129,91 @@ int RegisterHotKey(int hWnd, int id, int fsModifiers, int vk)
     return 0;
 }
 int UnregisterHotKey(int hWnd, int id) { (void)hWnd; (void)id; return 0; }
+
+int GetSystemMetrics(int nIndex)
+{
+    Display *dpy = display();
+    switch (nIndex) {
+    case 0: case 1: /* SM_CXSCREEN, SM_CYSCREEN */
+        if (!dpy) return 0;
+        return nIndex == 0 ? XDisplayWidth(dpy, XDefaultScreen(dpy)) : XDisplayHeight(dpy, XDefaultScreen(dpy));
+    case 2: case 3: return 17;  /* SM_CXVSCROLL, SM_CYHSCROLL */
+    case 5: case 6: return 1;   /* SM_CXBORDER, SM_CYBORDER */
+    case 36: case 37: return 4; /* SM_CXDOUBLECLK, SM_CYDOUBLECLK */
+    default: return 0;          /* SM_SWAPBUTTON and the rest */
+    }
+}
+
+/* shell32: the app bar list. APPBARDATA as TS_DockedForm declares it: five Integers and a RECT */
+typedef struct { int cbSize, hWnd, uCallbackMessage, uEdge; RECT rc; int lParam; } APPBARDATA;
+enum { ABM_NEW, ABM_REMOVE, ABM_QUERYPOS, ABM_SETPOS, ABM_GETSTATE, ABM_GETTASKBARPOS, ABM_ACTIVATE,
+       ABM_GETAUTOHIDEBAR, ABM_SETAUTOHIDEBAR, ABM_WINDOWPOSCHANGED };
+#define MAX_BARS 32
+static struct { int hWnd, edge; RECT rc; } bars[MAX_BARS];
+static int nbars, autohide[4];
+
+static int find_bar(int hWnd)
+{
+    for (int i = 0; i < nbars; i++) if (bars[i].hWnd == hWnd) return i;
+    return -1;
+}
+
+/* Shrinks rc so that it leaves out the strips the other docked bars reserve. */
+static void query_pos(APPBARDATA *d)
+{
+    RECT *rc = &d->rc;
+    for (int i = 0; i < nbars; i++) {
+        RECT r = bars[i].rc;
+        if (bars[i].hWnd == d->hWnd || bars[i].edge > 3) continue;
+        if (r.left >= rc->right || r.right <= rc->left || r.top >= rc->bottom || r.bottom <= rc->top) continue;
+        switch (bars[i].edge) {
+        case 0: if (r.right > rc->left) rc->left = r.right; break;
+        case 1: if (r.bottom > rc->top) rc->top = r.bottom; break;
+        case 2: if (r.left < rc->right) rc->right = r.left; break;
+        case 3: if (r.top < rc->bottom) rc->bottom = r.top; break;
+        }
+    }
+}
+
+int SHAppBarMessage(int dwMessage, APPBARDATA *d)
+{
+    int i = find_bar(d->hWnd), e = d->uEdge;
+    switch (dwMessage) {
+    case ABM_NEW:
+        if (i >= 0 || nbars == MAX_BARS) return 0;
+        bars[nbars].hWnd = d->hWnd; bars[nbars].edge = 5;
+        bars[nbars].rc = (RECT){0, 0, 0, 0};
+        nbars++;
+        return 1;
+    case ABM_REMOVE:
+        for (int k = 0; k < 4; k++) if (autohide[k] == d->hWnd) autohide[k] = 0;
+        if (i < 0) return 0;
+        bars[i] = bars[--nbars];
+        return 1;
+    case ABM_QUERYPOS:
+        if (i < 0) return 0;
+        query_pos(d);
+        return 1;
+    case ABM_SETPOS:
+        if (i < 0) return 0;
+        query_pos(d);
+        bars[i].edge = e; bars[i].rc = d->rc;
+        return 1;
+    case ABM_GETAUTOHIDEBAR:
+        return e >= 0 && e < 4 ? autohide[e] : 0;
+    case ABM_SETAUTOHIDEBAR:
+        if (e < 0 || e > 3) return 0;
+        if (d->lParam) {
+            if (autohide[e] && autohide[e] != d->hWnd) return 0;
+            autohide[e] = d->hWnd;
+        } else if (autohide[e] == d->hWnd) autohide[e] = 0;
+        return 1;
+    case ABM_ACTIVATE: case ABM_WINDOWPOSCHANGED:
+        return 1;
+    default: /* ABM_GETSTATE: no taskbar state; ABM_GETTASKBARPOS: no taskbar */
+        return 0;
+    }
+}
 
 /* kernel32 */
 int GetCurrentThreadId(void) { return (int)syscall(SYS_gettid); }

@@ -8,13 +8,13 @@ Imports SyteTra.DB
 ''' </summary>
 Public Class ServicesTests
 
-    Private Shared Function NewTempFolder() As String
+    Friend Shared Function NewTempFolder() As String
         Dim Folder = Path.Combine(Path.GetTempPath(), "ServicesTests_" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(Folder)
         Return Folder
     End Function
 
-    Private Shared Function NewLogWriter() As Log.TS_LogWriter
+    Friend Shared Function NewLogWriter() As Log.TS_LogWriter
         Dim Writer As New Log.TS_LogWriter(NewTempFolder(), "Log_<Date>@", ".txt", "dd.MM.yyyy HH.mm.ss", 30, False, SourceLevels.All, True)
         Logging.LogWriter = Writer
         Return Writer
@@ -28,7 +28,7 @@ Public Class ServicesTests
         Return Port
     End Function
 
-    Private Shared Function WaitFor(Condition As Func(Of Boolean), Seconds As Integer) As Boolean
+    Friend Shared Function WaitFor(Condition As Func(Of Boolean), Seconds As Integer) As Boolean
         Dim Until = Now.AddSeconds(Seconds)
         While Not Condition() AndAlso Now < Until
             Application.DoEvents()
@@ -258,9 +258,8 @@ Public Class ServicesTests
 #End Region
 
 #Region "Setup"
-    <Fact>
-    Public Sub SetupWritesTheInstallersAndTheDialogsServerIntoTheProgramsConfig()
-        NewLogWriter()
+    ''' <summary>A program folder with the panel's exe and the default.config that the installer fills.</summary>
+    Friend Shared Function NewProgramFolder() As String
         Dim Folder = NewTempFolder()
         File.WriteAllText(Path.Combine(Folder, "TS-AgentPanel.exe"), "")
         File.WriteAllText(Path.Combine(Folder, "default.config"),
@@ -270,6 +269,13 @@ Public Class ServicesTests
             "</sectionGroup></configSections><applicationSettings><TS_AgentPanel.My.MySettings>" &
             "<setting name=""ServerName"" serializeAs=""String""><value /></setting>" &
             "</TS_AgentPanel.My.MySettings></applicationSettings></configuration>")
+        Return Folder
+    End Function
+
+    <Fact>
+    Public Sub SetupWritesTheInstallersAndTheDialogsServerIntoTheProgramsConfig()
+        NewLogWriter()
+        Dim Folder = NewProgramFolder()
         ' The installer's custom action takes the setup's parameters into the program's config.
         Dim Action As New Setup.CustomSetupAction
         ' The parameters as the setup hands them over (Mono's InstallContext does not parse "/KEY=value").

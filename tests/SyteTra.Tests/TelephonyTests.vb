@@ -15,6 +15,11 @@ Public Class TelephonyTests
     Private Shared Function tapistub_offer(ByVal caller As String, ByVal called As String) As Integer
     End Function
 
+    ''' <summary>The stand-in's test hook: the remote party of the call hangs up.</summary>
+    <DllImport("libtapi32.so")>
+    Private Shared Function tapistub_hangup(ByVal hCall As Integer) As Integer
+    End Function
+
     Private Shared _Line As T_Line
 
     Private Shared Function Line() As I_CTI
@@ -104,6 +109,8 @@ Public Class TelephonyTests
             Assert.Contains(I_CTI.CallStates.RINGING, Seen)
             Assert.False(TheCall.Incoming)
             Assert.Equal("+499544123456", TheCall.CallingNumber)
+            ' CallingNumber is the other party in both directions, DestinationNumber the own line.
+            Assert.Equal("201", TheCall.DestinationNumber)
             Assert.True(CTI.IsReleaseCallPossible)
 
             CTI.ReleaseCall("")
@@ -111,6 +118,21 @@ Public Class TelephonyTests
         Finally
             RemoveHandler CTI.CallStateChanged, Handler
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub RemoteHangUpDisconnectsTheCallUntilItIsReleased()
+        Dim CTI As I_CTI = Line()
+        Dim CallID As String = Offer(CTI, "030444444")
+        Answer(CTI, CallID)
+        Assert.Equal(0, tapistub_hangup(CInt(CallID)))
+        WaitFor(Function() State(CTI, CallID) = I_CTI.CallStates.DISCONNECTED, "disconnected call")
+        ' The line keeps the disconnected call as its active call until the agent releases it.
+        Assert.Same(CTI.Calls(CallID), CTI.ActiveCall)
+        Assert.True(CTI.IsReleaseCallPossible)
+        CTI.ReleaseCall("")
+        WaitFor(Function() CTI.Calls.Count = 0, "released call")
+        Assert.Null(CTI.ActiveCall)
     End Sub
 
     <Fact>

@@ -8,7 +8,7 @@ Imports Folder = SyteTra.Tests.SyteTraTests.Folder
 Public Class UITests
 
     ''' <summary>Processes window messages (timers, layout, paint) for Milliseconds.</summary>
-    Private Shared Sub Pump(Milliseconds As Integer)
+    Friend Shared Sub Pump(Milliseconds As Integer)
         Dim Until = Date.Now.AddMilliseconds(Milliseconds)
         Do
             Application.DoEvents()
@@ -85,6 +85,45 @@ Public Class UITests
         Assert.Equal("Name='Meier'", Filter.Value)
         Assert.Equal("Name='Meier' AND Aktiv=1", Filter.Item_Filter("name", "Aktiv=1"))
     End Sub
+
+    <Fact>
+    Public Sub SelectionViewListsTheSelectedNodeAndMarksItsTwins()
+        Using F As New Form
+            Dim Tree As New TreeView With {.Dock = DockStyle.Left}
+            Dim List As New ListView With {.Dock = DockStyle.Fill}
+            F.Controls.AddRange({List, Tree})
+            Dim Handler As New TS_TreeHandler2(Tree, F, Nothing)
+            Dim View As New SelectionView(List, Handler, Nothing)
+            Handler.SelectionView = View
+            Dim Nodes = {"Wurzel", "Meier", "Meier"}.Select(Function(k) New c_MessageNode(Nothing, Nothing) With {.Key = k, .Text = k}).ToArray
+            Handler.RootNode(Nodes(0), False)
+            Handler.RootNode(Nodes(1), Nodes(0).TreeNode, False)
+            Handler.RootNode(Nodes(2), Nodes(0).TreeNode, False)
+            F.Show()
+
+            Handler.SelectedNodes = New List(Of TS_Node) From {Nodes(1)}
+            Handler.SetSelectionValue(1)
+            Assert.Equal({"Meier"}, List.Items.Cast(Of ListViewItem).Select(Function(i) i.Name).ToArray)
+            View.RefreshList()
+            Assert.Equal(1, Nodes(2).Selected)
+            View.ClearAll()
+            Assert.Empty(List.Items)
+            Assert.Equal(0, Nodes(2).Selected)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NodeObjectSelectionBoxShowsTheObjectOfItsValue()
+        Dim List As New List(Of Folder) From {New Folder("Nord"), New Folder("Süd")}
+        Using Box As New TS_NodeObjectSelectionBox With {.List = List}
+            Dim Text = Box.Controls.Find("TextBox1", True)(0)
+            Box.SelectedValue = "süd"
+            Assert.Same(List(1), Box.SelectedItem)
+            Assert.Equal("Süd", Text.Text)
+            Box.SelectedValue = "West"
+            Assert.Equal("[West] nicht gefunden!", Text.Text)
+        End Using
+    End Sub
 #End Region
 
 #Region "Form designer"
@@ -137,33 +176,23 @@ Public Class UITests
     End Sub
 
     <Fact>
-    Public Sub Designer2MovesTheSelectedControl()
-        Dim Panel As Panel = Nothing, Button As Button = Nothing
-        Using Screen = NewScreen(Panel, Button)
-            Dim Designer = Form_Edit_Control2.Show(Panel, Nothing, "", Nothing, Nothing)
-            Try
-                DragWithTheSelectionFrame(Panel, Button)
-                Assert.Equal(New System.Drawing.Point(60, 48), Button.Location)
-                Assert.Contains("New System.Drawing.Point(60,48)", Designer.DesignerCode)
-            Finally
-                Designer.Close()
-            End Try
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub Designer5MovesTheSelectedControl()
-        Dim Panel As Panel = Nothing, Button As Button = Nothing
-        Using Screen = NewScreen(Panel, Button)
-            Dim Designer = Form_Edit_ControlV5.Show(Panel, Nothing, "", Nothing, Nothing)
-            Try
-                DragWithTheSelectionFrame(Panel, Button)
-                Assert.Equal(New System.Drawing.Point(60, 48), Button.Location)
-                Assert.Contains("New System.Drawing.Point(60,48)", Designer.DesignerCode)
-            Finally
-                Designer.Close()
-            End Try
-        End Using
+    Public Sub Designers2And5MoveTheSelectedControl()
+        Dim Opens As Func(Of Panel, Form)() = {
+            Function(P) Form_Edit_Control2.Show(P, Nothing, "", Nothing, Nothing),
+            Function(P) Form_Edit_ControlV5.Show(P, Nothing, "", Nothing, Nothing)}
+        For Each Open In Opens
+            Dim Panel As Panel = Nothing, Button As Button = Nothing
+            Using Screen = NewScreen(Panel, Button)
+                Dim Designer As Object = Open(Panel)
+                Try
+                    DragWithTheSelectionFrame(Panel, Button)
+                    Assert.Equal(New System.Drawing.Point(60, 48), Button.Location)
+                    Assert.Contains("New System.Drawing.Point(60,48)", Designer.DesignerCode)
+                Finally
+                    Designer.Close()
+                End Try
+            End Using
+        Next
     End Sub
 #End Region
 
@@ -185,6 +214,103 @@ Public Class UITests
             Enabled.Checked = False
             Assert.Equal("Neu", Target.Text)
             Assert.False(Target.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EditPropertyDialogShowsTheEditorOfTheObject()
+        Dim Item As New Folder("Nord")
+        Dim Editor As Property_Control = Nothing, Title As String = Nothing
+        Using F As New Form_EditProperty
+            Dim Timer As New Timer With {.Interval = 200}
+            AddHandler Timer.Tick, Sub()
+                                       Timer.Stop()
+                                       Dim Page = F.Controls.Find("TabPage1", True)(0)
+                                       Title = Page.Text
+                                       Editor = Page.Controls.OfType(Of Property_Control).Single
+                                       F.Close()
+                                   End Sub
+            Timer.Start()
+            Assert.Equal(DialogResult.Cancel, F.ShowDialog("Ordner", Item, "PanelName"))
+            Assert.Equal(TS_Dialog_Form.ButtonStyles.OKCancel, F.ButtonsVisible)
+        End Using
+        Assert.Equal("Ordner", Title)
+        Assert.Same(Item, Editor.SelectetObject)
+    End Sub
+
+    ''' <summary>The editor the form designer (Form_Edit_ControlV5) puts on its simple page for Target.</summary>
+    Private Shared Function EditorOf(Target As Control) As Control
+        If TypeOf Target Is ICtrl_PropertyControl Then Return CType(Target, ICtrl_PropertyControl).GetPropertyControl
+        Return New GroupBox_PropertyControl(CType(Target, GroupBox))
+    End Function
+
+    <Fact>
+    Public Sub DesignerEditorsShowAndWriteTheirControlsFields()
+        For Each Target As Control In {New GroupBox, New TS_Button}
+            Using F As New Form
+                F.Controls.Add(Target)
+                Dim Editor = EditorOf(Target)
+                F.Controls.Add(Editor)
+                F.Show()
+                CType(Editor.Controls.Find("TextTextBox", True)(0), TextBox).Text = "Kopf"
+                Assert.Equal("Kopf", Target.Text)
+            End Using
+        Next
+        Using F As New Form
+            Dim Tile As New TS_ValueSplitPanel With {.ValueText_ToCalculate = "Anrufe: 3", .Height = 80}
+            F.Controls.Add(Tile)
+            Dim Editor = EditorOf(Tile)
+            F.Controls.Add(Editor)
+            F.Show()
+            Assert.Equal("Anrufe: 3", Editor.Controls.Find("txt_valText", True)(0).Text)
+            Assert.Equal(80D, CType(Editor.Controls.Find("NumericUpDown1", True)(0), NumericUpDown).Maximum)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DataBindingDialogOpensOnTheColumnTheControlIsBoundTo()
+        Dim Table As New System.Data.DataTable("Kunden")
+        Table.Columns.Add("Ort")
+        Table.Columns.Add("Name")
+        Table.Rows.Add("Kiel", "Meier")
+        Dim Source As New BindingSource With {.DataSource = Table}
+        Dim Column As String = Nothing, Member As String = Nothing
+        Using F As New Form
+            Dim Box As New TextBox
+            F.Controls.Add(Box)
+            Box.DataBindings.Add("Text", Source, "Name")
+            F.Show()
+            Dim Timer As New Timer With {.Interval = 200}
+            AddHandler Timer.Tick, Sub()
+                                       Dim Dialog = Application.OpenForms.OfType(Of Form_DataBinding).FirstOrDefault
+                                       If Dialog Is Nothing Then Exit Sub
+                                       Timer.Stop()
+                                       Column = CType(Dialog.Controls.Find("BS_TreeView", True)(0), TreeView).SelectedNode?.Text
+                                       Member = Dialog.Controls.Find("BS_ComboBox", True)(0).Text
+                                       CType(Dialog.Controls.Find("Cancel_Button", True)(0), Button).PerformClick()
+                                   End Sub
+            Timer.Start()
+            Dim Items As New Collection
+            Items.Add(Source)
+            Form_DataBinding.ShowDialog(F, Box, Items)
+        End Using
+        Assert.Equal("Name", Column)
+        Assert.Equal("Text", Member)
+    End Sub
+
+    <Fact>
+    Public Sub FlowPanelLaysItsItemsOutInBalancedColumns()
+        Using F As New Form With {.ClientSize = New System.Drawing.Size(400, 300)}
+            Dim Flow As New TS_FlowPanel With {.FlowDirection = FlowDirection.TopDown, .PreferredItemSize = New System.Drawing.Size(150, 30), .Bounds = New System.Drawing.Rectangle(0, 0, 310, 200)}
+            For i = 1 To 5
+                Flow.Controls.Add(New Panel With {.Height = 30})
+            Next
+            F.Controls.Add(Flow)
+            F.Show()
+            Flow.PerformLayout()
+            Dim Places = Flow.Controls.Cast(Of Control).Select(Function(c) c.Bounds).ToArray
+            Assert.Equal({New System.Drawing.Rectangle(0, 0, 152, 30), New System.Drawing.Rectangle(0, 32, 152, 30), New System.Drawing.Rectangle(0, 64, 152, 30),
+                          New System.Drawing.Rectangle(154, 0, 152, 30), New System.Drawing.Rectangle(154, 32, 152, 30)}, Places)
         End Using
     End Sub
 
@@ -236,11 +362,16 @@ Public Class UITests
         Assert.False(Notifier.ErrorNotifiery.Visible)
     End Sub
 
-    <Fact>
-    Public Sub HelpMappingFindsTheEntryOfTheNearestParentControl()
+    ''' <summary>Points the help files at a new folder two levels below a temporary one (Mapping.Save copies two levels up).</summary>
+    Private Shared Sub NewHelpFolder()
         Dim Folder = Path.Combine(Path.GetTempPath(), "SyteTraHelp_" & Guid.NewGuid.ToString("N"), "a", "b")
         Directory.CreateDirectory(Folder)
         TS_Help.Helper.HelpFile_Name = Path.Combine(Folder, "Hilfe")
+    End Sub
+
+    <Fact>
+    Public Sub HelpMappingFindsTheEntryOfTheNearestParentControl()
+        NewHelpFolder()
         Dim Mapping = TS_Help.Helper.Mapping
         Mapping.Add(New TS_Help.MapItem With {.ID = "Form_Main.Panel1", .Link = "kunden.htm"})
         Mapping.Save()
@@ -249,6 +380,18 @@ Public Class UITests
         Dim Item = Loaded.FindMapItemById("Form_Main.Panel1.Button1")
         Assert.Equal("kunden.htm", Item.Link)
         Assert.Null(Loaded.FindMapItemById("Form_Other.Button1"))
+    End Sub
+
+    <Fact>
+    Public Sub HelpMappingEditorSavesAnEntryForTheControlItIsOpenedOn()
+        NewHelpFolder()
+        Using F As New Form_EditHelpMapping("Form_Main.Button1")
+            F.Show()
+            Pump(100)
+            Dim Bar = F.Controls.OfType(Of ToolStrip).Concat(F.Controls.Cast(Of Control).SelectMany(Function(c) c.Controls.OfType(Of ToolStrip))).First(Function(t) t.Items.ContainsKey("ToolStripButtonSave"))
+            Bar.Items("ToolStripButtonSave").PerformClick()
+        End Using
+        Assert.NotNull(New TS_Help.Mapping().FindMapItemById("Form_Main.Button1"))
     End Sub
 #End Region
 
@@ -312,6 +455,95 @@ Public Class UITests
 #End Region
 
 #Region "Windows"
+    ''' <summary>Settings of a bar docked at Edge, Width pixels wide.</summary>
+    Private Shared Function DockedAt(Edge As TS_DockedForm.DockStyle, Width As Integer) As FormSettings
+        Return New FormSettings With {.DockedSettings = New TS_AppBarSettings With {.abEdge = Edge, .szDockSize = New System.Drawing.Size(Width, 100)}}
+    End Function
+
+    <Fact>
+    Public Sub DockedFormsTakeTheirStripsSideBySideAndMoveToAnotherEdge()
+        Dim Area = Screen.PrimaryScreen.Bounds
+        Using First As New TS_DockedForm, Second As New TS_DockedForm
+            First.Show()
+            Second.Show()
+            First.Settings = DockedAt(TS_DockedForm.DockStyle.LEFT, 150)
+            Second.Settings = DockedAt(TS_DockedForm.DockStyle.LEFT, 120)
+            Pump(100)
+            Assert.Equal(New System.Drawing.Rectangle(Area.Left, Area.Top, 150, Area.Height), First.Bounds)
+            Assert.Equal(New System.Drawing.Rectangle(Area.Left + 150, Area.Top, 120, Area.Height), Second.Bounds)
+            First.Dock = TS_DockedForm.DockStyle.RIGHT
+            Pump(200)
+            Assert.Equal(New System.Drawing.Rectangle(Area.Right - 150, Area.Top, 150, Area.Height), First.Bounds)
+            First.Close()
+            Second.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AutoHiddenBarLeavesAStripAtTheEdgeAndComesBackUnderTheCursor()
+        Dim Area = Screen.PrimaryScreen.Bounds
+        Using Bar As New TS_DockedForm
+            Bar.Show()
+            Bar.Settings = DockedAt(TS_DockedForm.DockStyle.LEFT, 150)
+            Cursor.Position = New System.Drawing.Point(Area.Left + 600, 300)
+            Bar.AutoHide = True
+            Pump(2500)
+            Assert.Equal(Area.Left - 146, Bar.Left)
+            Cursor.Position = New System.Drawing.Point(Area.Left + 1, 300)
+            Pump(1500)
+            Assert.Equal(New System.Drawing.Rectangle(Area.Left, Area.Top, 150, Area.Height), Bar.Bounds)
+            Bar.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DockedFormDocksAgainAtTheEdgeSavedUnderItsName()
+        Dim Key = "UITests_Bar_" & Guid.NewGuid.ToString("N")
+        Dim Area = Screen.PrimaryScreen.Bounds
+        Using Bar As New TS_DockedForm
+            Bar.Show()
+            Bar.Settings = DockedAt(TS_DockedForm.DockStyle.RIGHT, 140)
+            Bar.FormSettingsName = Key
+            Bar.Close()
+        End Using
+        Using Again As New TS_DockedForm
+            Again.Show()
+            Again.FormSettingsName = Key
+            Assert.Equal(TS_DockedForm.DockStyle.RIGHT, Again.Dock)
+            Assert.Equal(New System.Drawing.Rectangle(Area.Right - 140, Area.Top, 140, Area.Height), Again.Bounds)
+            Again.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FormMoverDragsTheWindowByItsHandleAndSizesItAtTheCorner()
+        Using F As New Form With {.FormBorderStyle = FormBorderStyle.None, .StartPosition = FormStartPosition.Manual, .Bounds = New System.Drawing.Rectangle(100, 100, 300, 200)}
+            Dim Grip As New Panel With {.Dock = DockStyle.Top, .Height = 30}
+            F.Controls.Add(Grip)
+            F.Show()
+            Dim Mover As New FormMover(F, Grip)
+            Mouse(Grip, "MouseMove", MouseButtons.Left, 10, 10)
+            Mouse(Grip, "MouseMove", MouseButtons.Left, 30, 25)
+            Assert.Equal(New System.Drawing.Point(120, 115), F.Location)
+
+            Mouse(F, "MouseMove", MouseButtons.None, 298, 198)
+            Mouse(F, "MouseMove", MouseButtons.Left, 298, 198)
+            Mouse(F, "MouseMove", MouseButtons.Left, 318, 208)
+            Assert.Equal(New System.Drawing.Size(320, 210), F.Size)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub HotKeyMessageRaisesKeyPressedWithItsId()
+        ' Not disposed: Mono's NativeWindow.DestroyHandle fails for a window that is no control's.
+        Dim Keys As New HotKeys
+        Dim Pressed As Integer = -1
+        AddHandler Keys.KeyPressed, Sub(s, e) Pressed = e.ID
+        Dim HotKey = Message.Create(Keys.Handle, &H312, New IntPtr(7), IntPtr.Zero)
+        GetType(HotKeys).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Keys, {HotKey})
+        Assert.Equal(7, Pressed)
+    End Sub
+
     <Fact>
     Public Sub FormSettingSaverRestoresTheWindowPosition()
         Dim Key = "UITests_" & Guid.NewGuid.ToString("N")
@@ -332,14 +564,14 @@ Public Class UITests
 
     <Fact>
     Public Sub VBSourceFormatIndentsAndColoursCode()
-        Dim Box As New RichTextBox With {.Text = "Sub Test()" & vbLf & "Dim x As Integer ' Zaehler" & vbLf & "End Sub" & vbLf}
+        Dim Box As New RichTextBox With {.Text = "Sub Test()" & vbLf & "Dim x As Integer ' Zähler" & vbLf & "End Sub" & vbLf}
         Dim Format As New VBSourceformat(Box, 4)
         Format.DoFormatNow()
 
-        Assert.Equal("    Dim x As Integer ' Zaehler", Box.Lines(1))
+        Assert.Equal("    Dim x As Integer ' Zähler", Box.Lines(1))
         Box.Select(Box.Text.IndexOf("Dim"), 3)
         Dim Keyword = Box.SelectionColor
-        Box.Select(Box.Text.IndexOf("Zaehler"), 7)
+        Box.Select(Box.Text.IndexOf("Zähler"), 6)
         Dim Comment = Box.SelectionColor
         Box.Select(Box.Text.IndexOf(" x ") + 1, 1)
         Dim Name = Box.SelectionColor

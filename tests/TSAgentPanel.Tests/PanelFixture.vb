@@ -1,10 +1,14 @@
+Imports System.Reflection
 Imports TS_AgentPanel
+Imports Xunit.Abstractions
+Imports Xunit.Sdk
 Imports TS_CC_ADM
 
 ''' <summary>
-''' Starts the TS server stand-in and the panel as its start does (TCP_Handler, My.Application's
-''' RTS_Client, the tray form whose Load connects and logs on with LogonType 3), on a UI thread of
-''' its own. It logs on with a wrong password first, then with the right one.
+''' Starts the TS server stand-in and the panel as its start does (My.Application's Startup with
+''' EDITHELP=1, then the tray form whose Load connects and logs on with LogonType 3), on a UI thread
+''' of its own, pointed at the stand-in's port. It logs on with a wrong password first, then with
+''' the right one. At the end the program shuts down, as after its tray menu's exit.
 ''' </summary>
 Public Class PanelFixture
     Implements IDisposable
@@ -32,13 +36,12 @@ Public Class PanelFixture
 
         Dim Ready As New Threading.ManualResetEvent(False)
         UI = New Threading.Thread(Sub()
+                                      App = TS_AgentPanel.My.MyProject.Application
+                                      Dim Args As New ApplicationServices.StartupEventArgs(New ObjectModel.ReadOnlyCollection(Of String)({"EDITHELP=1"}))
+                                      App.GetType.GetMethod("MyApplication_Startup", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(App, {App, Args})
                                       SyteTra.Logging.LogWriter.DisablePopUpWarnings = True
                                       DB.Global_Settings._Setting.TS_CCO_Name = "127.0.0.1"
                                       DB.Global_Settings._Setting.TS_CCO_Port = Port
-                                      TCP_Agent_Sender.TCP = New TCP_Handler(New SyteTra.TCP.TCP_Client())
-                                      App = TS_AgentPanel.My.MyProject.Application
-                                      App.TCP_Handler = TCP_Agent_Sender.TCP
-                                      App.RTS_Client = App.TCP_Handler.RTS
                                       App.RTS_Client.UserName = "agent1"
                                       App.RTS_Client.Password = "wrong"
                                       Dim Tray = Form_Main_AgentPanel.SharedInstance
@@ -74,11 +77,28 @@ Public Class PanelFixture
         Return False
     End Function
 
+    ''' <summary>Ends the program as WindowsFormsApplicationBase does once its main form has closed.</summary>
+    Public Sub ShutDown()
+        If ShutDownDone Then Exit Sub
+        ShutDownDone = True
+        Form_Main_AgentPanel.DefaultFormMain.Invoke(Sub() App.GetType.GetMethod("OnShutdown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(App, Nothing))
+    End Sub
+    Private ShutDownDone As Boolean
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
-            TCP_Agent_Sender.TCP.Client.Disconnect()
+            ShutDown()
         Catch ex As Exception
         End Try
         If Not Server.HasExited Then Server.Kill()
     End Sub
+End Class
+
+''' <summary>Runs the program's exit (the tests named Exit_...) after the other tests of the class.</summary>
+Public Class ExitLast
+    Implements ITestCaseOrderer
+
+    Public Function OrderTestCases(Of T As ITestCase)(ByVal TestCases As IEnumerable(Of T)) As IEnumerable(Of T) Implements ITestCaseOrderer.OrderTestCases
+        Return TestCases.OrderBy(Function(c) c.TestMethod.Method.Name.StartsWith("Exit_"))
+    End Function
 End Class

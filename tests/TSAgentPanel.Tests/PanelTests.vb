@@ -1,8 +1,10 @@
 Imports System.Reflection
+Imports System.Xml.Linq
 Imports TS_AgentPanel
 Imports TS_CC_ADM
 
 ''' <summary>The jobs of the panel's start, run through its own classes against the server stand-in.</summary>
+<TestCaseOrderer("TSAgentPanel.Tests.ExitLast", "TSAgentPanel.Tests")>
 Public Class PanelTests
     Implements IClassFixture(Of PanelFixture)
 
@@ -52,21 +54,26 @@ Public Class PanelTests
         Assert.True(PanelFixture.WaitFor(Function() F.OnUI(Function() F.App.RTS_Client.PresenceInfo.State) = "Busy"))
     End Sub
 
-    <Fact>
-    Public Sub Settings_ShowsTheUserSettingsAndAbout_AboutSavesTheLogLevel()
-        Dim Nodes As New List(Of String)
+    ''' <summary>Opens the settings dialog as the tray menu does, runs Act in it, then cancels it.</summary>
+    Private Sub InTheSettings(ByVal Act As Action(Of FormSettings))
         F.OnUI(Function()
                    Dim T As New Timer With {.Interval = 500}
                    AddHandler T.Tick, Sub()
                                           T.Stop()
                                           Dim FS = Application.OpenForms.OfType(Of FormSettings).First
-                                          Nodes.AddRange(FS.UserSettings_TS_TreePropertyControl.TS_TreeView1.AllNodes.Select(Function(n) n.Text))
+                                          Act(FS)
                                           FS.DialogResult = DialogResult.Cancel
                                       End Sub
                    T.Start()
                    F.App.ShowSettings()
                    Return True
                End Function)
+    End Sub
+
+    <Fact>
+    Public Sub Settings_ShowsTheUserSettingsAndAbout_AboutSavesTheLogLevel()
+        Dim Nodes As New List(Of String)
+        InTheSettings(Sub(FS) Nodes.AddRange(FS.UserSettings_TS_TreePropertyControl.TS_TreeView1.AllNodes.Select(Function(n) n.Text)))
         Assert.Contains("Über CYSAREX-AgentPanel", Nodes)
         Assert.Contains("Eigene Einstellungen", Nodes)
 
@@ -77,6 +84,20 @@ Public Class PanelTests
                End Function)
         Assert.Equal(TraceLevel.Warning, TS_AgentPanel.My.MySettings.Default.LogLevel)
         Assert.Equal(TraceLevel.Warning, SyteTra.Logging.LogLevel)
+    End Sub
+
+    <Fact>
+    Public Sub EditHelp_OnTheCommandLine_F1InAWindowOpensTheHelpMappingEditor()
+        Dim Opened As String = Nothing
+        InTheSettings(Sub(FS)
+                          GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(FS, {New KeyEventArgs(Keys.F1)})
+                          Dim Editor = Application.OpenForms.OfType(Of SyteTra.Form_EditHelpMapping).FirstOrDefault
+                          If Editor IsNot Nothing Then
+                              Opened = Editor.Name
+                              Editor.Close()
+                          End If
+                      End Sub)
+        Assert.Equal("Form_EditHelpMapping", Opened)
     End Sub
 
     <Fact>
@@ -124,5 +145,178 @@ Public Class PanelTests
                               End Function)
         Assert.Contains("falsch", ErrorShown)
         Assert.True(LoggedOn)
+    End Sub
+
+    Private Shared Function XDoTool(ByVal Args As String) As String
+        Using P = Process.Start(New ProcessStartInfo("xdotool", Args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+            Dim Output = P.StandardOutput.ReadToEnd
+            P.WaitForExit()
+            Return Output.Trim
+        End Using
+    End Function
+
+    ''' <summary>The command lines of the running processes, by process id.</summary>
+    Private Shared Function CommandLines() As Dictionary(Of Integer, String)
+        Dim Result As New Dictionary(Of Integer, String)
+        For Each D In Directory.GetDirectories("/proc").Where(Function(x) IsNumeric(Path.GetFileName(x)))
+            Try
+                Result(CInt(Path.GetFileName(D))) = File.ReadAllText(Path.Combine(D, "cmdline")).TrimEnd(ChrW(0)).Replace(ChrW(0), " ")
+            Catch ex As Exception
+            End Try
+        Next
+        Return Result
+    End Function
+
+    ''' <summary>
+    ''' Installs a copy of the program (the test's output: the panel, its libraries, 010's
+    ''' ElevationHelper, the stand-ins) in a folder of its own below Work, as 011's setup and updater
+    ''' write into the program's folder. Returns the program folder.
+    ''' </summary>
+    Private Shared Function InstallProgram(ByVal Work As String) As String
+        Dim Program = Path.Combine(Work, "program")
+        Directory.CreateDirectory(Program)
+        For Each Name In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory)
+            File.Copy(Name, Path.Combine(Program, Path.GetFileName(Name)))
+        Next
+        Return Program
+    End Function
+
+    Private Shared Function RunProgram(ByVal Program As String, ByVal Args As String) As Process
+        Return Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(Program, "TS-AgentPanel.exe") & """ " & Args) With {.UseShellExecute = False, .WorkingDirectory = Program})
+    End Function
+
+    ''' <summary>Ends what a test started from Work and removes Work with the user settings saved for it.</summary>
+    Private Shared Sub Uninstall(ByVal Work As String)
+        For Each Started In CommandLines.Where(Function(c) c.Value.Contains(Work))
+            Try
+                Process.GetProcessById(Started.Key).Kill()
+            Catch ex As Exception
+            End Try
+        Next
+        Threading.Thread.Sleep(500)
+        Directory.Delete(Work, True)
+        Dim Saved = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "TS-AgentPanel")
+        For Each UserConfig In If(Directory.Exists(Saved), Directory.GetFiles(Saved, "user.config", SearchOption.AllDirectories), {})
+            If File.ReadAllText(UserConfig).Contains(Work) Then Directory.Delete(Path.GetDirectoryName(UserConfig), True)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Program_TcpServerSetup_WritesTheServerAndPortTheAgentTypesIntoTheConfig()
+        Dim Work = Path.Combine(Path.GetTempPath, "TSAP_" & Guid.NewGuid.ToString("N"))
+        Try
+            Dim Program = InstallProgram(Work)
+            Dim Config = Path.Combine(Program, "TS-AgentPanel.exe.config")
+            File.WriteAllText(Config, File.ReadAllText(Config).Replace("<value>127.0.0.1</value>", "<value>tsserver</value>"))
+            Dim Setup = RunProgram(Program, "TCPSERVERSETUP")
+            Assert.True(PanelFixture.WaitFor(Function() XDoTool("search --name ^TCPServerSetup$") <> ""))
+            For Each Keys In {"key ctrl+a", "type 127.0.0.1", "key Tab", "key ctrl+a", "type 8998", "key Return"}
+                XDoTool(Keys)
+            Next
+            Assert.True(Setup.WaitForExit(20000))
+            Dim Settings = XDocument.Load(Config).Descendants("applicationSettings").Descendants("setting").ToDictionary(Function(x) x.Attribute("name").Value, Function(x) x.Value)
+            Assert.Equal("127.0.0.1", Settings("ServerName"))
+            Assert.Equal("8998", Settings("ServerPort"))
+        Finally
+            Uninstall(Work)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The server hands the agent an update folder: the panel, a copy of the program as its own
+    ''' process, takes it into its settings, updates itself with 011's updater, starts 010's
+    ''' ElevationHelper to restart it and closes, updating again at its exit; ElevationHelper then
+    ''' starts it again, and its start updates once more.
+    ''' </summary>
+    <Fact>
+    Public Sub Program_UpdatesFromTheServersFolderAtTheStartAndAtTheExit_ElevationHelperRestartsIt()
+        Dim Work = Path.Combine(Path.GetTempPath, "TSAP_" & Guid.NewGuid.ToString("N"))
+        Dim Update = Path.Combine(Work, "update"), Data = Path.Combine(Work, "data")
+        Dim Bin = AppDomain.CurrentDomain.BaseDirectory
+        Dim ServerOutput As New Text.StringBuilder
+        Try
+            Dim Program = InstallProgram(Work)
+            Dim Config = Path.Combine(Program, "TS-AgentPanel.exe.config")
+            File.WriteAllText(Config, File.ReadAllText(Config).Replace("<value>8999</value>", "<value>8998</value>"))
+            For Each Name In Directory.GetFiles(Path.Combine(Bin, "data"), "*", SearchOption.AllDirectories)
+                Dim Target = Path.Combine(Data, Name.Substring(Path.Combine(Bin, "data").Length + 1))
+                Directory.CreateDirectory(Path.GetDirectoryName(Target))
+                File.Copy(Name, Target)
+            Next
+            Dim Agent = Path.Combine(Data, "agents", "agent1.xml")
+            File.WriteAllText(Agent, File.ReadAllText(Agent).Replace("<MainConnectionString>", "<UpdatePath>" & Update & "</UpdatePath><UpdateServer>127.0.0.1</UpdateServer><AutoUpdate>true</AutoUpdate><MainConnectionString>"))
+            Directory.CreateDirectory(Update)
+            File.WriteAllText(Path.Combine(Update, "TS-AgentPanel.exe.config"), File.ReadAllText(Config) & "<!-- Update 2 -->")
+            File.SetLastWriteTime(Path.Combine(Update, "TS-AgentPanel.exe.config"), Now.AddMinutes(5))
+            Dim Server = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" 8998 ""{1}""", Path.Combine(Bin, "TSServer.exe"), Data)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            AddHandler Server.OutputDataReceived, Sub(s, e)
+                                                      SyncLock ServerOutput
+                                                          ServerOutput.AppendLine(e.Data)
+                                                      End SyncLock
+                                                  End Sub
+            Server.BeginOutputReadLine()
+            Threading.Thread.Sleep(1500)
+
+            Dim Panel = RunProgram(Program, "UN=agent1 PW=secret")
+            Assert.True(PanelFixture.WaitFor(Function() File.ReadAllText(Config).Contains("Update 2"), 40))
+            File.WriteAllText(Path.Combine(Update, "Hinweis.txt"), "Neue Version")
+            Assert.True(PanelFixture.WaitFor(Function() CommandLines.Values.Any(Function(c) c.EndsWith("ElevationHelper.exe RestartProcess " & Panel.Id)), 20))
+            Assert.True(Panel.WaitForExit(40000))
+            Assert.True(File.Exists(Path.Combine(Program, "Hinweis.txt")))
+            SyncLock ServerOutput
+                Assert.Contains("--> agent1: RTS.SetConfig", ServerOutput.ToString)
+            End SyncLock
+            ' What the folder gets now arrives with the updater of the program's next start.
+            File.WriteAllText(Path.Combine(Update, "Liesmich.txt"), "Neu beim Start")
+            Assert.True(PanelFixture.WaitFor(Function() CommandLines.Values.Any(Function(c) c.EndsWith(Path.Combine(Program, "TS-AgentPanel.exe"))), 20))
+            Assert.True(PanelFixture.WaitFor(Function() File.Exists(Path.Combine(Program, "Liesmich.txt")), 20))
+        Finally
+            Uninstall(Work)
+        End Try
+    End Sub
+
+    ''' <summary>The tray menu's exit, run last: the program ends.</summary>
+    <Fact>
+    Public Sub Exit_TrayMenu_VetoedDuringACall_ThenRunsTheShutdownEventEndsAndSavesTheSettings()
+        Dim Tray = Form_Main_AgentPanel.SharedInstance
+        Dim Beenden = Function()
+                          Tray.BeendenToolStripMenuItem.PerformClick()
+                          Return True
+                      End Function
+        Assert.True(Until(Function() CTI IsNot Nothing AndAlso CTI.IsLineOpen))
+        F.OnUI(Function() tapistub_offer("0301234567", ""))
+        Assert.True(Until(Function() CTI.ActiveCall IsNot Nothing))
+
+        Dim Asked As Boolean
+        F.OnUI(Function()
+                   Dim T As New Timer With {.Interval = 200}
+                   AddHandler T.Tick, Sub()
+                                          Dim Box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x IsNot Main AndAlso x.Text = Main.Text)
+                                          If Box Is Nothing Then Return
+                                          T.Stop()
+                                          Asked = True
+                                          Box.DialogResult = DialogResult.No
+                                      End Sub
+                   T.Start()
+                   Return Beenden()
+               End Function)
+        Assert.True(Asked)
+        Assert.False(Tray.IsDisposed)
+        ' The agent's action for the exit ran all the same: presence Offline at the server.
+        Assert.True(Until(Function() F.App.RTS_Client.PresenceInfo.State = "Offline"))
+
+        F.OnUI(Function()
+                   Main.ToolStripButton_HangUp.PerformClick()
+                   Return True
+               End Function)
+        Assert.True(Until(Function() CTI.ActiveCall Is Nothing))
+        Dim Mark = CInt(Now.Ticks Mod 100000)
+        TS_AgentPanel.My.MySettings.Default.last_selected_queue = Mark
+        Main.Invoke(Beenden)
+        Assert.True(Tray.IsDisposed)
+
+        F.ShutDown()
+        Assert.False(CBool(Main.Invoke(Function() F.App.RTS_Client.Connected)))
+        Assert.Equal(Mark, New TS_AgentPanel.My.MySettings().last_selected_queue)
     End Sub
 End Class

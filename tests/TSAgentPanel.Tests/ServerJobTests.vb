@@ -31,7 +31,7 @@ Partial Public Class PanelTests
     End Sub
 
     <Fact>
-    Public Sub SearchResult_ContactSearchShowsInTheAgentWindow_OtherSearchTypesAreLeftAlone()
+    Public Sub SearchResult_TheAgentWindowsOwnSearchShowsThere_OtherContactSearchesInTheSearchWindow_OtherTypesAreLeftAlone()
         F.OnUI(Function()
                    Main.TS_FlowPanelContacts.Controls.Clear()
                    Main.ToolStripButtonMakeCallPhoneNumber.Text = "Beispiel"
@@ -43,6 +43,15 @@ Partial Public Class PanelTests
             TCP_Agent_Sender.Send("SEARCH Muster;" & T)
         Next
         RoundTrip("Away")
+        Assert.Null(F.App.SF)
+
+        ' A contact search's result the agent window did not ask for opens the search window; a
+        ' contact with a watched queue's number shows that queue.
+        Push("search i")
+        Assert.True(Until(Function() F.App.SF IsNot Nothing AndAlso F.App.SF.Visible))
+        Dim Listed = F.OnUI(Function() F.App.SF.TS_FlowPanel1.Controls.OfType(Of WF.Server.RTS.ContactDetail_Control).ToDictionary(Function(c) c.Contact.Name, Function(c) If(c.QueueMonitor Is Nothing, "", c.QueueMonitor.Queue.Name)))
+        Assert.Equal({"Erika Muster", "Hans Beispiel", "Service-Hotline"}, Listed.Keys)
+        Assert.Equal({"", "", "Service"}, Listed.Values)
         Dim Shown = F.OnUI(Function() Main.TS_FlowPanelContacts.Controls.OfType(Of WF.Server.RTS.ContactDetail_Control).Select(Function(c) c.Contact.Name).ToList)
         Assert.Equal({"Hans Beispiel"}, Shown)
         Assert.True(F.OnUI(Function() Main.TabControlMain.SelectedTab Is Main.TabPageContacts))

@@ -97,7 +97,7 @@ Partial Friend Class MyApplication
 
         Dim Threads As String = "Anzahl:" & System.Diagnostics.Process.GetCurrentProcess.Threads.Count & " "
         For Each Thread As System.Diagnostics.ProcessThread In System.Diagnostics.Process.GetCurrentProcess.Threads
-            Threads = Threads & " ID: " & Thread.Id
+            If Thread IsNot Nothing Then Threads = Threads & " ID: " & Thread.Id
         Next
         Logging.TraceInformation("MyApplication_Shutdown finished  Threads:" & Threads)
     End Sub
@@ -129,7 +129,7 @@ Partial Friend Class MyApplication
         For Each Item As String In e.CommandLine
             If Item.ToUpper.StartsWith("EDITHELP") Then
                 Try
-                    TS_Help.Helper.EditHelp = Item.Split("="c)(1).Equals("1")
+                    TS_Help.Helper.EditMode = Item.Split("="c)(1).Equals("1")
                 Catch ex As Exception
 
                 End Try

@@ -59,6 +59,11 @@ Namespace My
                     ' Read the path now, because MainModule cannot be read once the process has
                     ' exited.
                     Dim strPath = p.MainModule.FileName
+                    ' Under Mono the main module is the runtime, as for this helper; the program is
+                    ' the assembly named on the process's command line.
+                    If strPath = Process.GetCurrentProcess.MainModule.FileName Then
+                        strPath = IO.File.ReadAllText("/proc/" & PId & "/cmdline").Split(ChrW(0)).First(Function(a) a.EndsWith(".exe", StringComparison.OrdinalIgnoreCase))
+                    End If
                     Dim timeElapsed = Now
                     ' Poll once a second and give up about 30 seconds after the start.
                     Do Until p.HasExited Or Now.Subtract(timeElapsed).TotalSeconds > 30

@@ -255,7 +255,7 @@ Public Class DBFunctions
         If Table.Columns.Contains(Key) Then
             Dim Datatype = Table.Columns(Key).DataType.Name
             Select Case Datatype
-                Case "Int16", "Int32", "double", "single"
+                Case "Int16", "Int32", "Double", "Single"
                     ' Nothing and "" become DBNull. Other values go through Val, e.g. "42 kg"
                     ' gives 42.
                     If Value Is Nothing Then

@@ -58,6 +58,7 @@ Namespace DB
 			' Clearing drops unsaved edits without asking. AskForChanges is the place that
 			' prompts.
 			m_tablehandler.Table.Clear()
+			m_tablehandler.LastFilledTick = 0
 			Dim ErrString As ArrayList = m_tablehandler.Load(Filter, LoadFilter, Reload, OrderBy, True, False)
 			m_bindingsource.DataSource = m_tablehandler
 			m_bindingsource.ResetBindings(True)

@@ -382,9 +382,10 @@ Namespace WF.Server.CTI
             End Get
         End Property
 
+        ''' <summary>011's call names the other party CallingNumber/CallingName in either direction.</summary>
         Public Overloads Sub Show(ByVal Owner As Form, ByVal CTI As SyteTra.TK.I_CTI, ByVal NewCall As SyteTra.TK.I_Call, ByVal Setting As USERS.CallPopUp_Setting)
             Me.Text = If(NewCall.Incoming, "Anruf von", "Anruf an")
-            LabelInfo.Text = If(NewCall.Incoming, NewCall.CallingNumber & vbCrLf & NewCall.CallingName, NewCall.DestinationNumber & vbCrLf & NewCall.DestinationName)
+            LabelInfo.Text = NewCall.CallingNumber & vbCrLf & NewCall.CallingName
             MyBase.Show()
         End Sub
     End Class

@@ -1,0 +1,233 @@
+Imports System.Threading
+Imports SyteTra
+Imports SyteTra.DB
+Imports SyteTra.Tests.ServicesTests
+
+''' <summary>
+''' Database jobs of the base library over DBConnection's ODBC branch, against the PostgreSQL DSN
+''' written by .ci/db-setup (name in SYTETRA_ODBC_DSN, default SyteTraTest).
+''' </summary>
+Public Class DatabaseTests
+
+    Public Class Kunden
+        Inherits DBTableHandler
+        Public Overrides Function CreateObject(NewDBItem As Object) As Object
+            Return New DBRowHandler
+        End Function
+    End Class
+
+    Public Class Kunde
+        Public Property Name As String
+        Public Property Aktiv As Boolean
+        Public Property Seit As Date
+    End Class
+
+    Private Shared ReadOnly Property DSN As String
+        Get
+            Return If(Environment.GetEnvironmentVariable("SYTETRA_ODBC_DSN"), "SyteTraTest")
+        End Get
+    End Property
+
+    Private Shared Function OpenConnection(Name As String) As DBConnection
+        NewLogWriter()
+        Dim Con As New DBConnection(Name, "DSN=" & DSN, DBConnection.ConnectionTyps.ODBC, "", "")
+        Assert.True(Con.IsOpen, If(Con.LastExection Is Nothing, "", Con.LastExection.ToString))
+        Return Con
+    End Function
+
+    ''' <summary>Creates a table of its own for one test and fills it with the given rows.</summary>
+    Private Shared Function NewTable(Con As DBConnection, Columns As String, Rows As String) As String
+        Dim T = "kunden_" & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Con.SqlExecuteNonQuery(Con.CreateTable_Statement(T) & Columns)
+        Con.SqlExecuteNonQuery("insert into " & T & " values " & Rows)
+        Return T
+    End Function
+
+    Private Shared Function Names(Rows As ArrayList) As String()
+        Return Rows.Cast(Of DBRowHandler).Select(Function(R) CStr(R("name"))).ToArray
+    End Function
+
+    <Fact>
+    Public Sub TableHandlerLoadsFindsChangesAndDeletesRowsByKey()
+        Dim Con = OpenConnection("Stamm")
+        Dim T = NewTable(Con, "(id integer primary key, name varchar(20))", "(1,'Anna'),(2,'Bernd'),(3,'Carl')")
+        Try
+            Dim Handler As New Kunden With {.TableName = T, .ConnectionName = "Stamm"}
+            Assert.Equal({"Carl", "Bernd"}, Names(Handler.Load("id > 1", , , "name desc")))
+
+            Dim Bernd As DBRowHandler = Handler.Item("2")
+            Bernd("name") = "Berta"
+            Bernd.Update()
+            Assert.Equal("Berta", Con.ExecuteSingleCommand("select name from " & T & " where id = 2"))
+
+            ' A key that is not loaded gives a new row, which its first Update inserts.
+            Dim Dora As DBRowHandler = Handler.Item("9")
+            Assert.Equal(DataRowState.Detached, Dora.Row.RowState)
+            Dora("id") = 9
+            Dora("name") = "Dora"
+            Dora.Update()
+            Assert.Equal("Dora", Con.ExecuteSingleCommand("select name from " & T & " where id = 9"))
+
+            CType(Handler.Item("3"), DBRowHandler).Delete()
+            Assert.Equal(0, CInt(Con.ExecuteSingleCommand("select count(*) from " & T & " where id = 3")))
+
+            ' A handler that is no reference table fetches a key it has not loaded from the database.
+            Dim Einzeln As New Kunden With {.TableName = T, .ConnectionName = "Stamm", .IsRefTable = False}
+            Assert.Equal({"Anna"}, Names(Einzeln.Load("id = 1")))
+            Assert.Equal("Berta", CType(Einzeln.Item("2"), DBRowHandler)("name"))
+        Finally
+            Con.SqlExecuteNonQuery("drop table " & T)
+            Con.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ReloadLeavesOutRowsDeletedInTheDatabase()
+        Dim Con = OpenConnection("Abgleich")
+        Dim T = NewTable(Con, "(id integer primary key, name varchar(20))", "(1,'Anna'),(2,'Bernd'),(3,'Carl')")
+        Try
+            Dim Handler As New Kunden With {.TableName = T, .ConnectionName = "Abgleich"}
+            Assert.Equal(3, Handler.Load("").Count)
+            Con.SqlExecuteNonQuery("delete from " & T & " where id = 2")
+            Assert.Equal({"Anna", "Carl"}, Names(Handler.Load("", , True, "name")))
+            Assert.Equal(2, Handler.DBObjects.Count)
+        Finally
+            Con.SqlExecuteNonQuery("drop table " & T)
+            Con.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RowValuesAreConvertedByTheTypeOfTheirColumn()
+        Dim Con = OpenConnection("Werte")
+        Dim T = NewTable(Con, "(id integer primary key, name varchar(10), menge integer, rabatt double precision, seit timestamp, aktiv boolean)",
+                         "(1,'Anna',3,1.5,'2024-01-02',true)")
+        Try
+            Dim Handler As New Kunden With {.TableName = T, .ConnectionName = "Werte"}
+            Dim Row = CType(Handler.Item("1"), DBRowHandler).Row
+
+            ' Numbers are read up to the first character that is not part of one; "" and Nothing store DBNull.
+            DBFunctions.SetRowValue(Row, "menge", "42 Stück")
+            DBFunctions.SetRowValue(Row, "rabatt", "7.5 Prozent")
+            Assert.Equal({42.0, 7.5}, {CDbl(Row("menge")), CDbl(Row("rabatt"))})
+            DBFunctions.SetRowValue(Row, "menge", "")
+            DBFunctions.SetRowValue(Row, "rabatt", Nothing)
+            Assert.Equal({True, True}, {IsDBNull(Row("menge")), IsDBNull(Row("rabatt"))})
+            ' Text is cut to the column's length, then trimmed.
+            DBFunctions.SetRowValue(Row, "name", "Annabella Maria")
+            Assert.Equal("Annabella", Row("name"))
+            DBFunctions.SetRowValue(Row, "seit", #3/4/2025#)
+
+            Dim Kunde As New Kunde
+            For Each Column In {"name", "aktiv", "seit"}
+                DBFunctions.ReadRowValue(Row, Column, Kunde, Column)
+            Next
+            Assert.Equal("Annabella", Kunde.Name)
+            Assert.True(Kunde.Aktiv)
+            Assert.Equal(#3/4/2025#, Kunde.Seit)
+
+            Handler.Update(Row)
+            Assert.Equal("Annabella/-1/2025-03-04", Con.ExecuteSingleCommand("select name || '/' || coalesce(menge, -1) || '/' || cast(seit as date) from " & T))
+        Finally
+            Con.SqlExecuteNonQuery("drop table " & T)
+            Con.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SqlIdentifiersAreCheckedAndCleaned()
+        Assert.Equal("", DBFunctions.CheckValidSQLIdentifier("Kunden"))
+        Assert.Equal("Identifier contains Spaces - This may result in unexpected behaviour!" & vbCrLf &
+                     "Identifier may not start with #!" & vbCrLf, DBFunctions.CheckValidSQLIdentifier("#Neue Kunden"))
+        Assert.Equal("Preis_nettoAErger", DBFunctions.ReplaceInvalidCharacters("Preis netto-Ärger"))
+        Assert.Equal("[Preis netto]", DBFunctions.ReplaceInvalidCharacters("[Preis netto]"))
+    End Sub
+
+    <Fact>
+    Public Sub GridHandlerSavesADeletedRowAndItsRefreshButtonReloads()
+        Dim Con = OpenConnection("Liste")
+        Dim T = NewTable(Con, "(id integer primary key, name varchar(20))", "(1,'Anna'),(2,'Bernd')")
+        Try
+            Using Form As New Form
+                Dim Grid As New DataGridView With {.Dock = DockStyle.Fill}
+                Dim Navigator As New BindingNavigator(True)
+                Dim Save As New ToolStripButton("Speichern")
+                Dim Refresh As New ToolStripButton("Neu laden")
+                Navigator.Items.AddRange({Save, Refresh})
+                Form.Controls.AddRange({Grid, Navigator})
+                Dim Source As New BindingSource
+                Dim Handler As New Kunden With {.TableName = T, .ConnectionName = "Liste"}
+                Dim GridHandler As New TS_GridHandler(Grid, Source, Navigator, Handler, Save, Refresh)
+                Form.Show()
+                GridHandler.Load("", , , "name")
+                ' Mono's grid takes the columns only when bound after the load.
+                Grid.DataSource = Source
+                Application.DoEvents()
+
+                Source.Position = 0
+                Navigator.DeleteItem.PerformClick()
+                Assert.True(Save.Enabled)
+                Save.PerformClick()
+                Assert.False(Save.Enabled)
+                Assert.Equal("Bernd", Con.ExecuteSingleCommand("select string_agg(name, ',') from " & T))
+
+                Con.SqlExecuteNonQuery("insert into " & T & " values (3,'Carl')")
+                Refresh.PerformClick()
+                Application.DoEvents()
+                Assert.Equal({"Bernd", "Carl"}, Handler.Table.Rows.Cast(Of DataRow).Select(Function(R) CStr(R("name"))).ToArray)
+                Assert.Equal({"Bernd", "Carl"}, {Grid.Rows(0).Cells("name").Value, Grid.Rows(1).Cells("name").Value})
+            End Using
+        Finally
+            Con.SqlExecuteNonQuery("drop table " & T)
+            Con.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OdbcConnectionOpensAgainAfterTheServerDroppedIt()
+        Dim Con = OpenConnection("Verbindung")
+        Dim Other As New DBConnection("Verwaltung", "DSN=" & DSN, DBConnection.ConnectionTyps.ODBC, "", "")
+        Try
+            Dim Pid = Con.ExecuteSingleCommand("select pg_backend_pid()")
+            Other.ExecuteSingleCommand("select pg_terminate_backend(" & Pid & ")")
+            Dim Until = Now.AddSeconds(10)
+            While CInt(Other.ExecuteSingleCommand("select count(*) from pg_stat_activity where pid = " & Pid)) > 0 AndAlso Now < Until
+                Thread.Sleep(50)
+            End While
+
+            ' The failed query hands back its error instead of throwing, and the next one opens the connection again.
+            Assert.IsAssignableFrom(Of Exception)(Con.ExecuteSingleCommand("select 1"))
+            Assert.Equal(2, CInt(Con.ExecuteSingleCommand("select 2")))
+        Finally
+            Other.Dispose()
+            Con.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OdbcConnectionWithAWrongPasswordStaysClosedAndKeepsItsError()
+        NewLogWriter()
+        Using Con As New DBConnection("Falsch", "DSN=" & DSN & ";uid=sytetra;pwd=falsch", DBConnection.ConnectionTyps.ODBC, "", "")
+            Assert.False(Con.IsOpen)
+            Assert.Contains("password authentication failed", Con.LastExection.Message)
+            Dim Failed = Assert.Throws(Of Exception)(Sub() Con.SqlExecuteNonQuery("select 1"))
+            Assert.Equal("Error executing DML.", Failed.Message)
+            Assert.NotNull(Failed.InnerException)
+        End Using
+    End Sub
+
+    ''' <summary>SQL Server can't be had here: its CREATE/ALTER statements are built without a server.</summary>
+    <Fact>
+    Public Sub SqlServerCreateAndAlterStatementsAreWrittenInTSql()
+        Using Con As New DBConnection("Bau", "Data Source=sqlserver;Initial Catalog=Agent;Integrated Security=True", DBConnection.ConnectionTyps.SQL, "", "", False)
+            Dim Types = Con.DataTypes
+            Assert.Equal("CREATE TABLE [Orders] ([ID] [int]  IDENTITY(1,1) NOT NULL , [Price] [decimal](10,2) NULL ," & vbNewLine &
+                         "CONSTRAINT [PK_Orders] PRIMARY KEY  CLUSTERED([ID])  ON [PRIMARY] ) ON [PRIMARY]",
+                         Con.CreateTable_Statement("Orders") & "(" & Con.CreateField_Statement("ID", Types(4), 0, True, "1", "1") & ", " &
+                         Con.CreateField_Statement("Price", Types(3), 10, False, "", "") & Con.CreatePrimary_Statement("Orders", {"ID"}))
+            Assert.Equal("ALTER TABLE [Orders] " & vbNewLine & " ADD " & vbNewLine & vbTab & "[Note] [nvarchar](50) NULL , " & vbNewLine & vbTab & "[Qty] [smallint] NULL ",
+                         Con.AlterTable_Statement("Orders", {Con.CreateField_Statement("Note", Types(-9), 50, False, "", ""),
+                                                             Con.CreateField_Statement("Qty", Types(5), 0, False, "", "x")}))
+        End Using
+    End Sub
+End Class
