@@ -53,7 +53,7 @@ Public Class TS_BackgroundWorker
     Private Sub INVOKE_RunWorkerCompleted(ByVal e As RunWorkerCompletedEventArgs)
         Try
             If _ProgressForm IsNot Nothing Then
-                ' Disposing the window ends the ShowDialog call in the tick handler, where IsBusy
+                ' Closing the window ends the ShowDialog call in the tick handler, where IsBusy
                 ' is by then false.
                 _ProgressForm.Close()
                 _ProgressForm.Dispose()

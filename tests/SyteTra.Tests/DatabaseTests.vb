@@ -35,11 +35,25 @@ Public Class DatabaseTests
         Return Con
     End Function
 
+    ''' <summary>Runs SQL with Values as its ODBC parameters (?) and gives the first value of the answer.</summary>
+    Private Shared Function Query(Con As DBConnection, SQL As String, ParamArray Values As Object()) As Object
+        Using Cmd = Con.GetCommand(SQL)
+            For Each Value In Values
+                Dim Parameter = Cmd.CreateParameter()
+                Parameter.Value = Value
+                Cmd.Parameters.Add(Parameter)
+            Next
+            Return Cmd.ExecuteScalar()
+        End Using
+    End Function
+
     ''' <summary>Creates a table of its own for one test and fills it with the given rows.</summary>
-    Private Shared Function NewTable(Con As DBConnection, Columns As String, Rows As String) As String
+    Private Shared Function NewTable(Con As DBConnection, Columns As String, ParamArray Rows As Object()()) As String
         Dim T = "kunden_" & Guid.NewGuid.ToString("N").Substring(0, 8)
         Con.SqlExecuteNonQuery(Con.CreateTable_Statement(T) & Columns)
-        Con.SqlExecuteNonQuery("insert into " & T & " values " & Rows)
+        For Each Row In Rows
+            Query(Con, "insert into " & T & " values (" & String.Join(",", Row.Select(Function(V) "?")) & ")", Row)
+        Next
         Return T
     End Function
 
@@ -50,7 +64,7 @@ Public Class DatabaseTests
     <Fact>
     Public Sub TableHandlerLoadsFindsChangesAndDeletesRowsByKey()
         Dim Con = OpenConnection("Stamm")
-        Dim T = NewTable(Con, "(id integer primary key, name varchar(20))", "(1,'Anna'),(2,'Bernd'),(3,'Carl')")
+        Dim T = NewTable(Con, "(id integer primary key, name varchar(20))", {1, "Anna"}, {2, "Bernd"}, {3, "Carl"})
         Try
             Dim Handler As New Kunden With {.TableName = T, .ConnectionName = "Stamm"}
             Assert.Equal({"Carl", "Bernd"}, Names(Handler.Load("id > 1", , , "name desc")))
@@ -58,7 +72,7 @@ Public Class DatabaseTests
             Dim Bernd As DBRowHandler = Handler.Item("2")
             Bernd("name") = "Berta"
             Bernd.Update()
-            Assert.Equal("Berta", Con.ExecuteSingleCommand("select name from " & T & " where id = 2"))
+            Assert.Equal("Berta", Query(Con, "select name from " & T & " where id = ?", 2))
 
             ' A key that is not loaded gives a new row, which its first Update inserts.
             Dim Dora As DBRowHandler = Handler.Item("9")
@@ -66,10 +80,10 @@ Public Class DatabaseTests
             Dora("id") = 9
             Dora("name") = "Dora"
             Dora.Update()
-            Assert.Equal("Dora", Con.ExecuteSingleCommand("select name from " & T & " where id = 9"))
+            Assert.Equal("Dora", Query(Con, "select name from " & T & " where id = ?", 9))
 
             CType(Handler.Item("3"), DBRowHandler).Delete()
-            Assert.Equal(0, CInt(Con.ExecuteSingleCommand("select count(*) from " & T & " where id = 3")))
+            Assert.Equal(0, CInt(Query(Con, "select count(*) from " & T & " where id = ?", 3)))
 
             ' A handler that is no reference table fetches a key it has not loaded from the database.
             Dim Einzeln As New Kunden With {.TableName = T, .ConnectionName = "Stamm", .IsRefTable = False}
@@ -84,11 +98,11 @@ Public Class DatabaseTests
     <Fact>
     Public Sub ReloadLeavesOutRowsDeletedInTheDatabase()
         Dim Con = OpenConnection("Abgleich")
-        Dim T = NewTable(Con, "(id integer primary key, name varchar(20))", "(1,'Anna'),(2,'Bernd'),(3,'Carl')")
+        Dim T = NewTable(Con, "(id integer primary key, name varchar(20))", {1, "Anna"}, {2, "Bernd"}, {3, "Carl"})
         Try
             Dim Handler As New Kunden With {.TableName = T, .ConnectionName = "Abgleich"}
             Assert.Equal(3, Handler.Load("").Count)
-            Con.SqlExecuteNonQuery("delete from " & T & " where id = 2")
+            Query(Con, "delete from " & T & " where id = ?", 2)
             Assert.Equal({"Anna", "Carl"}, Names(Handler.Load("", , True, "name")))
             Assert.Equal(2, Handler.DBObjects.Count)
         Finally
@@ -101,7 +115,7 @@ Public Class DatabaseTests
     Public Sub RowValuesAreConvertedByTheTypeOfTheirColumn()
         Dim Con = OpenConnection("Werte")
         Dim T = NewTable(Con, "(id integer primary key, name varchar(10), menge integer, rabatt double precision, seit timestamp, aktiv boolean)",
-                         "(1,'Anna',3,1.5,'2024-01-02',true)")
+                         {1, "Anna", 3, 1.5, #1/2/2024#, True})
         Try
             Dim Handler As New Kunden With {.TableName = T, .ConnectionName = "Werte"}
             Dim Row = CType(Handler.Item("1"), DBRowHandler).Row
@@ -146,7 +160,7 @@ Public Class DatabaseTests
     <Fact>
     Public Sub GridHandlerSavesADeletedRowAndItsRefreshButtonReloads()
         Dim Con = OpenConnection("Liste")
-        Dim T = NewTable(Con, "(id integer primary key, name varchar(20))", "(1,'Anna'),(2,'Bernd')")
+        Dim T = NewTable(Con, "(id integer primary key, name varchar(20))", {1, "Anna"}, {2, "Bernd"})
         Try
             Using Form As New Form
                 Dim Grid As New DataGridView With {.Dock = DockStyle.Fill}
@@ -171,7 +185,7 @@ Public Class DatabaseTests
                 Assert.False(Save.Enabled)
                 Assert.Equal("Bernd", Con.ExecuteSingleCommand("select string_agg(name, ',') from " & T))
 
-                Con.SqlExecuteNonQuery("insert into " & T & " values (3,'Carl')")
+                Query(Con, "insert into " & T & " values (?, ?)", 3, "Carl")
                 Refresh.PerformClick()
                 Application.DoEvents()
                 Assert.Equal({"Bernd", "Carl"}, Handler.Table.Rows.Cast(Of DataRow).Select(Function(R) CStr(R("name"))).ToArray)
@@ -189,9 +203,9 @@ Public Class DatabaseTests
         Dim Other As New DBConnection("Verwaltung", "DSN=" & DSN, DBConnection.ConnectionTyps.ODBC, "", "")
         Try
             Dim Pid = Con.ExecuteSingleCommand("select pg_backend_pid()")
-            Other.ExecuteSingleCommand("select pg_terminate_backend(" & Pid & ")")
+            Query(Other, "select pg_terminate_backend(?)", Pid)
             Dim Until = Now.AddSeconds(10)
-            While CInt(Other.ExecuteSingleCommand("select count(*) from pg_stat_activity where pid = " & Pid)) > 0 AndAlso Now < Until
+            While CInt(Query(Other, "select count(*) from pg_stat_activity where pid = ?", Pid)) > 0 AndAlso Now < Until
                 Thread.Sleep(50)
             End While
 

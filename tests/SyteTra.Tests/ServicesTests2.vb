@@ -336,7 +336,7 @@ Public Class ServicesTests2
             Proxy.Stop()
         End Try
 
-        ' Off Windows the SRV lookup finds nothing, and the agent panel takes its configured server.
+        ' Off Windows the SRV lookup finds nothing (dnsapi's stand-in) instead of throwing.
         Assert.Empty(Dns.GetSrvRecords("_tsserver._tcp.example.org"))
     End Sub
 #End Region
