@@ -1,6 +1,5 @@
 namespace Com.Garlabex.Asn1.Runtime {
     using System;
-    using System.IO;
 
     /// <summary>
     /// BER decode buffer over one message. Mark/Reset return to a position, PeekTag reads a tag
@@ -17,12 +16,6 @@ namespace Com.Garlabex.Asn1.Runtime {
             if (data == null)
                 throw new ArgumentNullException("data");
             mData = data;
-        }
-
-        public Asn1BerDecodeBuffer(Stream stream) {
-            MemoryStream ms = new MemoryStream();
-            stream.CopyTo(ms);
-            mData = ms.ToArray();
         }
 
         /// <summary>Bytes read so far.</summary>
@@ -149,12 +142,9 @@ namespace Com.Garlabex.Asn1.Runtime {
             }
             if (!tag.IsConstructed)
                 throw new Asn1InvalidLengthException("Indefinite length on a primitive element");
-            while (!(Available >= 2 && mData[mOffset] == 0 && mData[mOffset + 1] == 0)) {
-                if (Available == 0)
-                    throw new Asn1EndOfBufferException(this);
+            while (!AtEOC())
                 SkipElement();
-            }
-            mOffset += 2;
+            Skip(2);
         }
 
         /// <summary>Hex dump of the message.</summary>
@@ -204,10 +194,6 @@ namespace Com.Garlabex.Asn1.Runtime {
             if (!implicitTag)
                 mBuffer.Reset();
             return true;
-        }
-
-        public bool MatchElemTag(Asn1Tag tag, IntHolder elemLen, bool implicitTag) {
-            return MatchElemTag(tag.mClass, tag.mForm, tag.mIDCode, elemLen, implicitTag);
         }
     }
 }

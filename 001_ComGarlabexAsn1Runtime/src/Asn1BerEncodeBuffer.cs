@@ -1,6 +1,5 @@
 namespace Com.Garlabex.Asn1.Runtime {
     using System;
-    using System.IO;
     using System.Text;
 
     /// <summary>
@@ -113,10 +112,6 @@ namespace Com.Garlabex.Asn1.Runtime {
         public int EncodeTagAndLength(short tagClass, short form, int idCode, int len) {
             int count = EncodeLength(len);
             return count + EncodeTag(tagClass, form, idCode);
-        }
-
-        public void Write(Stream stream) {
-            stream.Write(mData, mByteIndex, MsgLength);
         }
 
         /// <summary>Hex dump of the message.</summary>

@@ -30,14 +30,5 @@ namespace Com.Garlabex.Asn1.Runtime {
                 EncodeTagAndLength(tag, data.Length);
             Write(data);
         }
-
-        /// <summary>Writes a value.</summary>
-        public void Encode(Asn1Type value, bool explicitTagging) {
-            value.Encode(this, explicitTagging);
-        }
-
-        public void Flush() {
-            mStream.Flush();
-        }
     }
 }

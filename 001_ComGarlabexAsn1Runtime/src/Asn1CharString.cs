@@ -45,10 +45,6 @@ namespace Com.Garlabex.Asn1.Runtime {
             return Encode(buffer, explicitTagging, new Asn1Tag(Asn1Tag.UNIV, Asn1Tag.PRIM, mStringType));
         }
 
-        public override void Encode(Asn1BerOutputStream outs, bool explicitTagging) {
-            outs.EncodeCharString(mValue, explicitTagging, new Asn1Tag(Asn1Tag.UNIV, Asn1Tag.PRIM, mStringType));
-        }
-
         public override bool Equals(object obj) {
             Asn1CharString other = obj as Asn1CharString;
             return other != null && other.GetType() == GetType() && other.mValue == mValue;

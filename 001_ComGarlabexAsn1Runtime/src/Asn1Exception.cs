@@ -3,9 +3,7 @@ namespace Com.Garlabex.Asn1.Runtime {
 
     /// <summary>Base of the errors the runtime throws while encoding or decoding.</summary>
     public class Asn1Exception : Exception {
-        public Asn1Exception() : base("ASN.1 error") {}
         public Asn1Exception(string message) : base(message) {}
-        public Asn1Exception(string message, Exception inner) : base(message, inner) {}
 
         protected static string Where(Asn1BerDecodeBuffer buffer) {
             return buffer == null ? "" : " (offset " + buffer.ByteCount + ")";
@@ -16,8 +14,6 @@ namespace Com.Garlabex.Asn1.Runtime {
     public class Asn1MissingRequiredException : Asn1Exception {
         public Asn1MissingRequiredException(Asn1BerDecodeBuffer buffer)
             : base("Missing required element" + Where(buffer)) {}
-        public Asn1MissingRequiredException(string elemName)
-            : base("Missing required element " + elemName) {}
     }
 
     /// <summary>A CHOICE holds no option, or the tag read fits none of its options.</summary>

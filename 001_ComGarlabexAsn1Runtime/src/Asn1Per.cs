@@ -38,11 +38,6 @@ namespace Com.Garlabex.Asn1.Runtime {
         /// <summary>Called with each finished octet.</summary>
         public event Action<byte> OctetCompleted;
 
-        /// <summary>Number of bits encoded so far.</summary>
-        public int BitCount {
-            get { return mBitCount; }
-        }
-
         /// <summary>Number of complete octets so far.</summary>
         public int ByteCount {
             get { return mBitCount / 8; }
@@ -58,16 +53,10 @@ namespace Com.Garlabex.Asn1.Runtime {
 
         /// <summary>Writes the low nbits of value; records them under name when tracing.</summary>
         public void EncodeBits(long value, int nbits, string name) {
-            if (nbits < 0 || nbits > 64)
-                throw new Asn1Exception("Invalid bit count " + nbits);
             if (name != null && mTraceHandler != null && mTraceHandler.mBitFieldList != null)
                 mTraceHandler.mBitFieldList.Add(new Asn1PerBitField(name, mBitCount, nbits));
             for (int i = nbits - 1; i >= 0; i--)
                 EncodeBit(((value >> i) & 1) != 0);
-        }
-
-        public void EncodeBits(long value, int nbits) {
-            EncodeBits(value, nbits, null);
         }
 
         private void EncodeBit(bool bit) {

@@ -58,11 +58,5 @@ namespace Com.Garlabex.Asn1.Runtime {
     /// <summary>Holds an int passed by reference (element lengths while decoding).</summary>
     public class IntHolder {
         public int mValue;
-
-        public IntHolder() {}
-
-        public IntHolder(int value) {
-            mValue = value;
-        }
     }
 }

@@ -53,10 +53,6 @@ namespace Com.Garlabex.Asn1.Runtime {
             return len;
         }
 
-        public int MatchTag(Asn1BerDecodeBuffer buffer, short tagClass, short form, int idCode) {
-            return MatchTag(buffer, new Asn1Tag(tagClass, form, idCode));
-        }
-
         /// <summary>Length of the contents: read from the tag when explicit, else as given.</summary>
         protected int ContentLength(Asn1BerDecodeBuffer buffer, bool explicitTagging, int implicitLength, Asn1Tag tag) {
             int len = explicitTagging ? MatchTag(buffer, tag) : implicitLength;
@@ -121,11 +117,7 @@ namespace Com.Garlabex.Asn1.Runtime {
 
         public override bool Equals(object obj) {
             Asn1Integer other = obj as Asn1Integer;
-            if (other != null)
-                return mValue == other.mValue;
-            if (obj is long || obj is int || obj is short || obj is byte)
-                return mValue == Convert.ToInt64(obj);
-            return false;
+            return other != null && other.mValue == mValue;
         }
 
         public override int GetHashCode() {
@@ -298,8 +290,6 @@ namespace Com.Garlabex.Asn1.Runtime {
     [Serializable()]
     public class Asn1OpenType : Asn1OctetString {
         public Asn1OpenType() {}
-
-        public Asn1OpenType(byte[] data) : base(data) {}
 
         /// <summary>
         /// Takes the message encoded in the buffer and empties the buffer, so it can encode the

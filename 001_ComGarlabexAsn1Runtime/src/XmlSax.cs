@@ -1,5 +1,4 @@
 namespace Com.Garlabex.Asn1.Runtime {
-    using System.IO;
     using System.Xml;
 
     /// <summary>Receives the content events of a SAX parse.</summary>
@@ -31,34 +30,13 @@ namespace Com.Garlabex.Asn1.Runtime {
 
     /// <summary>Where in the document a SAX event comes from.</summary>
     public interface XmlSaxLocator {
-        int LineNumber { get; }
-        int ColumnNumber { get; }
-        string PublicId { get; }
-        string SystemId { get; }
     }
 
     /// <summary>The attributes of an element in a SAX StartElement event.</summary>
     public interface XmlAttributes {
-        int Length { get; }
-        string GetQName(int index);
-        string GetValue(int index);
-        string GetValue(string qName);
     }
 
     /// <summary>An input document of a SAX parse.</summary>
     public class XmlSource {
-        public Stream ByteStream;
-        public TextReader CharacterStream;
-        public string SystemId;
-
-        public XmlSource() {}
-
-        public XmlSource(Stream stream) {
-            ByteStream = stream;
-        }
-
-        public XmlSource(string systemId) {
-            SystemId = systemId;
-        }
     }
 }

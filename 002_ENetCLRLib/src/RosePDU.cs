@@ -54,10 +54,6 @@ namespace ENetCLRLib
             SetElement(_RETURNERRORPDU, value);
         }
 
-        public void Set_rejectPDU(RejectPDU value) {
-            SetElement(_REJECTPDU, value);
-        }
-
         /// <summary>
         /// The option is set before its contents are decoded, so ChoiceID tells which kind of
         /// message failed to decode.
@@ -250,12 +246,6 @@ namespace ENetCLRLib
             SetKey(_SimpleROSEValues._rtkey);
         }
 
-        public ReturnErrorPDU(InvokeIDType invokeID_, Asn1Integer errorValue_, Asn1OpenType parameter_) : this() {
-            invokeID = invokeID_;
-            errorValue = errorValue_;
-            parameter = parameter_;
-        }
-
         public override void Init() {
             invokeID = null;
             errorValue = null;
@@ -307,10 +297,6 @@ namespace ENetCLRLib
         public ReturnResultProblem() {
             SetKey(_SimpleROSEValues._rtkey);
         }
-
-        public ReturnResultProblem(long value_) : base(value_) {
-            SetKey(_SimpleROSEValues._rtkey);
-        }
     }
 
     /// <summary>
@@ -326,10 +312,6 @@ namespace ENetCLRLib
         public const int mistypedParameter = 4;
 
         public ReturnErrorProblem() {
-            SetKey(_SimpleROSEValues._rtkey);
-        }
-
-        public ReturnErrorProblem(long value_) : base(value_) {
             SetKey(_SimpleROSEValues._rtkey);
         }
     }

@@ -32,7 +32,6 @@ namespace ENetCLRLib
     /// <summary>The options of RejectPDU_invokedID.</summary>
     public enum E_INVOKEPROBLEM
     {
-        INVOKEIDTYPE = RejectPDU_invokedID._INVOKEIDTYPE,
-        ANULL = RejectPDU_invokedID._ANULL
+        INVOKEIDTYPE = RejectPDU_invokedID._INVOKEIDTYPE
     }
 }

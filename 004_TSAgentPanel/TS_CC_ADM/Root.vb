@@ -51,10 +51,7 @@ Namespace TK
         ''' <summary>Whether the panel itself answers ACD calls offered to the line.</summary>
         Public Shared HandleIncommincACDCalls As Boolean
 
-        Public ReadOnly Form As Form
-
         Public Sub New(ByVal Form As Form, ByVal TK_Setting As SyteTra.TK.I_TKSetting)
-            Me.Form = Form
             CTI = New SyteTra.TK.TAPI.T_Line(TK_Setting)
             Current_Handler = Me
         End Sub

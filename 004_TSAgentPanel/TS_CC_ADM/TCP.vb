@@ -11,8 +11,7 @@ Public Class TCP_Agent_Sender
 
     ''' <summary>Sends one command line to the server; False without a connection.</summary>
     Public Shared Function Send(ByVal Command As String) As Boolean
-        If TCP Is Nothing OrElse TCP.Client Is Nothing OrElse Not TCP.Client.IsConnected Then Return False
-        Return TCP.Client.Send(Command)
+        Return TCP IsNot Nothing AndAlso TCP.RTS.Send(Command)
     End Function
 End Class
 

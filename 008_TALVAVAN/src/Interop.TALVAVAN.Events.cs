@@ -5,6 +5,26 @@ namespace TALVAVAN
 {
     using System.Runtime.InteropServices;
 
+    // Dispose's cleanup, the same for every provider below: unadvises every sink still connected and
+    // lets go of the connection point. Each provider's Finalize hands in its fields under its own lock.
+    internal static class EventProviderCleanup
+    {
+        internal static void Release(System.Runtime.InteropServices.ComTypes.IConnectionPoint connectionPoint, System.Collections.ArrayList sinks, System.Func<object, int> cookie)
+        {
+            if (connectionPoint == null)
+                return;
+            try
+            {
+                foreach (object sink in sinks)
+                    connectionPoint.Unadvise(cookie(sink));
+                Marshal.ReleaseComObject(connectionPoint);
+            }
+            catch (System.Exception)
+            {
+            }
+        }
+    }
+
     [ComEventInterface(typeof(IAgentPhoneEvents), typeof(IAgentPhoneEvents_EventProvider))]
     [TypeLibType(TypeLibTypeFlags.FHidden)]
     [ComVisible(false)]
@@ -65,25 +85,11 @@ namespace TALVAVAN
         event IAgentPhoneEvents_OnMonitorStopAgentEventHandler IAgentPhoneEvents_Event.OnMonitorStopAgent { add { add_OnMonitorStopAgent(value); } remove { remove_OnMonitorStopAgent(value); } }
         event IAgentPhoneEvents_OnMonitorEndedAgentEventHandler IAgentPhoneEvents_Event.OnMonitorEndedAgent { add { add_OnMonitorEndedAgent(value); } remove { remove_OnMonitorEndedAgent(value); } }
 
-        // Dispose's cleanup: unadvises every sink still connected and lets go of the connection point.
+        // Dispose's cleanup (see EventProviderCleanup).
         private void Finalize()
         {
-            System.Threading.Monitor.Enter(this);
-            try
-            {
-                if (m_ConnectionPoint == null)
-                    return;
-                foreach (IAgentPhoneEvents_SinkHelper sink in m_aEventSinkHelpers)
-                    m_ConnectionPoint.Unadvise(sink.m_dwCookie);
-                Marshal.ReleaseComObject(m_ConnectionPoint);
-            }
-            catch (System.Exception)
-            {
-            }
-            finally
-            {
-                System.Threading.Monitor.Exit(this);
-            }
+            lock (this)
+                EventProviderCleanup.Release(m_ConnectionPoint, m_aEventSinkHelpers, sink => ((IAgentPhoneEvents_SinkHelper)sink).m_dwCookie);
         }
     }
 
@@ -105,25 +111,11 @@ namespace TALVAVAN
         event IApplicationEvents_OnVisibleEventHandler IApplicationEvents_Event.OnVisible { add { add_OnVisible(value); } remove { remove_OnVisible(value); } }
         event IApplicationEvents_OnNewLanguageSetEventHandler IApplicationEvents_Event.OnNewLanguageSet { add { add_OnNewLanguageSet(value); } remove { remove_OnNewLanguageSet(value); } }
 
-        // Dispose's cleanup: unadvises every sink still connected and lets go of the connection point.
+        // Dispose's cleanup (see EventProviderCleanup).
         private void Finalize()
         {
-            System.Threading.Monitor.Enter(this);
-            try
-            {
-                if (m_ConnectionPoint == null)
-                    return;
-                foreach (IApplicationEvents_SinkHelper sink in m_aEventSinkHelpers)
-                    m_ConnectionPoint.Unadvise(sink.m_dwCookie);
-                Marshal.ReleaseComObject(m_ConnectionPoint);
-            }
-            catch (System.Exception)
-            {
-            }
-            finally
-            {
-                System.Threading.Monitor.Exit(this);
-            }
+            lock (this)
+                EventProviderCleanup.Release(m_ConnectionPoint, m_aEventSinkHelpers, sink => ((IApplicationEvents_SinkHelper)sink).m_dwCookie);
         }
     }
 
@@ -145,25 +137,11 @@ namespace TALVAVAN
         event ICCAOleServEvents_OnServersStatusEventHandler ICCAOleServEvents_Event.OnServersStatus { add { add_OnServersStatus(value); } remove { remove_OnServersStatus(value); } }
         event ICCAOleServEvents_OnXDelayEventHandler ICCAOleServEvents_Event.OnXDelay { add { add_OnXDelay(value); } remove { remove_OnXDelay(value); } }
 
-        // Dispose's cleanup: unadvises every sink still connected and lets go of the connection point.
+        // Dispose's cleanup (see EventProviderCleanup).
         private void Finalize()
         {
-            System.Threading.Monitor.Enter(this);
-            try
-            {
-                if (m_ConnectionPoint == null)
-                    return;
-                foreach (ICCAOleServEvents_SinkHelper sink in m_aEventSinkHelpers)
-                    m_ConnectionPoint.Unadvise(sink.m_dwCookie);
-                Marshal.ReleaseComObject(m_ConnectionPoint);
-            }
-            catch (System.Exception)
-            {
-            }
-            finally
-            {
-                System.Threading.Monitor.Exit(this);
-            }
+            lock (this)
+                EventProviderCleanup.Release(m_ConnectionPoint, m_aEventSinkHelpers, sink => ((ICCAOleServEvents_SinkHelper)sink).m_dwCookie);
         }
     }
 
@@ -185,25 +163,11 @@ namespace TALVAVAN
         event IHistoricEvents_OnHistoDeleteItemEventHandler IHistoricEvents_Event.OnHistoDeleteItem { add { add_OnHistoDeleteItem(value); } remove { remove_OnHistoDeleteItem(value); } }
         event IHistoricEvents_OnRequestStatusEventHandler IHistoricEvents_Event.OnRequestStatus { add { add_OnRequestStatus(value); } remove { remove_OnRequestStatus(value); } }
 
-        // Dispose's cleanup: unadvises every sink still connected and lets go of the connection point.
+        // Dispose's cleanup (see EventProviderCleanup).
         private void Finalize()
         {
-            System.Threading.Monitor.Enter(this);
-            try
-            {
-                if (m_ConnectionPoint == null)
-                    return;
-                foreach (IHistoricEvents_SinkHelper sink in m_aEventSinkHelpers)
-                    m_ConnectionPoint.Unadvise(sink.m_dwCookie);
-                Marshal.ReleaseComObject(m_ConnectionPoint);
-            }
-            catch (System.Exception)
-            {
-            }
-            finally
-            {
-                System.Threading.Monitor.Exit(this);
-            }
+            lock (this)
+                EventProviderCleanup.Release(m_ConnectionPoint, m_aEventSinkHelpers, sink => ((IHistoricEvents_SinkHelper)sink).m_dwCookie);
         }
     }
 
@@ -221,25 +185,11 @@ namespace TALVAVAN
         event INiceRecorderEvents_OnNiceStartRecordPossibleEventHandler INiceRecorderEvents_Event.OnNiceStartRecordPossible { add { add_OnNiceStartRecordPossible(value); } remove { remove_OnNiceStartRecordPossible(value); } }
         event INiceRecorderEvents_OnNiceStopRecordPossibleEventHandler INiceRecorderEvents_Event.OnNiceStopRecordPossible { add { add_OnNiceStopRecordPossible(value); } remove { remove_OnNiceStopRecordPossible(value); } }
 
-        // Dispose's cleanup: unadvises every sink still connected and lets go of the connection point.
+        // Dispose's cleanup (see EventProviderCleanup).
         private void Finalize()
         {
-            System.Threading.Monitor.Enter(this);
-            try
-            {
-                if (m_ConnectionPoint == null)
-                    return;
-                foreach (INiceRecorderEvents_SinkHelper sink in m_aEventSinkHelpers)
-                    m_ConnectionPoint.Unadvise(sink.m_dwCookie);
-                Marshal.ReleaseComObject(m_ConnectionPoint);
-            }
-            catch (System.Exception)
-            {
-            }
-            finally
-            {
-                System.Threading.Monitor.Exit(this);
-            }
+            lock (this)
+                EventProviderCleanup.Release(m_ConnectionPoint, m_aEventSinkHelpers, sink => ((INiceRecorderEvents_SinkHelper)sink).m_dwCookie);
         }
     }
 
@@ -255,25 +205,11 @@ namespace TALVAVAN
     {
         event IStatisticsEvents_OnPropertyChangesEventHandler IStatisticsEvents_Event.OnPropertyChanges { add { add_OnPropertyChanges(value); } remove { remove_OnPropertyChanges(value); } }
 
-        // Dispose's cleanup: unadvises every sink still connected and lets go of the connection point.
+        // Dispose's cleanup (see EventProviderCleanup).
         private void Finalize()
         {
-            System.Threading.Monitor.Enter(this);
-            try
-            {
-                if (m_ConnectionPoint == null)
-                    return;
-                foreach (IStatisticsEvents_SinkHelper sink in m_aEventSinkHelpers)
-                    m_ConnectionPoint.Unadvise(sink.m_dwCookie);
-                Marshal.ReleaseComObject(m_ConnectionPoint);
-            }
-            catch (System.Exception)
-            {
-            }
-            finally
-            {
-                System.Threading.Monitor.Exit(this);
-            }
+            lock (this)
+                EventProviderCleanup.Release(m_ConnectionPoint, m_aEventSinkHelpers, sink => ((IStatisticsEvents_SinkHelper)sink).m_dwCookie);
         }
     }
 
@@ -289,25 +225,11 @@ namespace TALVAVAN
     {
         event ITeamStatisticsEvents_OnPropertyChangesEventHandler ITeamStatisticsEvents_Event.OnPropertyChanges { add { add_OnPropertyChanges(value); } remove { remove_OnPropertyChanges(value); } }
 
-        // Dispose's cleanup: unadvises every sink still connected and lets go of the connection point.
+        // Dispose's cleanup (see EventProviderCleanup).
         private void Finalize()
         {
-            System.Threading.Monitor.Enter(this);
-            try
-            {
-                if (m_ConnectionPoint == null)
-                    return;
-                foreach (ITeamStatisticsEvents_SinkHelper sink in m_aEventSinkHelpers)
-                    m_ConnectionPoint.Unadvise(sink.m_dwCookie);
-                Marshal.ReleaseComObject(m_ConnectionPoint);
-            }
-            catch (System.Exception)
-            {
-            }
-            finally
-            {
-                System.Threading.Monitor.Exit(this);
-            }
+            lock (this)
+                EventProviderCleanup.Release(m_ConnectionPoint, m_aEventSinkHelpers, sink => ((ITeamStatisticsEvents_SinkHelper)sink).m_dwCookie);
         }
     }
 
@@ -323,25 +245,11 @@ namespace TALVAVAN
     {
         event IAgentStatisticsEvents_OnStatisticsEventHandler IAgentStatisticsEvents_Event.OnStatistics { add { add_OnStatistics(value); } remove { remove_OnStatistics(value); } }
 
-        // Dispose's cleanup: unadvises every sink still connected and lets go of the connection point.
+        // Dispose's cleanup (see EventProviderCleanup).
         private void Finalize()
         {
-            System.Threading.Monitor.Enter(this);
-            try
-            {
-                if (m_ConnectionPoint == null)
-                    return;
-                foreach (IAgentStatisticsEvents_SinkHelper sink in m_aEventSinkHelpers)
-                    m_ConnectionPoint.Unadvise(sink.m_dwCookie);
-                Marshal.ReleaseComObject(m_ConnectionPoint);
-            }
-            catch (System.Exception)
-            {
-            }
-            finally
-            {
-                System.Threading.Monitor.Exit(this);
-            }
+            lock (this)
+                EventProviderCleanup.Release(m_ConnectionPoint, m_aEventSinkHelpers, sink => ((IAgentStatisticsEvents_SinkHelper)sink).m_dwCookie);
         }
     }
 

@@ -6,37 +6,19 @@
 Public Class DragAndDropListView
     Inherits ListView
 
-    Private _AllowReorder As Boolean = False
-    Public Property AllowReorder As Boolean
-        Get
-            Return _AllowReorder
-        End Get
-        Set(value As Boolean)
-            _AllowReorder = value
-        End Set
-    End Property
-
-    Private _LineColor As Color = Color.Red
-    Public Property LineColor As Color
-        Get
-            Return _LineColor
-        End Get
-        Set(value As Color)
-            _LineColor = value
-        End Set
-    End Property
+    Public Property AllowReorder As Boolean = False
+    Public Property LineColor As Color = Color.Red
 
     Private _InsertIndex As Integer = -1
 
     Private Class DragItems
-        Public Source As DragAndDropListView
         Public Items As New List(Of ListViewItem)
     End Class
 
     Protected Overrides Sub OnItemDrag(e As ItemDragEventArgs)
         MyBase.OnItemDrag(e)
         If Not AllowReorder OrElse SelectedItems.Count = 0 Then Exit Sub
-        Dim Data As New DragItems With {.Source = Me}
+        Dim Data As New DragItems
         For Each Item As ListViewItem In SelectedItems
             Data.Items.Add(Item)
         Next

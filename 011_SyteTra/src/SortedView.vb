@@ -8,7 +8,6 @@ Public Class SortedView
     Inherits BindingList(Of Object)
 
     Private _List As IList
-    Private _Adding As Boolean
 
     Public Sub New(ByVal List As IList)
         _List = List
@@ -26,7 +25,7 @@ Public Class SortedView
         If Items.Count = 0 Then Exit Sub
         Dim Prop As PropertyDescriptor = TypeDescriptor.GetProperties(Items(0)).Find(PropertyName, True)
         If Prop Is Nothing Then Exit Sub
-        Dim Sorted As List(Of Object) = Items.OrderBy(Function(i) Prop.GetValue(i), Comparer(Of Object).Create(Function(a, b) Comparer.Default.Compare(a, b))).ToList
+        Dim Sorted As List(Of Object) = Items.OrderBy(Function(i) Prop.GetValue(i)).ToList
         If Direction = ListSortDirection.Descending Then Sorted.Reverse()
         Items.Clear()
         For Each Item As Object In Sorted
@@ -36,18 +35,13 @@ Public Class SortedView
     End Sub
 
     Protected Overrides Function AddNewCore() As Object
-        _Adding = True
-        Try
-            Dim Item As Object = CType(_List, IBindingList).AddNew()
-            Add(Item)
-            Return Item
-        Finally
-            _Adding = False
-        End Try
+        Dim Item As Object = CType(_List, IBindingList).AddNew()
+        Add(Item)
+        Return Item
     End Function
 
     Protected Overrides Sub InsertItem(index As Integer, item As Object)
-        If Not _Adding AndAlso Not _List.Contains(item) Then _List.Add(item)
+        If Not _List.Contains(item) Then _List.Add(item)
         MyBase.InsertItem(index, item)
     End Sub
 

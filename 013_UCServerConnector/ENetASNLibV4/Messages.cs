@@ -215,8 +215,6 @@ namespace ENetASNLibV4
     {
         static readonly Type[] T = { typeof(Asn1UTF8String) };
         protected override Type[] Alternatives => T;
-        public AsnAdminLoginArgument_adminPassword() { }
-        public AsnAdminLoginArgument_adminPassword(byte id, Asn1Type e) : base(id, e) { }
         public void Set_u8sAdminPassword(Asn1UTF8String v) { SetElement(1, v); }
     }
     public class AsnAdminLoginResult : AsnSeq
@@ -313,8 +311,6 @@ namespace ENetASNLibV4
     {
         static readonly Type[] T = { typeof(AsnAuthenticationSimple), typeof(AsnAuthenticationSimpleCrypt), typeof(AsnAuthenticationWinuser) };
         protected override Type[] Alternatives => T;
-        public AsnAuthenticationChoice() { }
-        public AsnAuthenticationChoice(byte id, Asn1Type e) : base(id, e) { }
         public void Set_simple(AsnAuthenticationSimple v) { SetElement(1, v); }
         public void Set_simplecrypt(AsnAuthenticationSimpleCrypt v) { SetElement(2, v); }
         public void Set_winuser(AsnAuthenticationWinuser v) { SetElement(3, v); }
@@ -813,7 +809,6 @@ namespace ENetASNLibV4
         public AsnDeleteJournalEntriesArgument(params object[] a) : base(a) { }
     }
     public class AsnDeleteJournalEntriesResult : AsnSeq { public AsnDeleteJournalEntriesResult(params object[] a) : base(a) { } }
-    public class AsnEvent : AsnSeq { public AsnEvent(params object[] a) : base(a) { } }
     public class AsnFindContactsArgument : AsnSeq
     {
         public AsnNetDatabaseFindOptions findOptions;
@@ -1002,7 +997,6 @@ namespace ENetASNLibV4
     public class AsnGroupProfileList : AsnList<AsnGroupProfile> { public AsnGroupProfileList(params object[] a) : base(a) { } }
     public class AsnIntegerPair : AsnSeq { public Asn1Integer key; public Asn1Integer value_; public AsnIntegerPair(params object[] a) : base(a) { } }
     public class AsnIntegerPairList : AsnList<AsnIntegerPair> { public AsnIntegerPairList(params object[] a) : base(a) { } }
-    public class AsnInvoke : AsnSeq { public AsnInvoke(params object[] a) : base(a) { } }
     public class AsnJournalEntryChangedArgument : AsnSeq
     {
         public Asn1Integer iFlags; public AsnNetDatabaseJournal journalEntry; public AsnOptionalParameters optionalParams;
@@ -1252,10 +1246,7 @@ namespace ENetASNLibV4
     {
         static readonly Type[] T = { typeof(Asn1Integer), typeof(Asn1OctetString), typeof(Asn1UTF8String) };
         protected override Type[] Alternatives => T;
-        public AsnOptionalParamChoice() { }
-        public AsnOptionalParamChoice(byte id, Asn1Type e) : base(id, e) { }
         public void Set_integerdata(Asn1Integer v) { SetElement(1, v); }
-        public void Set_binarydata(Asn1OctetString v) { SetElement(2, v); }
         public void Set_stringdata(Asn1UTF8String v) { SetElement(3, v); }
     }
     public class AsnOptionalParameters : AsnList<AsnOptionalParam> { public AsnOptionalParameters(params object[] a) : base(a) { } }

@@ -8,7 +8,6 @@ Imports ClosedXML.Excel
 Namespace Microsoft.Office.Interop.Excel
     Public Enum XlSearchDirection
         xlNext = 1
-        xlPrevious = 2
     End Enum
 
     Public Class Application
@@ -57,7 +56,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         Default Public ReadOnly Property Worksheets(Index As Object) As Object
             Get
-                Return New Worksheet(Me, If(TypeOf Index Is String, Book.Worksheet(CStr(Index)), Book.Worksheet(CInt(Index))))
+                Return New Worksheet(Me, Book.Worksheet(CInt(Index)))
             End Get
         End Property
 
@@ -99,7 +98,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public ReadOnly Property HPageBreaks As New HPageBreaks(Me)
 
         ''' <summary>A whole column or whole rows reach as far as the sheet is used.</summary>
-        Public Function Range(Cell1 As Object, Optional Cell2 As Object = Nothing) As Range
+        Public Function Range(Cell1 As Object) As Range
             Dim ref = CStr(Cell1).TrimStart("="c)
             If ref.Contains("!") Then ref = ref.Substring(ref.LastIndexOf("!") + 1)
             ref = ref.Replace("$", "")
@@ -113,8 +112,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Function
 
         Public Function Rows(Index As Object) As Range
-            Dim spec = CStr(Index)
-            Return Range(If(spec.Contains(":"), spec, spec & ":" & spec))
+            Return Range(Index)
         End Function
 
         ''' <summary>Copies the sheet into a new workbook, which becomes the active one.</summary>
@@ -125,7 +123,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Sub
 
         ''' <summary>Pastes the clipboard at Destination, or at the selection without one.</summary>
-        Public Sub Paste(Optional Destination As Object = Nothing, Optional Link As Object = Nothing)
+        Public Sub Paste(Optional Destination As Object = Nothing)
             Dim target = CType(If(Destination, Parent.App.Selection), Range)
             Parent.App.Clipboard.Cells.CopyTo(target.Cells.FirstCell())
         End Sub
@@ -167,10 +165,7 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        Public Property Value As Object
-            Get
-                Return Cells.FirstCell().Value.ToString()
-            End Get
+        Public WriteOnly Property Value As Object
             Set(value As Object)
                 Cells.FirstCell().Value = If(value Is Nothing, "", value.ToString())
             End Set
@@ -180,17 +175,12 @@ Namespace Microsoft.Office.Interop.Excel
         Public Function Find(What As Object, Optional After As Object = Nothing, Optional LookIn As Object = Nothing, Optional LookAt As Object = Nothing, Optional SearchOrder As Object = Nothing, Optional SearchDirection As XlSearchDirection = XlSearchDirection.xlNext, Optional MatchCase As Object = Nothing, Optional MatchByte As Object = Nothing) As Range
             Dim comparison = If(MatchCase IsNot Nothing AndAlso CBool(MatchCase), StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)
             Dim cells = Me.Cells.CellsUsed().ToList()
-            If SearchDirection = XlSearchDirection.xlPrevious Then cells.Reverse()
             Dim found = cells.FirstOrDefault(Function(c) c.Value.ToString().IndexOf(CStr(What), comparison) >= 0)
             Return If(found Is Nothing, Nothing, New Range(sheet, found.AsRange()))
         End Function
 
-        Public Sub Copy(Optional Destination As Object = Nothing)
-            If Destination Is Nothing Then
-                sheet.Parent.App.Clipboard = Me
-            Else
-                Cells.CopyTo(CType(Destination, Range).Cells.FirstCell())
-            End If
+        Public Sub Copy()
+            sheet.Parent.App.Clipboard = Me
         End Sub
 
         Public Sub [Select]()

@@ -96,8 +96,7 @@ Namespace Microsoft.Exchange.WebServices.Data
                 If Not items.TryGetValue(item.Id.UniqueId, stored) Then Throw New InvalidOperationException("The specified object was not found in the store.")
             End SyncLock
             ' A requested property the item has no value for is loaded as empty.
-            Dim names = If(propertySet.Base = BasePropertySet.FirstClassProperties, stored.Item.Values.Keys, Enumerable.Empty(Of String)).Concat(propertySet.Properties.Select(Function(p) p.Name))
-            For Each name In names.ToList()
+            For Each name In propertySet.Properties.Select(Function(p) p.Name)
                 Dim value As Object = Nothing
                 stored.Item.Values.TryGetValue(name, value)
                 item.Values(name) = value
@@ -110,8 +109,8 @@ Namespace Microsoft.Exchange.WebServices.Data
                 found = items.Values.Where(Function(s) s.Folder = folder).Select(Function(s) s.Item).ToList()
             End SyncLock
             For Each order In view.OrderBy.AsEnumerable().Reverse()
-                Dim key = Function(i As Item) If(i.Values.ContainsKey(order.Item1.Name), CStr(i.Values(order.Item1.Name)), "")
-                found = If(order.Item2 = SortDirection.Ascending, found.OrderBy(key), found.OrderByDescending(key)).ToList()
+                Dim key = Function(i As Item) If(i.Values.ContainsKey(order.Name), CStr(i.Values(order.Name)), "")
+                found = found.OrderBy(key).ToList()
             Next
             Dim page = found.Skip(view.Offset).Take(view.PageSize).Select(AddressOf NewOf).ToList()
             If view.PropertySet IsNot Nothing Then page.ForEach(Sub(i) Load(i, view.PropertySet))
@@ -216,32 +215,26 @@ Namespace Microsoft.Exchange.WebServices.Data
     End Class
 
     Public Class OrderByCollection
-        Inherits List(Of Tuple(Of PropertyDefinition, SortDirection))
+        Inherits List(Of PropertyDefinition)
 
         Public Overloads Sub Add(propertyDefinition As PropertyDefinition, sortDirection As SortDirection)
-            Add(Tuple.Create(propertyDefinition, sortDirection))
+            Add(propertyDefinition)
         End Sub
     End Class
 
-    ''' <summary>Search filters are built by the add-in but handed to no call, so they only hold their terms.</summary>
+    ''' <summary>Search filters are built by the add-in but handed to no call, so they hold nothing.</summary>
     Public MustInherit Class SearchFilter
         Public Class SearchFilterCollection
             Inherits SearchFilter
-            Private ReadOnly filters As New List(Of SearchFilter)
 
             Public Sub Add(searchFilter As SearchFilter)
-                filters.Add(searchFilter)
             End Sub
         End Class
 
         Public Class IsNotEqualTo
             Inherits SearchFilter
-            Private ReadOnly propertyDefinition As PropertyDefinition
-            Private ReadOnly value As Object
 
             Public Sub New(propertyDefinition As PropertyDefinition, value As Object)
-                Me.propertyDefinition = propertyDefinition
-                Me.value = value
             End Sub
         End Class
     End Class
@@ -253,11 +246,6 @@ Namespace Microsoft.Exchange.WebServices.Data
 
     Public Class NotificationEventArgs
         Inherits EventArgs
-        Public ReadOnly Property Subscription As StreamingSubscription
-
-        Friend Sub New(subscription As StreamingSubscription)
-            Me.Subscription = subscription
-        End Sub
     End Class
 
     Public Class SubscriptionErrorEventArgs
@@ -323,12 +311,8 @@ Namespace Microsoft.Exchange.WebServices.Data
 
         Private Sub Mailbox_Changed(folder As WellKnownFolderName)
             For Each subscription In subscriptions.Where(Function(s) s.Folders.Contains(folder))
-                ThreadPool.QueueUserWorkItem(Sub() Notify(subscription))
+                ThreadPool.QueueUserWorkItem(Sub() RaiseEvent OnNotificationEvent(Me, New NotificationEventArgs))
             Next
-        End Sub
-
-        Private Sub Notify(subscription As StreamingSubscription)
-            RaiseEvent OnNotificationEvent(Me, New NotificationEventArgs(subscription))
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose

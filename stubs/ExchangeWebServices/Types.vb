@@ -3,10 +3,7 @@
 ' loaded into it, and reading any other throws, as in EWS.
 Namespace Microsoft.Exchange.WebServices.Data
     Public Enum ExchangeVersion
-        Exchange2007_SP1
-        Exchange2010
         Exchange2010_SP1
-        Exchange2010_SP2
     End Enum
 
     Public Enum WellKnownFolderName
@@ -16,11 +13,9 @@ Namespace Microsoft.Exchange.WebServices.Data
 
     Public Enum BasePropertySet
         IdOnly
-        FirstClassProperties
     End Enum
 
     Public Enum BodyType
-        HTML
         Text
     End Enum
 
@@ -42,7 +37,6 @@ Namespace Microsoft.Exchange.WebServices.Data
 
     Public Enum SortDirection
         Ascending
-        Descending
     End Enum
 
     Public Enum Sensitivity
@@ -72,12 +66,10 @@ Namespace Microsoft.Exchange.WebServices.Data
 
     Public Enum PhysicalAddressKey
         Business
-        Home
     End Enum
 
     Public Enum EmailAddressKey
         EmailAddress1
-        EmailAddress2
     End Enum
 
     Public Class PropertyDefinition
@@ -120,12 +112,10 @@ Namespace Microsoft.Exchange.WebServices.Data
     End Class
 
     Public Class PropertySet
-        Friend ReadOnly Base As BasePropertySet
         Friend ReadOnly Properties As PropertyDefinition()
         Public Property RequestedBodyType As BodyType
 
         Public Sub New(basePropertySet As BasePropertySet, ParamArray additionalProperties As PropertyDefinition())
-            Base = basePropertySet
             Properties = additionalProperties
         End Sub
 
@@ -171,7 +161,6 @@ Namespace Microsoft.Exchange.WebServices.Data
     End Class
 
     Public Class MessageBody
-        Public Property BodyType As BodyType = BodyType.Text
         Public Property Text As String
 
         Public Shared Widening Operator CType(body As MessageBody) As String
@@ -322,10 +311,7 @@ Namespace Microsoft.Exchange.WebServices.Data
             Me.prefix = prefix
         End Sub
 
-        Default Public Property Item(key As TKey) As TValue
-            Get
-                Return CType(owner.GetValue(prefix & key.ToString()), TValue)
-            End Get
+        Default Public WriteOnly Property Item(key As TKey) As TValue
             Set(value As TValue)
                 owner.Values(prefix & key.ToString()) = value
             End Set

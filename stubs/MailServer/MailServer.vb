@@ -1,5 +1,5 @@
 ' Stand-in for a mail server (SMTP) on 127.0.0.1, for 011's SMTP.SendMail (System.Net.Mail.SmtpClient).
-' It speaks the plain SMTP dialogue (HELO/EHLO, MAIL FROM, RCPT TO, DATA, RSET, NOOP, QUIT) and
+' It speaks the plain SMTP dialogue (HELO/EHLO, MAIL FROM, RCPT TO, DATA, QUIT) and
 ' stores each message it accepts as <n>.eml in its mail folder; it relays nothing.
 ' Usage: mono MailServer.exe [port] [folder]   (port 2525, folder "mail" beside the exe)
 Imports System.Net
@@ -24,6 +24,7 @@ Public Class MailServer
     Public Sub New(Port As Integer, Folder As String)
         Me.Folder = Folder
         Directory.CreateDirectory(Folder)
+        Count = Directory.GetFiles(Folder, "*.eml").Length
         Listener = New TcpListener(IPAddress.Loopback, Port)
         Listener.Start()
         Dim T As New Thread(AddressOf Accept) With {.IsBackground = True}
@@ -54,8 +55,7 @@ Public Class MailServer
                 If Line Is Nothing Then Exit Do
                 Dim Verb = Line.Split(" "c)(0).ToUpperInvariant
                 Select Case Verb
-                    Case "HELO" : Writer.WriteLine("250 127.0.0.1")
-                    Case "EHLO" : Writer.WriteLine("250 127.0.0.1")
+                    Case "HELO", "EHLO" : Writer.WriteLine("250 127.0.0.1")
                     Case "MAIL" : From = Line.Substring(Line.IndexOf(":"c) + 1).Trim : Recipients.Clear() : Writer.WriteLine("250 OK")
                     Case "RCPT"
                         If From Is Nothing Then
@@ -81,8 +81,6 @@ Public Class MailServer
                         File.WriteAllText(Path.Combine(Folder, N & ".eml"), Text.ToString)
                         From = Nothing : Recipients.Clear()
                         Writer.WriteLine("250 OK stored as " & N)
-                    Case "RSET" : From = Nothing : Recipients.Clear() : Writer.WriteLine("250 OK")
-                    Case "NOOP" : Writer.WriteLine("250 OK")
                     Case "QUIT" : Writer.WriteLine("221 Bye") : Exit Do
                     Case Else : Writer.WriteLine("502 Command not implemented")
                 End Select

@@ -3,13 +3,11 @@
 ' is unloaded.
 Namespace Extensibility
     Public Enum ext_ConnectMode
-        ext_cm_AfterStartup = 0
         ext_cm_Startup = 1
     End Enum
 
     Public Enum ext_DisconnectMode
         ext_dm_HostShutdown = 0
-        ext_dm_UserClosed = 1
     End Enum
 
     Public Interface IDTExtensibility2

@@ -5,7 +5,6 @@ Namespace Microsoft.Office.Core
     Public Enum MsoControlType
         msoControlButton = 1
         msoControlComboBox = 4
-        msoControlPopup = 10
     End Enum
 
     Public Enum MsoBarPosition
@@ -42,7 +41,7 @@ Namespace Microsoft.Office.Core
         End Property
 
         Public Function Add(Optional Name As Object = Nothing, Optional Position As Object = Nothing, Optional MenuBar As Object = Nothing, Optional Temporary As Object = Nothing) As CommandBar
-            Dim bar As New CommandBar With {.Name = CStr(Name), .Position = If(Position, MsoBarPosition.msoBarTop)}
+            Dim bar As New CommandBar With {.Name = CStr(Name)}
             SyncLock bars
                 bars.Add(bar)
             End SyncLock
@@ -62,13 +61,12 @@ Namespace Microsoft.Office.Core
 
     Public Class CommandBar
         Public Property Name As String
-        Public Property Position As MsoBarPosition
         Public Property Visible As Boolean
         Public ReadOnly Property Controls As New CommandBarControls
 
         Public Function FindControl(Optional Type As Object = Nothing, Optional Id As Object = Nothing, Optional Tag As Object = Nothing, Optional Visible As Object = Nothing, Optional Recursive As Object = Nothing) As CommandBarControl
             For Each ctrl In Controls
-                If (Tag Is Nothing OrElse ctrl.Tag = CStr(Tag)) AndAlso (Type Is Nothing OrElse ctrl.Type = CType(Type, MsoControlType)) Then Return ctrl
+                If Tag Is Nothing OrElse ctrl.Tag = CStr(Tag) Then Return ctrl
             Next
             Return Nothing
         End Function
@@ -86,23 +84,11 @@ Namespace Microsoft.Office.Core
             End Get
         End Property
 
-        ''' <summary>Before is the 1-based place of the new control; without it the control goes last.</summary>
         Public Function Add(Optional Type As Object = Nothing, Optional Id As Object = Nothing, Optional Parameter As Object = Nothing, Optional Before As Object = Nothing, Optional Temporary As Object = Nothing) As CommandBarControl
-            Dim kind = If(Type Is Nothing, MsoControlType.msoControlButton, CType(Type, MsoControlType))
-            Dim ctrl As CommandBarControl
-            Select Case kind
-                Case MsoControlType.msoControlComboBox : ctrl = New CommandBarComboBox
-                Case MsoControlType.msoControlPopup : ctrl = New CommandBarPopup
-                Case Else : ctrl = New CommandBarButton
-            End Select
-            ctrl.Type = kind
+            Dim ctrl As CommandBarControl = If(Type IsNot Nothing AndAlso CType(Type, MsoControlType) = MsoControlType.msoControlComboBox, New CommandBarComboBox, New CommandBarButton)
             ctrl.Parameter = If(Parameter Is Nothing, "", CStr(Parameter))
             SyncLock items
-                If Before IsNot Nothing AndAlso CInt(Before) >= 1 AndAlso CInt(Before) <= items.Count Then
-                    items.Insert(CInt(Before) - 1, ctrl)
-                Else
-                    items.Add(ctrl)
-                End If
+                items.Add(ctrl)
             End SyncLock
             Return ctrl
         End Function
@@ -119,7 +105,6 @@ Namespace Microsoft.Office.Core
     End Class
 
     Public Class CommandBarControl
-        Public Property Type As MsoControlType
         Public Property Caption As String = ""
         Public Property Tag As String = ""
         Public Property TooltipText As String = ""

@@ -6,7 +6,6 @@ Imports System.Windows.Forms
 
 Namespace Microsoft.Office.Interop.Outlook
     Public Enum OlDefaultFolders
-        olFolderCalendar = 9
         olFolderContacts = 10
     End Enum
 
@@ -46,12 +45,11 @@ Namespace Microsoft.Office.Interop.Outlook
         Private ReadOnly _Store As New Store
 
         Public Sub New()
-            _Store.Root.Folders.Add("Kalender").DefaultFor = OlDefaultFolders.olFolderCalendar
             _Store.Root.Folders.Add("Kontakte").DefaultFor = OlDefaultFolders.olFolderContacts
         End Sub
 
         ''' <summary>The add-in runs inside Outlook's own session, so there is nothing to sign in to.</summary>
-        Public Sub Logon(Optional Profile As Object = Nothing, Optional Password As Object = Nothing, Optional ShowDialog As Object = Nothing, Optional NewSession As Object = Nothing)
+        Public Sub Logon()
         End Sub
 
         Public Sub Logoff()
@@ -67,13 +65,13 @@ Namespace Microsoft.Office.Interop.Outlook
             Return _Store.AllFolders.FirstOrDefault(Function(f) f.DefaultFor = FolderType)
         End Function
 
-        Public Function GetFolderFromID(EntryIDFolder As String, Optional EntryIDStore As Object = Nothing) As MAPIFolder
+        Public Function GetFolderFromID(EntryIDFolder As String) As MAPIFolder
             Dim folder = _Store.AllFolders.FirstOrDefault(Function(f) f.EntryID = EntryIDFolder)
             If folder Is Nothing Then Throw New ArgumentException("The operation failed. An object could not be found: " & EntryIDFolder)
             Return folder
         End Function
 
-        Public Function GetItemFromID(EntryIDItem As String, Optional EntryIDStore As Object = Nothing) As Object
+        Public Function GetItemFromID(EntryIDItem As String) As Object
             For Each folder In _Store.AllFolders
                 For Each item As ContactItem In folder.Contents.ToArray()
                     If item.EntryID = EntryIDItem Then Return item
@@ -127,9 +125,8 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public Function GetTable(Optional Filter As Object = Nothing, Optional TableContents As Object = Nothing) As Table
-            Dim table As New Table(Contents)
-            Return If(Filter Is Nothing, table, table.Restrict(CStr(Filter)))
+        Public Function GetTable() As Table
+            Return New Table(Contents)
         End Function
     End Class
 
@@ -141,12 +138,6 @@ Namespace Microsoft.Office.Interop.Outlook
         Friend Sub New(owner As MAPIFolder)
             Me.owner = owner
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return list.Count
-            End Get
-        End Property
 
         Public Function Add(Name As String, Optional Type As Object = Nothing) As MAPIFolder
             Dim folder As New MAPIFolder(Name, owner)
@@ -247,10 +238,6 @@ Namespace Microsoft.Office.Interop.Outlook
                 Return Attachments.Item("ContactPicture.jpg") IsNot Nothing
             End Get
         End Property
-
-        Public Sub AddPicture(Path As String)
-            Attachments.Add(Path, "ContactPicture.jpg")
-        End Sub
 
         ''' <summary>Stores the contact in its folder, the default contacts folder for a new item.</summary>
         Public Sub Save()
@@ -357,12 +344,6 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Event NewExplorer(Explorer As Explorer)
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return list.Count
-            End Get
-        End Property
-
         Public Function Add(Folder As Object, Optional DisplayMode As Object = Nothing) As Explorer
             Dim explorer As New Explorer With {.CurrentFolder = CType(Folder, MAPIFolder), .Owner = Me}
             list.Add(explorer)
@@ -411,15 +392,12 @@ Namespace Microsoft.Office.Interop.Outlook
         End Function
     End Class
 
+    ''' <summary>A row gives every field the filters know (Row.Item), so the columns chosen change nothing.</summary>
     Public Class Columns
-        Private ReadOnly names As New List(Of String)
-
         Public Sub RemoveAll()
-            names.Clear()
         End Sub
 
         Public Sub Add(Name As String)
-            names.Add(Name)
         End Sub
     End Class
 

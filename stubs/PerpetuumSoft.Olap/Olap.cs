@@ -41,7 +41,6 @@ namespace PerpetuumSoft.Olap
     {
         private DataTable _table;
         private HashSet<DataRow> _passing;
-        public FilterByCondition() { }
         public FilterByCondition(string expression) { Expression = expression; }
         public string Expression { get; set; } = "";
         public bool IsActive => !string.IsNullOrEmpty(Expression);
@@ -74,7 +73,6 @@ namespace PerpetuumSoft.Olap
     public class FieldCollection : Collection<Field>
     {
         private readonly DataCube _owner;
-        public FieldCollection() { }
         internal FieldCollection(DataCube owner) { _owner = owner; }
         protected override void InsertItem(int index, Field item) { base.InsertItem(index, item); _owner?.OnDataCubeChanged(); }
         protected override void RemoveItem(int index) { base.RemoveItem(index); _owner?.OnDataCubeChanged(); }

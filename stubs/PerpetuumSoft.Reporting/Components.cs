@@ -150,7 +150,6 @@ namespace PerpetuumSoft.Reporting.Windows.Forms
         internal ReportSlotCollection(ReportManager owner) { _owner = owner; }
         public void Add(ReportSlot slot) { slot.Manager = _owner; _list.Add(slot); }
         public ReportSlot this[string name] => _list.FirstOrDefault(s => s.ReportName == name);
-        public int Count => _list.Count;
         public IEnumerator<ReportSlot> GetEnumerator() => _list.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => _list.GetEnumerator();
     }
@@ -158,7 +157,6 @@ namespace PerpetuumSoft.Reporting.Windows.Forms
     public class ReportManager : Component
     {
         public ReportManager() { Reports = new ReportSlotCollection(this); }
-        public ReportManager(IContainer container) : this() { container?.Add(this); }
 
         public ReportSlotCollection Reports { get; }
         public Dictionary<string, object> DataSources { get; } = new Dictionary<string, object>();

@@ -42,7 +42,6 @@ namespace PerpetuumSoft.Reporting.Rendering
         internal Engine(DOM.Document result, DOM.Page templatePage) { _result = result; _templatePage = templatePage; NewPage(); }
 
         public DOM.Page ProductionPage { get; private set; }
-        public float OffsetX { get; internal set; }
         public float OffsetY { get; internal set; }
         internal object CurrentRow;
 
@@ -179,7 +178,7 @@ namespace PerpetuumSoft.Reporting.DOM
 
         protected void RenderLocation(ReportControl production)
         {
-            production.Left = Left + (Engine?.OffsetX ?? 0);
+            production.Left = Left;
             production.Top = Top + (Engine?.OffsetY ?? 0);
         }
 

@@ -203,7 +203,12 @@ namespace PerpetuumSoft.Reporting.View
         private void OpenWithDialog()
         {
             using (var dlg = new OpenFileDialog { Filter = "Report (*.rsd)|*.rsd" })
-                if (dlg.ShowDialog(this) == DialogResult.OK) Source = new FileReportSlot { FilePath = dlg.FileName, ReportName = Path.GetFileNameWithoutExtension(dlg.FileName) }.Rendered();
+                if (dlg.ShowDialog(this) == DialogResult.OK)
+                {
+                    var slot = new FileReportSlot { FilePath = dlg.FileName, ReportName = Path.GetFileNameWithoutExtension(dlg.FileName) };
+                    slot.RenderDocument();
+                    Source = slot;
+                }
         }
 
         private class PagePanel : ScrollableControl
@@ -213,10 +218,5 @@ namespace PerpetuumSoft.Reporting.View
             protected override void OnPaint(PaintEventArgs e) { base.OnPaint(e); _owner.PaintPages(e.Graphics); }
             protected override void OnScroll(ScrollEventArgs se) { base.OnScroll(se); Invalidate(); }
         }
-    }
-
-    internal static class SlotExtensions
-    {
-        public static ReportSlot Rendered(this ReportSlot slot) { slot.RenderDocument(); return slot; }
     }
 }

@@ -21,7 +21,7 @@ namespace SelneNo.Stub
 
         public StubApplication(int lineCount = 2) : base(typeof(_IApplicationEvents))
         {
-            lines = Enumerable.Range(1, lineCount).Select(n => new StubLine(this, n)).ToList();
+            lines = Enumerable.Range(1, lineCount).Select(n => new StubLine(this)).ToList();
         }
 
         internal bool Connected { get; private set; }
@@ -80,7 +80,7 @@ namespace SelneNo.Stub
             {
                 if (!Connected)
                     throw Fail(Failures.E_NOTCONNECTED);
-                return new StubLines(lines.ToArray());
+                return new StubCollection(lines.ToArray());
             }
         }
 
@@ -93,11 +93,6 @@ namespace SelneNo.Stub
         public void RemoteAnswer(Call call)
         {
             ((StubCall)call).RemoteAnswer();
-        }
-
-        public void RemoteHangup(Call call)
-        {
-            call.Hangup();
         }
 
         public void PostUserMessage(string text)
@@ -142,33 +137,19 @@ namespace SelneNo.Stub
         public event _IApplicationEvents_OnDisconnectEventHandler OnDisconnect { add { Events<_IApplicationEvents_Event>().OnDisconnect += value; } remove { Unsubscribe(() => Events<_IApplicationEvents_Event>().OnDisconnect -= value); } }
     }
 
-    public class StubLines : Lines
+    // The lines of the session or the calls of a line, as they were when asked for.
+    public class StubCollection : Lines, Calls
     {
-        readonly StubLine[] lines;
+        readonly object[] items;
 
-        internal StubLines(StubLine[] lines)
+        internal StubCollection(object[] items)
         {
-            this.lines = lines;
+            this.items = items;
         }
 
         public IEnumerator GetEnumerator()
         {
-            return lines.GetEnumerator();
-        }
-    }
-
-    public class StubCalls : Calls
-    {
-        readonly StubCall[] calls;
-
-        internal StubCalls(StubCall[] calls)
-        {
-            this.calls = calls;
-        }
-
-        public IEnumerator GetEnumerator()
-        {
-            return calls.GetEnumerator();
+            return items.GetEnumerator();
         }
     }
 
@@ -178,19 +159,14 @@ namespace SelneNo.Stub
         readonly List<StubCall> calls = new List<StubCall>();
         bool open;
 
-        internal StubLine(StubApplication app, int number)
+        internal StubLine(StubApplication app)
         {
             App = app;
-            Number = number;
         }
-
-        public int Number { get; }
-
-        public List<string> SentMessages { get; } = new List<string>();
 
         public Calls Calls
         {
-            get { return new StubCalls(calls.ToArray()); }
+            get { return new StubCollection(calls.ToArray()); }
         }
 
         public void Open()
@@ -241,7 +217,6 @@ namespace SelneNo.Stub
         public void SendMessage(string bstrMessage)
         {
             CheckOpen();
-            SentMessages.Add(bstrMessage);
         }
 
         internal StubCall Offer(string fromNumber)

@@ -36,25 +36,11 @@ namespace TALVAVAN.Stub
         }
 
         // What the far end does.
-        public void DeliverCall(string callingDevice)
-        {
-            var c = Add(State.Alerting, callingDevice, device);
-            c.Values["AlertingDevice"] = device;
-            Raise<IAgentPhoneEvents>(s => s.OnDeliveredIn());
-        }
-
         public void RemoteAnswer()
         {
             Connection c = Find(State.Originated) ?? throw new InvalidOperationException("No outgoing call rings.");
             c.Values["AnsweringDevice"] = c.Values["CalledDevice"];
             Establish(c);
-        }
-
-        public void RemoteHangup()
-        {
-            Connection c = connections.LastOrDefault() ?? throw new InvalidOperationException("No call.");
-            c.Values["ReleasingDevice"] = c.Values["CalledDevice"].Equals(device) ? c.Values["CallingDevice"] : c.Values["CalledDevice"];
-            Clear(c);
         }
 
         public bool AgentLogon(string Agent, string Team, string Password)

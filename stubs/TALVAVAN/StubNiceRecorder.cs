@@ -1,8 +1,6 @@
 // Stand-in for the voice recorder control of the agent-desktop server behind the TALVAVAN interop
 // (see StubServer.cs); no recorder is behind it. Recording is possible while the agent phone has an
 // established call. Events go out through INiceRecorderEvents_EventProvider and INiceRecorderEvents_SinkHelper.
-using System.Collections.Generic;
-
 namespace TALVAVAN.Stub
 {
     public class StubNiceRecorder : ComStandIns.ConnectionPointContainer, NiceRecorder
@@ -15,8 +13,6 @@ namespace TALVAVAN.Stub
         }
 
         public bool Recording { get; private set; }
-
-        public List<object> Comments { get; } = new List<object>();
 
         internal void CallsChanged(bool established)
         {
@@ -36,7 +32,6 @@ namespace TALVAVAN.Stub
             if (!callEstablished || Recording)
                 return false;
             Recording = true;
-            Comments.Add(Comment);
             Raise<INiceRecorderEvents>(s => s.OnNiceStartRecordPossible(0));
             Raise<INiceRecorderEvents>(s => s.OnNiceStopRecordPossible(1));
             return true;
@@ -47,7 +42,6 @@ namespace TALVAVAN.Stub
             if (!Recording)
                 return false;
             Recording = false;
-            Comments.Add(Comment);
             Raise<INiceRecorderEvents>(s => s.OnNiceStopRecordPossible(0));
             Raise<INiceRecorderEvents>(s => s.OnNiceStartRecordPossible(1));
             return true;
@@ -55,18 +49,12 @@ namespace TALVAVAN.Stub
 
         public short UpdateCall(object Comment1, object Comment2, object Comment3)
         {
-            if (!Recording)
-                return Failed;
-            Comments.AddRange(new[] { Comment1, Comment2, Comment3 });
-            return 0;
+            return Recording ? (short)0 : Failed;
         }
 
         public short NiceStartRecordEx(object Comment1, object Comment2, object Comment3)
         {
-            if (!NiceStartRecord(Comment1 as string))
-                return Failed;
-            Comments.AddRange(new[] { Comment2, Comment3 });
-            return 0;
+            return NiceStartRecord(Comment1 as string) ? (short)0 : Failed;
         }
 
         public short NiceStopRecordEx(object Comment1, object Comment2, object Comment3)

@@ -1,11 +1,5 @@
-/* Fixed parts of the TAPI structures as declared in 011_SyteTra/src/TK/TAPI/TAPI32.vb (part of the tapi32 stand-in). */
+/* The TAPI structures the stand-in fills or reads, as declared in 011_SyteTra/src/TK/TAPI/TAPI32.vb (part of the tapi32 stand-in). */
 #include <stddef.h>
-typedef struct {
-    int dwDialPause;
-    int dwDialSpeed;
-    int dwDigitDuration;
-    int dwWaitForDialtone;
-} LINEDIALPARAMS;
 typedef struct {
     int dwTotalSize;
     int dwNeededSize;
@@ -92,51 +86,6 @@ typedef struct {
     int dwDevSpecificOffset;
     char Buffer[1024];
 } LINECALLSTATUS;
-typedef struct {
-    int dwTotalSize;
-    int dwBearerMode;
-    int dwMinRate;
-    int dwMaxRate;
-    int dwMediaMode;
-    int dwCallParamFlags;
-    int dwAddressMode;
-    int dwAddressID;
-    int DialParams[4];
-    int dwOrigAddressSize;
-    int dwOrigAddressOffset;
-    int dwDisplayableAddressSize;
-    int dwDisplayableAddressOffset;
-    int dwCalledPartySize;
-    int dwCalledPartyOffset;
-    int dwCommentSize;
-    int dwCommentOffset;
-    int dwUserUserInfoSize;
-    int dwUserUserInfoOffset;
-    int dwHighLevelCompSize;
-    int dwHighLevelCompOffset;
-    int dwLowLevelCompSize;
-    int dwLowLevelCompOffset;
-    int dwDevSpecificSize;
-    int dwDevSpecificOffset;
-    int dwPredictiveAutoTransferStates;
-    int dwTargetAddressSize;
-    int dwTargetAddressOffset;
-    int dwSendingFlowspecSize;
-    int dwSendingFlowspecOffset;
-    int dwReceivingFlowspecSize;
-    int dwReceivingFlowspecOffset;
-    int dwDeviceClassSize;
-    int dwDeviceClassOffset;
-    int dwDeviceConfigSize;
-    int dwDeviceConfigOffset;
-    int dwCallDataSize;
-    int dwCallDataOffset;
-    int dwNoAnswerTimeout;
-    int dwCallingPartyIDSize;
-    int dwCallingPartyIDOffset;
-    int dwAddressType;
-    char Buffer[2048];
-} LINECALLPARAMS;
 typedef struct {
     int dwTotalSize;
     int dwNeededSize;
@@ -297,11 +246,3 @@ typedef struct {
     int dwExtensionID2;
     int dwExtensionID3;
 } LINEEXTENSIONID;
-typedef struct {
-    int dwTotalSize;
-    int dwNeededSize;
-    int dwUsedSize;
-    int dwOptions;
-    void *hEvent;
-    int dwCompletionKey;
-} LINEINITIALIZEEXPARAMS;

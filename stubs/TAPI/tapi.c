@@ -106,7 +106,7 @@ static void copy_str(char *buf, int header, int total, int *used, int *off, int 
 }
 static call_t *find_any(int h) { for (int i = 0; i < MAXCALLS; i++) if (calls[i].h == h) return &calls[i]; return NULL; }
 
-int lineInitializeExA(int *app, int inst, void *cb, const char *name, int *numdevs, int *api, LINEINITIALIZEEXPARAMS *p) {
+int lineInitializeExA(int *app, int inst, void *cb, const char *name, int *numdevs, int *api, void *p) {
     *app = LINEAPP; *numdevs = 1; *api = API_VERSION; return 0;
 }
 int lineShutdown(int app) { return app == LINEAPP ? 0 : (int)0x80000015; }
@@ -119,7 +119,7 @@ int lineNegotiateAPIVersion(int app, int dev, int lo, int hi, int *api, LINEEXTE
     return 0;
 }
 int lineNegotiateExtVersion(int app, int dev, int api, int lo, int hi, int *ext) { if (dev != 0) return ERR_BADDEVICEID; *ext = 0x10000; return 0; }
-int lineOpenA(int app, int dev, int *hline, int api, int ext, int inst, int priv, int media, LINECALLPARAMS *p) {
+int lineOpenA(int app, int dev, int *hline, int api, int ext, int inst, int priv, int media, void *p) {
     if (dev != 0) return ERR_BADDEVICEID;
     pthread_mutex_lock(&mx); line_open = 1; pthread_mutex_unlock(&mx);
     *hline = HLINE; return 0;
@@ -254,7 +254,7 @@ static void ring_and_connect(call_t *c) {
     post(c->h, LINE_CALLINFO, I_CONNECTEDID, 0, 0, answer_ms());
     set_state(c, S_CONNECTED, 0);
 }
-int lineMakeCallA(int hline, int *hcall, const char *dest, int cc, LINECALLPARAMS *p) {
+int lineMakeCallA(int hline, int *hcall, const char *dest, int cc, void *p) {
     if (hline != HLINE) return ERR_INVALLINEHANDLE;
     if (!dest || !dest[0]) return ERR_INVALADDRESS;
     pthread_mutex_lock(&mx);
@@ -293,7 +293,6 @@ int lineDrop(int hcall, const char *uui, int size) {
 }
 int lineHold(int hcall) {
     BEGIN(hcall);
-    advance();
     if (c->state != S_CONNECTED) REFUSE(ERR_INVALCALLSTATE);
     int r = reply(0, c->h);
     set_state(c, S_ONHOLD, 0);
@@ -301,7 +300,6 @@ int lineHold(int hcall) {
 }
 int lineUnhold(int hcall) {
     BEGIN(hcall);
-    advance();
     if (!(c->state & (S_ONHOLD | S_ONHOLDPENDTRANSFER))) REFUSE(ERR_INVALCALLSTATE);
     if (find_state(S_CONNECTED, c)) REFUSE(ERR_INVALCALLSTATE);
     int r = reply(0, c->h);
@@ -310,7 +308,6 @@ int lineUnhold(int hcall) {
 }
 int lineSwapHold(int hactive, int hheld) {
     BEGIN(hactive);
-    advance();
     call_t *h = find(hheld);
     if (!h) REFUSE(ERR_INVALCALLHANDLE);
     if (c->state != S_CONNECTED || !(h->state & (S_ONHOLD | S_ONHOLDPENDTRANSFER))) REFUSE(ERR_INVALCALLSTATE);
@@ -329,9 +326,8 @@ int lineRedirectA(int hcall, const char *dest, int cc) {
     set_state(c, S_IDLE, 0);
     DONE(r);
 }
-int lineSetupTransferA(int hcall, int *hconsult, LINECALLPARAMS *p) {
+int lineSetupTransferA(int hcall, int *hconsult, void *p) {
     BEGIN(hcall);
-    advance();
     if (c->state != S_CONNECTED) REFUSE(ERR_INVALCALLSTATE);
     call_t *n = new_call(O_OUTBOUND, ADDRESS, "");
     if (!n) REFUSE(ERR_OPERATIONFAILED);
@@ -343,7 +339,6 @@ int lineSetupTransferA(int hcall, int *hconsult, LINECALLPARAMS *p) {
 }
 int lineCompleteTransfer(int hcall, int hconsult, int *hconf, int mode) {
     BEGIN(hcall);
-    advance();
     call_t *k = find(hconsult);
     if (!k || k == c) REFUSE(ERR_INVALCALLHANDLE);
     call_t *held = (c->state & (S_ONHOLD | S_ONHOLDPENDTRANSFER)) ? c : k, *other = held == c ? k : c;
@@ -365,9 +360,8 @@ int lineCompleteTransfer(int hcall, int hconsult, int *hconf, int mode) {
     }
     DONE(r);
 }
-int lineSetupConferenceA(int hcall, int hline, int *hconf, int *hconsult, int parties, LINECALLPARAMS *p) {
+int lineSetupConferenceA(int hcall, int hline, int *hconf, int *hconsult, int parties, void *p) {
     BEGIN(hcall);
-    advance();
     if (c->state != S_CONNECTED) REFUSE(ERR_INVALCALLSTATE);
     call_t *f = new_call(O_CONFERENCE, ADDRESS, ""), *n = f ? new_call(O_OUTBOUND, ADDRESS, "") : NULL;
     if (!n) REFUSE(ERR_OPERATIONFAILED);
@@ -380,7 +374,6 @@ int lineSetupConferenceA(int hcall, int hline, int *hconf, int *hconsult, int pa
 }
 int lineAddToConference(int hconf, int hconsult) {
     BEGIN(hconf);
-    advance();
     call_t *k = find(hconsult);
     if (!k) REFUSE(ERR_INVALCALLHANDLE);
     if (c->state != S_ONHOLDPENDCONF || c->origin != O_CONFERENCE) REFUSE(ERR_INVALCONFCALLHANDLE);

@@ -155,7 +155,7 @@ Module TSServer
 
     Private Sub SendJournal(ByVal S As Session)
         Dim Items = DataLines("journal.txt").Where(Function(x) String.Equals(x(0), S.User, StringComparison.OrdinalIgnoreCase)).
-            Select(Function(x, i) "<JournalItem><Id>" & i & "</Id><Text>" & Escape(x(1)) & "</Text></JournalItem>")
+            Select(Function(x) "<JournalItem><Text>" & Escape(x(1)) & "</Text></JournalItem>")
         S.Send("RTS.SetUnreadJournal <?xml version=""1.0""?><ArrayOfJournalItem>" & String.Join("", Items) & "</ArrayOfJournalItem>")
     End Sub
 

@@ -29,7 +29,7 @@ namespace UCServerStandIn
     }
 
     /// <summary>The server's transport over a socket the listener accepted.</summary>
-    internal sealed class AcceptedTransport : TransportLayer_TCP
+    public sealed class AcceptedTransport : TransportLayer_TCP
     {
         public AcceptedTransport(Socket socket) : base("127.0.0.1", ((IPEndPoint)socket.LocalEndPoint).Port)
         {
@@ -168,13 +168,6 @@ namespace UCServerStandIn
             session.Disconnected = true;
             if (session.User != null && !session.LoggedOff)
                 ThreadPool.QueueUserWorkItem(_ => { lock (m_Sync) PresenceChanged(session.User); });
-        }
-
-        /// <summary>Every session of a user, those logged off included.</summary>
-        public List<Session> AllSessions(UCUser user)
-        {
-            lock (m_Sync)
-                return m_Sessions.Where(s => s.User == user).ToList();
         }
 
         private static Dictionary<ENetUCOperation, Operation> ReadOperations()

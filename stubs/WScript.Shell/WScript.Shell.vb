@@ -13,7 +13,7 @@ Public Class WshShell
 End Class
 
 Public Class WshShortcut
-    Public ReadOnly Property FullName As String
+    Private ReadOnly FullName As String
     Public Property TargetPath As String
     Public Property Arguments As String
     Public Property WindowStyle As Integer

@@ -29,7 +29,7 @@ Namespace AxWMPLib
         ''' <summary>The persisted control state of the designer; the stand-in keeps no state in it.</summary>
         Public Property OcxState As AxHost.State
         Public ReadOnly Property Ctlcontrols As New WMPControls(Me)
-        Public ReadOnly Property playState As Integer
+        Private playState As Integer
 
         Public Property URL As String
             Get
@@ -78,7 +78,7 @@ Namespace AxWMPLib
         End Sub
 
         Private Sub Raise(state As Integer)
-            _playState = state
+            playState = state
             RaiseEvent PlayStateChange(Me, New _WMPOCXEvents_PlayStateChangeEvent(state))
             If IsHandleCreated Then BeginInvoke(New MethodInvoker(AddressOf Invalidate))
         End Sub

@@ -74,7 +74,7 @@ Namespace Microsoft.Office.Interop.Word
         End Sub
 
         ''' <summary>One copy of the body per record, with a page break between; the result is the new active document.</summary>
-        Public Sub Execute(Optional Pause As Object = Nothing)
+        Public Sub Execute()
             Dim records = ReadRecords(dataSource)
             Using stream As New IO.MemoryStream
                 stream.Write(doc.Data, 0, doc.Data.Length)

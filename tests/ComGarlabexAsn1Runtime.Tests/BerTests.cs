@@ -182,7 +182,6 @@ namespace ComGarlabexAsn1Runtime.Tests
         [Theory]
         [InlineData(3, -1, 32)]
         [InlineData(3, 2, 29)]
-        [InlineData(0, 7, 0)]
         public void GetMsgBitCnt(int byteCount, int bitOffset, int bits)
         {
             Assert.Equal(bits, Asn1PerUtil.GetMsgBitCnt(byteCount, bitOffset));

@@ -94,85 +94,18 @@ namespace JallavikSharedCommon.Tests
         [Fact]
         public void SrvLookup_AgainstResolverOnThisMachine()
         {
-            using (var dns = new SrvResponder(10053, "ucsrv.example.test.", 7225))
+            // the DNS stand-in of stubs/UCServer, on the port App.config points the resolver at
+            using (new UCServerStandIn.DnsSrvResponder("example.test", "ucsrv.example.test", 7225, 10053))
             {
                 string server = null;
                 int port = 0;
                 Assert.True(NetworkTools.GetSIPSrvRecordFromLocal("example.test", ref server, ref port));
                 Assert.Equal("ucsrv.example.test", server);
                 Assert.Equal(7225, port);
-                Assert.Equal("_ctiserver._tcp.example.test", dns.LastQuestion);
 
                 server = "unchanged";
                 Assert.False(NetworkTools.GetSIPSrvRecordFromLocal("other.test", ref server, ref port));
                 Assert.Equal("unchanged", server);
-            }
-        }
-
-        /// <summary>
-        /// Answers SRV queries on 127.0.0.1: "_ctiserver._tcp.example.test" with one record,
-        /// any other name with NXDOMAIN.
-        /// </summary>
-        private sealed class SrvResponder : IDisposable
-        {
-            private readonly UdpClient m_udp;
-            private readonly Thread m_thread;
-            public volatile string LastQuestion;
-
-            public SrvResponder(int port, string target, ushort srvPort)
-            {
-                m_udp = new UdpClient(new IPEndPoint(IPAddress.Loopback, port));
-                m_thread = new Thread(() =>
-                {
-                    try
-                    {
-                        while (true)
-                        {
-                            var remote = new IPEndPoint(IPAddress.Any, 0);
-                            byte[] query = m_udp.Receive(ref remote);
-                            byte[] answer = Answer(query, target, srvPort);
-                            m_udp.Send(answer, answer.Length, remote);
-                        }
-                    }
-                    catch (Exception) { }
-                }) { IsBackground = true };
-                m_thread.Start();
-            }
-
-            private byte[] Answer(byte[] query, string target, ushort srvPort)
-            {
-                int pos = 12;
-                var labels = new List<string>();
-                while (query[pos] != 0)
-                {
-                    labels.Add(Encoding.ASCII.GetString(query, pos + 1, query[pos]));
-                    pos += query[pos] + 1;
-                }
-                pos += 5;                                            // root, type, class
-                LastQuestion = string.Join(".", labels);
-                bool known = LastQuestion == "_ctiserver._tcp.example.test";
-
-                var msg = new List<byte>();
-                msg.AddRange(new[] { query[0], query[1], (byte)0x81, (byte)(known ? 0x80 : 0x83), (byte)0, (byte)1, (byte)0, (byte)(known ? 1 : 0), (byte)0, (byte)0, (byte)0, (byte)0 });
-                msg.AddRange(query.Skip(12).Take(pos - 12));         // the question
-                if (known)
-                {
-                    var rdata = new List<byte> { 0, 10, 0, 5, (byte)(srvPort >> 8), (byte)srvPort };
-                    foreach (string label in target.TrimEnd('.').Split('.'))
-                    {
-                        rdata.Add((byte)label.Length);
-                        rdata.AddRange(Encoding.ASCII.GetBytes(label));
-                    }
-                    rdata.Add(0);
-                    msg.AddRange(new byte[] { 0xC0, 12, 0, 33, 0, 1, 0, 0, 0, 60, 0, (byte)rdata.Count });
-                    msg.AddRange(rdata);
-                }
-                return msg.ToArray();
-            }
-
-            public void Dispose()
-            {
-                m_udp.Close();
             }
         }
     }

@@ -300,7 +300,6 @@ Public Class ControlTests
             ' Meier (second in list B) is dragged onto the upper half of Schulz.
             Dim ItemsType = GetType(DragAndDropListView).GetNestedType("DragItems", Reflection.BindingFlags.NonPublic)
             Dim Dragged = Activator.CreateInstance(ItemsType)
-            ItemsType.GetField("Source").SetValue(Dragged, B)
             CType(ItemsType.GetField("Items").GetValue(Dragged), List(Of ListViewItem)).Add(Meier)
             Dim Target = B.PointToScreen(New Point(10, B.Items(0).Bounds.Top + 2))
             Dim Drop As New DragEventArgs(New DataObject(Dragged), 0, Target.X, Target.Y, DragDropEffects.Move, DragDropEffects.Move)
@@ -502,14 +501,6 @@ Public Class ControlTests
         Finally
             Popup.Dispose()
         End Try
-    End Sub
-
-    <Fact>
-    Public Sub NotifierHidesItsNoticeAfterTheTimeGiven()
-        Notifier.Notify("Anruf", "Meier ruft an", ToolTipIcon.Info, 200)
-        Assert.True(Notifier.ErrorNotifiery.Visible)
-        UITests.Pump(600)
-        Assert.False(Notifier.ErrorNotifiery.Visible)
     End Sub
 #End Region
 

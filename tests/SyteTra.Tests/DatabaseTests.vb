@@ -22,13 +22,13 @@ Public Class DatabaseTests
         Public Property Seit As Date
     End Class
 
-    Private Shared ReadOnly Property DSN As String
+    Friend Shared ReadOnly Property DSN As String
         Get
             Return If(Environment.GetEnvironmentVariable("SYTETRA_ODBC_DSN"), "SyteTraTest")
         End Get
     End Property
 
-    Private Shared Function OpenConnection(Name As String) As DBConnection
+    Friend Shared Function OpenConnection(Name As String) As DBConnection
         NewLogWriter()
         Dim Con As New DBConnection(Name, "DSN=" & DSN, DBConnection.ConnectionTyps.ODBC, "", "")
         Assert.True(Con.IsOpen, If(Con.LastExection Is Nothing, "", Con.LastExection.ToString))
@@ -48,7 +48,7 @@ Public Class DatabaseTests
     End Function
 
     ''' <summary>Creates a table of its own for one test and fills it with the given rows.</summary>
-    Private Shared Function NewTable(Con As DBConnection, Columns As String, ParamArray Rows As Object()()) As String
+    Friend Shared Function NewTable(Con As DBConnection, Columns As String, ParamArray Rows As Object()()) As String
         Dim T = "kunden_" & Guid.NewGuid.ToString("N").Substring(0, 8)
         Con.SqlExecuteNonQuery(Con.CreateTable_Statement(T) & Columns)
         For Each Row In Rows

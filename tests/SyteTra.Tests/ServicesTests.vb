@@ -20,7 +20,7 @@ Public Class ServicesTests
         Return Writer
     End Function
 
-    Private Shared Function FreePort() As Integer
+    Friend Shared Function FreePort() As Integer
         Dim Listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         Listener.Start()
         Dim Port = CType(Listener.LocalEndpoint, Net.IPEndPoint).Port
@@ -75,29 +75,19 @@ Public Class ServicesTests
         Writer.TextWriter.Flush()
         Dim Text = File.ReadAllText(Directory.GetFiles(Folder, "Log_*@.txt").Single)
         Assert.Contains("| W | Leitung 2 besetzt", Text)
+        Assert.Contains("| E | Verbindung verloren | System.TimeoutException: Server", Text)
         Assert.DoesNotContain("Nur Information", Text)
     End Sub
 #End Region
 
 #Region "Database (ODBC branch, DSN written by .ci/db-setup)"
-    Public Class Customers
-        Inherits DBTableHandler
-        Public Overrides Function CreateObject(NewDBItem As Object) As Object
-            Return New DBRowHandler
-        End Function
-    End Class
-
     <Fact>
     Public Sub OdbcConnectionReadsAndWritesRowsOfATable()
-        NewLogWriter()
-        Dim DSN = If(Environment.GetEnvironmentVariable("SYTETRA_ODBC_DSN"), "SyteTraTest")
-        Dim Con As New DBConnection("Kunden", "DSN=" & DSN, DBConnection.ConnectionTyps.ODBC, "", "")
+        Dim Con = DatabaseTests.OpenConnection("Kunden")
         Try
-            Assert.True(Con.IsOpen, If(Con.LastExection Is Nothing, "", Con.LastExection.ToString))
-            Dim T = "kunden_" & Guid.NewGuid.ToString("N").Substring(0, 8)
-            DBConnection.SqlExecuteNonQuery(Con.CreateTable_Statement(T) & "(id integer primary key, name varchar(50))", Con)
+            Dim T = DatabaseTests.NewTable(Con, "(id integer primary key, name varchar(50))")
 
-            Dim Handler As New Customers With {.TableName = T, .ConnectionName = "Kunden"}
+            Dim Handler As New DatabaseTests.Kunden With {.TableName = T, .ConnectionName = "Kunden"}
             Dim Row = Handler.Add()
             Row("id") = 1
             Row("name") = "Müller"
@@ -112,7 +102,7 @@ Public Class ServicesTests
                 Navigator.Items.Add(Save)
                 Form.Controls.AddRange({Grid, Navigator})
                 Dim Source As New BindingSource
-                Dim Loaded As New Customers With {.TableName = T, .ConnectionName = "Kunden"}
+                Dim Loaded As New DatabaseTests.Kunden With {.TableName = T, .ConnectionName = "Kunden"}
                 Dim GridHandler As New TS_GridHandler(Grid, Source, Navigator, Loaded, Save)
                 Form.Show()
                 Dim Rows = GridHandler.Load("")
@@ -138,8 +128,7 @@ Public Class ServicesTests
     <Fact>
     Public Sub OdbcConnectionOpensWithTheSavedEncryptedPasswordAndHidesIt()
         NewLogWriter()
-        Dim DSN = If(Environment.GetEnvironmentVariable("SYTETRA_ODBC_DSN"), "SyteTraTest")
-        Using Con As New DBConnection("Verschlüsselt", "DSN=" & DSN & ";pwd=", DBConnection.ConnectionTyps.ODBC, "sytetra", "#" & Security.Cryptography.Encrypt("sytetra"), False)
+        Using Con As New DBConnection("Verschlüsselt", "DSN=" & DatabaseTests.DSN & ";pwd=", DBConnection.ConnectionTyps.ODBC, "sytetra", "#" & Security.Cryptography.Encrypt("sytetra"), False)
             Assert.True(Con.IsOpen)
             Assert.Equal(Date.Today, CDate(Con.ExecuteSingleCommand("select current_date")))
             Assert.Contains("pwd=********", Con.ConnectionStringBlindPassword)
@@ -150,11 +139,14 @@ Public Class ServicesTests
 
 #Region "Database setup dialog (SQL Server: T-SQL path)"
     <Fact>
-    Public Sub MssqlDatabaseSetupDialogOpens()
+    Public Sub MssqlDatabaseSetupDialogShowsTheConnectionString()
         Using Dialog As New MSSQLDatabaseSetupDialog("Data Source=sqlserver;Initial Catalog=Agent;Integrated Security=True", "Datenbank")
             Dialog.Show()
             Application.DoEvents()
-            Assert.True(Dialog.Visible)
+            Dim Field = Function(Name As String) Dialog.Controls.Find(Name, True).Single
+            Assert.Equal({"sqlserver", "Agent"}, {Field("DatabaseServer").Text, Field("Databasename").Text})
+            ' Windows authentication needs no user or password.
+            Assert.False(Field("DatabaseUser").Enabled)
             Dialog.Close()
         End Using
     End Sub

@@ -120,10 +120,7 @@ Public Class ServicesTests2
     <Fact>
     Public Sub ServerSendsQueuedMessagesAndDropsAClientThatNoLongerAnswers()
         NewLogWriter()
-        Dim Free As New TcpListener(IPAddress.Loopback, 0)
-        Free.Start()
-        Dim Port = CType(Free.LocalEndpoint, IPEndPoint).Port
-        Free.Stop()
+        Dim Port = FreePort()
         Dim Server As New TCP.TCP_Server("127.0.0.1", Port)
         AddHandler Server.NewClient, Sub(ByRef Interpreter As Object) Interpreter = New SyteTraTests.EchoInterpreter
         Server.Start()

@@ -3,43 +3,12 @@ Imports SyteTra
 Imports SyteTra.Tree
 Imports SyteTra.TK
 Imports SyteTra.TCP
+Imports SyteTra.Tests.ServicesTests
 
 ''' <summary>
 ''' The jobs of the base library that run without a host, called as the program parts call them.
 ''' </summary>
 Public Class SyteTraTests
-
-    Private Shared Function NewTempFolder() As String
-        Dim Folder = Path.Combine(Path.GetTempPath(), "SyteTraTests_" & Guid.NewGuid.ToString("N"))
-        Directory.CreateDirectory(Folder)
-        Return Folder
-    End Function
-
-    ''' <summary>
-    ''' Logging writes to a new writer in Folder; without pop-ups or notifier, which there is no
-    ''' desktop session to show (worker threads would open them off the UI thread).
-    ''' </summary>
-    Private Shared Function NewLogWriter(Folder As String) As Log.TS_LogWriter
-        Dim Writer As New Log.TS_LogWriter(Folder, "Log_<Date>@", ".txt", "dd.MM.yyyy HH.mm.ss", 30, False, SourceLevels.All, True)
-        Logging.LogWriter = Writer
-        Return Writer
-    End Function
-
-#Region "Log writer"
-    <Fact>
-    Public Sub LogWriterWritesTheMessagesOfLoggingToItsFile()
-        Dim Folder = NewTempFolder()
-        Dim Writer = NewLogWriter(Folder)
-        Logging.TraceError("Titel", "Datenbank nicht erreichbar", New InvalidOperationException("Timeout"), Log.TraceMessage.DisplayTypes.Log_Only)
-        Writer.TextWriter.Flush()
-
-        Dim Files = Directory.GetFiles(Folder, "Log_*@.txt")
-        Assert.Single(Files)
-        Writer.TextWriter.Close()
-        Dim Text = File.ReadAllText(Files(0))
-        Assert.Contains("| E | Datenbank nicht erreichbar | System.InvalidOperationException: Timeout", Text)
-    End Sub
-#End Region
 
 #Region "Tree binding"
     Public Class Folder
@@ -123,12 +92,8 @@ Public Class SyteTraTests
 
     <Fact>
     Public Sub ClientAndServerExchangeAMessageOnLoopback()
-        Dim Listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        Listener.Start()
-        Dim Port = CType(Listener.LocalEndpoint, Net.IPEndPoint).Port
-        Listener.Stop()
-
-        NewLogWriter(NewTempFolder())
+        Dim Port = FreePort()
+        NewLogWriter()
         Dim Server As New TCP_Server("127.0.0.1", Port)
         AddHandler Server.NewClient, Sub(ByRef Interpreter As Object) Interpreter = New EchoInterpreter
         Server.Start()

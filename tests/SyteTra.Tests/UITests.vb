@@ -360,6 +360,11 @@ Public Class UITests
         Assert.Equal("Meier ruft an", Notifier.ErrorNotifiery.BalloonTipText)
         Notifier.Notify("Anruf", "")
         Assert.False(Notifier.ErrorNotifiery.Visible)
+        ' Or once the time given has passed.
+        Notifier.Notify("Anruf", "Meier ruft an", ToolTipIcon.Info, 200)
+        Assert.True(Notifier.ErrorNotifiery.Visible)
+        Pump(600)
+        Assert.False(Notifier.ErrorNotifiery.Visible)
     End Sub
 
     ''' <summary>Points the help files at a new folder two levels below a temporary one (Mapping.Save copies two levels up).</summary>

@@ -56,15 +56,12 @@ Public Class PanelTests
 
     ''' <summary>Opens the settings dialog as the tray menu does, runs Act in it, then cancels it.</summary>
     Private Sub InTheSettings(ByVal Act As Action(Of FormSettings))
+        AnswerWhenOpen(Function() Application.OpenForms.OfType(Of FormSettings).FirstOrDefault,
+                       Sub(FS)
+                           Act(CType(FS, FormSettings))
+                           FS.DialogResult = DialogResult.Cancel
+                       End Sub)
         F.OnUI(Function()
-                   Dim T As New Timer With {.Interval = 500}
-                   AddHandler T.Tick, Sub()
-                                          T.Stop()
-                                          Dim FS = Application.OpenForms.OfType(Of FormSettings).First
-                                          Act(FS)
-                                          FS.DialogResult = DialogResult.Cancel
-                                      End Sub
-                   T.Start()
                    F.App.ShowSettings()
                    Return True
                End Function)
@@ -288,18 +285,12 @@ Public Class PanelTests
         Assert.True(Until(Function() CTI.ActiveCall IsNot Nothing))
 
         Dim Asked As Boolean
-        F.OnUI(Function()
-                   Dim T As New Timer With {.Interval = 200}
-                   AddHandler T.Tick, Sub()
-                                          Dim Box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x IsNot Main AndAlso x.Text = Main.Text)
-                                          If Box Is Nothing Then Return
-                                          T.Stop()
-                                          Asked = True
-                                          Box.DialogResult = DialogResult.No
-                                      End Sub
-                   T.Start()
-                   Return Beenden()
-               End Function)
+        AnswerWhenOpen(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x IsNot Main AndAlso x.Text = Main.Text),
+                       Sub(Box)
+                           Asked = True
+                           Box.DialogResult = DialogResult.No
+                       End Sub)
+        F.OnUI(Beenden)
         Assert.True(Asked)
         Assert.False(Tray.IsDisposed)
         ' The agent's action for the exit ran all the same: presence Offline at the server.

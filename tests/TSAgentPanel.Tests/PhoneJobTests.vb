@@ -93,18 +93,11 @@ Partial Public Class PanelTests
                End Function)
 
         Dim Asked As String = Nothing
-        F.OnUI(Function()
-                   Dim T As New Timer With {.Interval = 200}
-                   AddHandler T.Tick, Sub()
-                                          Dim Dlg = Application.OpenForms.OfType(Of Form_MakeCall).FirstOrDefault
-                                          If Dlg Is Nothing Then Return
-                                          T.Stop()
-                                          Asked = Dlg.Controls.OfType(Of TextBox).First.Text
-                                          Dlg.AcceptButton.PerformClick()
-                                      End Sub
-                   T.Start()
-                   Return True
-               End Function)
+        AnswerWhenOpen(Function() Application.OpenForms.OfType(Of Form_MakeCall).FirstOrDefault,
+                       Sub(Dlg)
+                           Asked = Dlg.Controls.OfType(Of TextBox).First.Text
+                           Dlg.AcceptButton.PerformClick()
+                       End Sub)
         PressHotKey1("200", False)
         Assert.Equal("200", Asked)
         Assert.True(Until(Function() CTI.ActiveCall IsNot Nothing))

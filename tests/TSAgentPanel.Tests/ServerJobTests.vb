@@ -21,6 +21,21 @@ Partial Public Class PanelTests
         Return PanelFixture.WaitFor(Function() F.OnUI(Condition))
     End Function
 
+    ''' <summary>Answers the (modal) window Find returns once it is open, as the agent would.</summary>
+    Private Sub AnswerWhenOpen(ByVal Find As Func(Of Form), ByVal Answer As Action(Of Form))
+        F.OnUI(Function()
+                   Dim T As New Timer With {.Interval = 200}
+                   AddHandler T.Tick, Sub()
+                                          Dim W = Find()
+                                          If W Is Nothing Then Return
+                                          T.Stop()
+                                          Answer(W)
+                                      End Sub
+                   T.Start()
+                   Return True
+               End Function)
+    End Sub
+
     ''' <summary>Sends a presence change and waits for the server's answer, so messages sent before it are handled.</summary>
     Private Sub RoundTrip(ByVal State As String)
         F.OnUI(Function()
@@ -99,18 +114,11 @@ Partial Public Class PanelTests
         Assert.True(Until(Function() Main.TextBoxMedia.Text.Contains("Bestellung 4711") AndAlso Main.TabControlMain.SelectedTab Is Main.TabPageMedia))
 
         Dim Asked As String = Nothing
-        F.OnUI(Function()
-                   Dim T As New Timer With {.Interval = 200}
-                   AddHandler T.Tick, Sub()
-                                          Dim Box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Text = "Kontakt annehmen?")
-                                          If Box Is Nothing Then Return
-                                          T.Stop()
-                                          Asked = Box.Text
-                                          Box.DialogResult = DialogResult.Yes
-                                      End Sub
-                   T.Start()
-                   Return True
-               End Function)
+        AnswerWhenOpen(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Text = "Kontakt annehmen?"),
+                       Sub(Box)
+                           Asked = Box.Text
+                           Box.DialogResult = DialogResult.Yes
+                       End Sub)
         Push("media info@example.org Anfrage Katalog")
         Assert.True(Until(Function() Main.TextBoxMedia.Text.Contains("Anfrage Katalog")))
         Assert.NotNull(Asked)
@@ -186,18 +194,11 @@ Partial Public Class PanelTests
     <Fact>
     Public Sub ServerSettingsClick_OpensTheSettingsDialog_UMSPickUpReachesThePanel()
         Dim Opened As Boolean
-        F.OnUI(Function()
-                   Dim T As New Timer With {.Interval = 300}
-                   AddHandler T.Tick, Sub()
-                                          Dim FS = Application.OpenForms.OfType(Of FormSettings).FirstOrDefault
-                                          If FS Is Nothing Then Return
-                                          T.Stop()
-                                          Opened = FS.Visible AndAlso FS.UserSettings_TS_TreePropertyControl.TS_TreeView1.SelectedNode IsNot Nothing
-                                          FS.DialogResult = DialogResult.Cancel
-                                      End Sub
-                   T.Start()
-                   Return True
-               End Function)
+        AnswerWhenOpen(Function() Application.OpenForms.OfType(Of FormSettings).FirstOrDefault,
+                       Sub(FS)
+                           Opened = FS.Visible AndAlso CType(FS, FormSettings).UserSettings_TS_TreePropertyControl.TS_TreeView1.SelectedNode IsNot Nothing
+                           FS.DialogResult = DialogResult.Cancel
+                       End Sub)
         Push("settings")
         Assert.True(PanelFixture.WaitFor(Function() Opened))
 

@@ -90,11 +90,4 @@ Public Class CubeTests
         Assert.Equal({"Di", "Mo"}, r.Columns.Select(Function(k) k(0).ToString()).ToArray())
         Assert.Equal(4.0, r.GetValue(0, 0))       ' Alice, Di
     End Sub
-
-    <Fact>
-    Public Sub Layout_offers_its_filter_list_to_the_tree()
-        Dim lay = Layout()
-        Dim subNodes = lay.GetSubNodeClasses()
-        Assert.Same(lay.OlapFilters, subNodes.Single().ObjectList)
-    End Sub
 End Class

@@ -5,7 +5,7 @@ using System.Threading;
 using Com.Garlabex.Asn1.Runtime;
 using ENetASNLibV4;
 using ENetCLRLib;
-using Jallavik.Shared.Common;
+using UCServerStandIn;
 using Xunit;
 
 namespace UCServerConnector.Tests
@@ -25,16 +25,6 @@ namespace UCServerConnector.Tests
             var argument = (T)Activator.CreateInstance(typeof(T), new object[] { new object[0] });
             argument.Decode(new Asn1BerDecodeBuffer(invoke.argument.mValue));
             return argument;
-        }
-    }
-
-    /// <summary>The peer's transport: TransportLayer_TCP over the socket the listener accepted.</summary>
-    internal class AcceptedTransport : TransportLayer_TCP
-    {
-        public AcceptedTransport(Socket socket) : base("127.0.0.1", ((IPEndPoint)socket.LocalEndPoint).Port)
-        {
-            m_TcpSocket = socket;
-            m_eStatus = E_STATUSTYP.CONNECTED;
         }
     }
 

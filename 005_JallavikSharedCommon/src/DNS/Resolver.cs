@@ -48,7 +48,7 @@ namespace Jallavik.Shared.Common.DNS
 
     /// <summary>
     /// DNS resolver (over DnsClient). The name servers come from the appSettings key
-    /// "DnsServers" (comma separated, "host" or "host:port"); without it, the system's.
+    /// "DnsServers" (comma separated, "address" or "address:port"); without it, the system's.
     /// </summary>
     public class Resolver
     {

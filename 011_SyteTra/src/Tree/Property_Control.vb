@@ -30,14 +30,6 @@ Namespace Tree
             End Set
         End Property
 
-        Private _TreeView As TS_TreeView
         Public Overridable Property TreeView As TS_TreeView Implements I_TreeNodeView.TreeView
-            Get
-                Return _TreeView
-            End Get
-            Set(value As TS_TreeView)
-                _TreeView = value
-            End Set
-        End Property
     End Class
 End Namespace

@@ -11,10 +11,6 @@ namespace UCServerConnector.Model
         public string sContactID;
         public long lPresenceState;
 
-        internal ContactStatusResultEntry()
-        {
-        }
-
         internal ContactStatusResultEntry(AsnContactStatusResultEntry asnEntry)
         {
             lClientSearchID = asnEntry.iClientSearchID == null ? 0 : asnEntry.iClientSearchID.mValue;

@@ -6,12 +6,10 @@ namespace UCServerConnector.Model
     public class CtiLineInfo
     {
         public string sLinePhoneNumber;
-        internal OptionalParameters optionalParams;
 
         internal CtiLineInfo(AsnCtiLineInfo asnCtiLineInfo)
         {
             sLinePhoneNumber = Common.Asn1ToString(asnCtiLineInfo.u8sLinePhoneNumber);
-            optionalParams = new OptionalParameters(asnCtiLineInfo.optionalParams);
         }
     }
 }

@@ -1,7 +1,6 @@
 namespace UCServerConnector.Model
 {
     using System;
-    using Com.Garlabex.Asn1.Runtime;
     using ENetASNLibV4;
 
     /// <summary>
@@ -23,10 +22,6 @@ namespace UCServerConnector.Model
         public string sSubject;
         public string sMemo;
 
-        public NetDatabaseJournal()
-        {
-        }
-
         internal NetDatabaseJournal(AsnNetDatabaseJournal asnJournal)
         {
             sConnectionID = Common.Asn1ToString(asnJournal.u8sConnectionID);
@@ -39,23 +34,6 @@ namespace UCServerConnector.Model
             dateStartTime = asnJournal.stStartTime == null ? DateTime.MinValue : Common.FromOADate(asnJournal.stStartTime.mValue);
             sSubject = Common.Asn1ToString(asnJournal.u8sSubject);
             sMemo = Common.Asn1ToString(asnJournal.u8sMemo);
-        }
-
-        internal AsnNetDatabaseJournal GetAsnObject()
-        {
-            return new AsnNetDatabaseJournal
-            {
-                u8sConnectionID = Common.EnsureAsn1String(sConnectionID),
-                u8sLineUserName = Common.EnsureAsn1String(sLineUserName),
-                u8sRemoteNumberSC = Common.EnsureAsn1String(sRemoteNumberSC),
-                iCallType = new Asn1Integer((long)eJournalCalltype),
-                iOrigin = new Asn1Integer(lOrigin),
-                iReadFlag = new Asn1Integer(lReadFlag),
-                iDurationConnected = new Asn1Integer(lDurationConnected),
-                stStartTime = new AsnSystemTime(dateStartTime.ToOADate()),
-                u8sSubject = Common.EnsureAsn1String(sSubject),
-                u8sMemo = Common.EnsureAsn1String(sMemo)
-            };
         }
 
         public object Clone()

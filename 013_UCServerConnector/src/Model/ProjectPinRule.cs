@@ -13,10 +13,6 @@ namespace UCServerConnector.Model
         public string sUserEnteredUserID;
         public bool bAssociatedCallIsPrivateCall;
 
-        public ProjectPinRule()
-        {
-        }
-
         internal ProjectPinRule(AsnProjectPinRule asnProjectPinRule)
         {
             sProjectName = Common.Asn1ToString(asnProjectPinRule.u8sProjectName);

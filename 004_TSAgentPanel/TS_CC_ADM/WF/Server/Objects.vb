@@ -75,7 +75,6 @@ Namespace WF.Server.Conversation
 
         Private _Conversation As Conversation
         Private TextBoxMessages As New TextBox With {.Multiline = True, .ReadOnly = True, .Dock = DockStyle.Fill, .ScrollBars = ScrollBars.Vertical}
-        Private WithEvents TextBoxInput As New TextBox With {.Dock = DockStyle.Bottom}
 
         Public Sub New(ByVal Conversation As Conversation)
             _Conversation = Conversation
@@ -83,7 +82,6 @@ Namespace WF.Server.Conversation
             Me.Size = New Size(360, 280)
             Me.ShowInTaskbar = True
             Me.Controls.Add(TextBoxMessages)
-            Me.Controls.Add(TextBoxInput)
         End Sub
 
         Protected Overrides ReadOnly Property ShowWithoutActivation As Boolean
@@ -98,18 +96,6 @@ Namespace WF.Server.Conversation
 
         Private Sub Form_Conversation_Activated(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Activated
             _Conversation.Seen = True
-        End Sub
-
-        ''' <summary>Enter sends the line to the partner (CHAT id;text).</summary>
-        Private Sub TextBoxInput_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles TextBoxInput.KeyDown
-            If e.KeyCode = Keys.Enter AndAlso TextBoxInput.Text.Trim <> "" Then
-                If TCP_Agent_Sender.Send("CHAT " & _Conversation.Id & ";" & TextBoxInput.Text.Replace(";", ",")) Then
-                    _Conversation.Messages.Add(DB.Global_Settings.MyUser & ": " & TextBoxInput.Text)
-                    ShowMessages()
-                    TextBoxInput.Clear()
-                End If
-                e.SuppressKeyPress = True
-            End If
         End Sub
     End Class
 End Namespace
@@ -136,7 +122,6 @@ Namespace WF.Server.Media
         Public AutoAccept As Boolean
         Public From As String = ""
         Public Subject As String = ""
-        Public Text As String = ""
 
         ''' <summary>Takes the contact for the agent (ACCEPTMEDIACONTACT id;agent).</summary>
         Public Sub AcceptCCContact(ByVal AgentId As String)
@@ -144,7 +129,7 @@ Namespace WF.Server.Media
         End Sub
 
         Public Overrides Function ToString() As String
-            Return From & vbCrLf & Subject & vbCrLf & vbCrLf & Text
+            Return From & vbCrLf & Subject
         End Function
     End Class
 
@@ -178,7 +163,6 @@ End Namespace
 
 Namespace WF.Server.CallBack
     Public Class CallBackItem
-        Public Id As String = ""
         Public Name As String = ""
         Public PhoneNumber As String = ""
         Public DueTime As Date
@@ -188,7 +172,6 @@ Namespace WF.Server.CallBack
     End Class
 
     Public Class JournalItem
-        Public Id As String = ""
         Public Text As String = ""
         Public Overrides Function ToString() As String
             Return Text
@@ -197,7 +180,6 @@ Namespace WF.Server.CallBack
 
     ''' <summary>Settings of the callback warning (shown on the About page's binding source).</summary>
     Public Class CallbackSettings
-        Public Property PopUpIntervall As Integer
     End Class
 
     Public Class CBWarningLevelReachedEventArgs

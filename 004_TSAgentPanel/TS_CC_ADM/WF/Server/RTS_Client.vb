@@ -1,12 +1,11 @@
 Imports SyteTra
-Imports System.Xml.Serialization
 
 Namespace WF.Server.RTS
 
     ''' <summary>
     ''' The agent's session at the TS server. Methods named like server messages (LogOnError,
     ''' SetConfig, Set...) are called by TCP_Client through TCP_Handler as "RTS.&lt;name&gt;"; the
-    ''' commands it sends are LOGON, SAVEUSERSETTING, SETPRESENCE, CHAT, ACCEPTMEDIACONTACT and
+    ''' commands it sends are LOGON, SAVEUSERSETTING, SETPRESENCE, ACCEPTMEDIACONTACT and
     ''' GETUNREADJOURNAL.
     ''' </summary>
     Public Class RTS_Client

@@ -41,7 +41,6 @@ Namespace WF.Server.RTS
 
     ''' <summary>The telephony location of the agent: which TAPI provider and line settings.</summary>
     Public Class TK_Location
-        Public Name As String = ""
         Public TapiProviderName As String = ""
         <XmlIgnore()> Public TK_Setting As SyteTra.TK.I_TKSetting = New SyteTra.TK.TKSetting
 
@@ -76,12 +75,11 @@ Namespace WF.Server.RTS
         Public QueueType As QueueTypes
     End Class
 
-    ''' <summary>The state of one queue (or one agent's presence) as the server reports it.</summary>
+    ''' <summary>One queue (or one agent's presence) the agent watches.</summary>
     Public Class Queue_Monitor
         Public Queue As Queue
         ''' <summary>The line the queue's calls arrive on, where the panel has one.</summary>
         Public T_Line As SyteTra.TK.I_CTI
-        Public State As String = ""
     End Class
 
     ''' <summary>One contact of a search result: name and number; a click on the number asks for a call.</summary>
@@ -125,7 +123,7 @@ Namespace WF.Server.RTS
         End Sub
     End Class
 
-    ''' <summary>A window listing the queues the agent watches and their state.</summary>
+    ''' <summary>A window listing the queues the agent watches.</summary>
     Public Class FormMonitor
         Inherits Form
 
@@ -137,14 +135,13 @@ Namespace WF.Server.RTS
             Me.Size = New Size(420, 300)
             ListViewQueues.Columns.Add("Warteschlange", 200)
             ListViewQueues.Columns.Add("Adresse", 120)
-            ListViewQueues.Columns.Add("Status", 80)
             Me.Controls.Add(ListViewQueues)
         End Sub
 
         Protected Sub Fill()
             ListViewQueues.Items.Clear()
             For Each QM In TCP_Agent_Sender.TCP.RTS.Queue_Monitors.Values
-                ListViewQueues.Items.Add(New ListViewItem(New String() {QM.Queue.Name, QM.Queue.Address, QM.State}))
+                ListViewQueues.Items.Add(New ListViewItem(New String() {QM.Queue.Name, QM.Queue.Address}))
             Next
         End Sub
 

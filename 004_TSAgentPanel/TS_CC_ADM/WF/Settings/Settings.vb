@@ -85,21 +85,16 @@ Namespace WF.CodeFunctions
     Public Class FunctionGroup
         Public Enum FunctionTypes
             CodeFunction
-            Program
         End Enum
 
         Public Name As String = ""
         Public FunctionType As FunctionTypes
         Public InternalFunctionName As String = ""
-        Public Parameter As String = ""
 
-        ''' <summary>Carries out the function: a program is started, CREATE_MONITOR opens the monitor.</summary>
+        ''' <summary>Carries out the function: CREATE_MONITOR opens the monitor.</summary>
         Public Function Execute(ByVal Group As Settings.FormTableGroup, ByVal Visible As Boolean, ByVal Activate As Boolean, ByVal Value As Object, ByVal Wait As Boolean) As Object
             Logging.TraceInformation("FunctionGroup.Execute " & Name & " " & InternalFunctionName)
-            If FunctionType = FunctionTypes.Program Then
-                Dim P = Process.Start(Parameter)
-                If Wait AndAlso P IsNot Nothing Then P.WaitForExit()
-            ElseIf InternalFunctionName.ToUpper = "CREATE_MONITOR" AndAlso Visible Then
+            If InternalFunctionName.ToUpper = "CREATE_MONITOR" AndAlso Visible Then
                 Server.RTS.FormMonitor.ShowMonitor(Nothing, TCP_Agent_Sender.TCP.RTS.RTS_Client_Config)
             End If
             Return Nothing
