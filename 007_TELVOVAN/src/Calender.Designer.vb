@@ -34,7 +34,7 @@ Partial Class Calender
         Me.View1_ToolStripButton = New System.Windows.Forms.ToolStripButton()
         Me.ToolStripSeparator1 = New System.Windows.Forms.ToolStripSeparator()
         Me.Back_ToolStripButton = New System.Windows.Forms.ToolStripButton()
-        Me.ToolStripSeparator3 = New System.Windows.Forms.ToolStripSeparator()
+        Me.ToolStripSeparator3 = New System.Windows.Forms.ToolStripLabel()
         Me.ToDay_ToolStripButton = New System.Windows.Forms.ToolStripButton()
         Me.Next_ToolStripButton = New System.Windows.Forms.ToolStripButton()
         Me.ToolStripSeparator2 = New System.Windows.Forms.ToolStripSeparator()
@@ -231,6 +231,6 @@ Partial Class Calender
     Friend WithEvents Save_ToolStripButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents Planer_TableView1 As TELVOVAN.planer_TableView
     Friend WithEvents DateTimePicker1 As System.Windows.Forms.DateTimePicker
-    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripLabel
 
 End Class

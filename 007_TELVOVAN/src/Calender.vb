@@ -384,8 +384,8 @@ Public Class Calender
     End Sub
 
     Private Sub ToolStrip1_Resize(sender As Object, e As EventArgs) Handles ToolStrip1.Resize
-        ' The picker is placed over the fixed 200x25 separator, shrunk by 5 px on each side and 3
-        ' px top and bottom, giving 190x19.
+        ' The picker is placed over the fixed 200x25 placeholder (a label, as Mono lays a separator
+        ' out 6 px wide whatever its size), shrunk by 5 px on each side and 3 px top and bottom.
         Dim Rec = ToolStripSeparator3.Bounds
         Rec.Inflate(-5, -3)
         DateTimePicker1.Bounds = Rec

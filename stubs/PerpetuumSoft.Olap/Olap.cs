@@ -2,7 +2,7 @@
 // It holds only the namespaces, types and members that 003_TSOLAPCube calls, and does their work plainly:
 // the cube groups the rows of a DataTable/DataView/IEnumerable by the Y (row) and X (column) dimension
 // fields, sums the facts (or counts rows when there is no fact), honours the fields' filters, and the grid
-// paints the result. Save/Load write the field lists and filters as XML of this stand-in's own.
+// paints the result. Save/Load write the field lists as XML of this stand-in's own; the caller keeps the filters.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -83,7 +83,7 @@ namespace PerpetuumSoft.Olap
     public class DataCubeSettings
     {
         [Flags]
-        public enum UpdateMode { None = 0, Fields = 1, Filters = 2, All = 3 }
+        public enum UpdateMode { None = 0, Fields = 1 }
     }
 
     public class CellStyle
@@ -183,7 +183,7 @@ namespace PerpetuumSoft.Olap
         /// <summary>The layout as the XML that Save writes; setting it loads it.</summary>
         public string Layout
         {
-            get { using (var ms = new MemoryStream()) { Save(ms, DataCubeSettings.UpdateMode.All); return System.Text.Encoding.UTF8.GetString(ms.ToArray()); } }
+            get { using (var ms = new MemoryStream()) { Save(ms, DataCubeSettings.UpdateMode.Fields); return System.Text.Encoding.UTF8.GetString(ms.ToArray()); } }
             set { if (string.IsNullOrEmpty(value)) return; using (var ms = new MemoryStream(System.Text.Encoding.UTF8.GetBytes(value))) Load(ms); }
         }
 
@@ -193,19 +193,8 @@ namespace PerpetuumSoft.Olap
             void add(string area, FieldCollection list)
             {
                 foreach (var f in list)
-                {
-                    var e = new XElement("Field", new XAttribute("Area", area), new XAttribute("Expression", f.Expression ?? ""),
-                        new XAttribute("Caption", f.Caption ?? ""), new XAttribute("Width", f.Width));
-                    if ((mode & DataCubeSettings.UpdateMode.Filters) != 0)
-                    {
-                        if (f.Filter is FilterByValue fv)
-                            e.Add(new XElement("FilterByValue", fv.ExcludedValues.Keys.Cast<object>().Select(k =>
-                                new XElement("Value", new XAttribute("Type", k.GetType().FullName), Convert.ToString(k, CultureInfo.InvariantCulture)))));
-                        else if (f.Filter is FilterByCondition fc)
-                            e.Add(new XElement("FilterByCondition", new XAttribute("Expression", fc.Expression ?? "")));
-                    }
-                    root.Add(e);
-                }
+                    root.Add(new XElement("Field", new XAttribute("Area", area), new XAttribute("Expression", f.Expression ?? ""),
+                        new XAttribute("Caption", f.Caption ?? ""), new XAttribute("Width", f.Width)));
             }
             if ((mode & DataCubeSettings.UpdateMode.Fields) != 0)
             {
@@ -224,20 +213,6 @@ namespace PerpetuumSoft.Olap
                 foreach (var l in new[] { XDimensions, YDimensions, Facts, InactiveFields })
                     foreach (var old in l.Where(x => x.Expression == expr).ToList()) l.Remove(old);
                 var f = new Field(expr) { Caption = (string)e.Attribute("Caption") ?? expr, Width = (int?)e.Attribute("Width") ?? 100 };
-                var fv = e.Element("FilterByValue");
-                if (fv != null)
-                {
-                    var filter = new FilterByValue();
-                    foreach (var v in fv.Elements("Value"))
-                    {
-                        var type = Type.GetType((string)v.Attribute("Type") ?? "System.String") ?? typeof(string);
-                        var key = Convert.ChangeType(v.Value, type, CultureInfo.InvariantCulture);
-                        filter.ExcludedValues[key] = key;
-                    }
-                    f.Filter = filter;
-                }
-                var fc = e.Element("FilterByCondition");
-                if (fc != null) f.Filter = new FilterByCondition((string)fc.Attribute("Expression"));
                 switch ((string)e.Attribute("Area"))
                 {
                     case "X": XDimensions.Add(f); break;

@@ -94,8 +94,9 @@ Public Class CalenderTests
         ClickButton("ToDay_ToolStripButton")
         Assert.Equal(Today, Table.StartDate)
 
-        ' A day outside the shown range builds the view around it.
+        ' A day outside the shown range builds the view around it; the picker has the room the design gives it.
         ClickButton("View7_ToolStripButton")
+        Assert.Equal(190, Form.Calender.Controls.OfType(Of DateTimePicker)().Single().Width)
         Form.Calender.Controls.OfType(Of DateTimePicker)().Single().Value = Monday.AddDays(23)
         Pump()
         Assert.Equal(Monday.AddDays(23), Form.Calender.SelectedDay)

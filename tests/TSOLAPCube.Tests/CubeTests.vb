@@ -67,6 +67,10 @@ Public Class CubeTests
         Assert.Matches("^Agent IN \('(Alice|Carl)','(Alice|Carl)'\) $", saved(0).GetSQLFilterExpression(enTS_FilterByValType.Included))
         Assert.Equal(enTS_OlapCubeFilterType.ByCondition, saved(1).FilterType)
         Assert.Equal("Calls > 2", saved(1).GetSQLFilterExpression())
+
+        ' Clearing the filters after the save shows the unfiltered totals again
+        ClickToolbar(ctl, "btn_ClearFilters")
+        Assert.Equal(15.0, Grid(ctl).Result.GetValue(-1, -1))
     End Sub
 
     <Fact>
