@@ -7,9 +7,11 @@
 '   journal.txt       user;text, the unread journal entries (GETUNREADJOURNAL)
 '   callbacks.txt     user;name;number;minutes from now
 ' Lines typed on its console push messages to every panel logged on:
-'   chat <partner> <text> | media|automedia <from> <subject> | click Show|ShowJournal | settings
+'   chat <partner> <text> | media|automedia <from> <subject> | click Show|ShowJournal
+'   settings [page]   (the settings dialog, on the page named by its node's type: UserSetting, About)
 '   ums PickUp|PickUpError <callid> | callbacks [clear]   (sends callbacks.txt again, or none)
-'   search <text>   (a contact search's result the panel did not ask for)
+'   search <text> [type]   (a search's result the panel did not ask for; type Contact (default),
+'                          Phone, SuggestNumbers, FaxComplExt or HistoryResult)
 ' Usage: mono TSServer.exe [port] [datafolder]     (port 8999, data beside the exe)
 Imports System.Net
 Imports System.Net.Sockets
@@ -184,11 +186,11 @@ Module TSServer
                         Case "click"
                             S.Send("RTS.ClickObject " & W(1))
                         Case "settings"
-                            S.Send("RTS.ClickSettings")
+                            S.Send("RTS.ClickSettings" & If(W.Length > 1, " " & W(1), ""))
                         Case "ums"
                             S.Send("RTS.SetUMSCommand " & W(1) & ";" & W(2))
                         Case "search"
-                            Search(S, W(1), "Contact")
+                            Search(S, W(1), If(W.Length > 2, W(2).Trim, "Contact"))
                     End Select
                 Next
             End SyncLock

@@ -73,15 +73,20 @@ Partial Public Class PanelTests
     End Sub
 
     <Fact>
-    Public Sub Chat_FromTheServerOpensTheConversation_TrayBlinksUntilItIsSeen()
+    Public Sub Chat_FromTheServerOpensTheConversationWithAllItsMessages_TrayBlinksUntilItIsSeen()
         Dim Tray = Form_Main_AgentPanel.SharedInstance
         Dim Blinking = Function() CBool(GetType(Form_Main_AgentPanel).GetField("ShowWarning", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Tray))
         Push("chat Bob Hallo Agent")
         Assert.True(Until(Function() F.App.RTS_Client.ConversationManager.AllConversations.ContainsKey("chatBob")))
         Dim C = F.OnUI(Function() F.App.RTS_Client.ConversationManager.AllConversations("chatBob"))
         Assert.True(Until(Function() C.Conversation_Form IsNot Nothing AndAlso C.Conversation_Form.Visible))
+        Push("chat Bob Noch da?")
+        Assert.True(Until(Function() C.Conversation_Form.Controls.OfType(Of TextBox).First.Text.Contains("Bob: Noch da?")))
         Assert.Contains("Bob: Hallo Agent", F.OnUI(Function() C.Conversation_Form.Controls.OfType(Of TextBox).First.Text))
         Assert.True(Until(Blinking))
+        ' The tray icon alternates between two plain colours.
+        Dim Colours As New HashSet(Of Integer)
+        Assert.True(Until(Function() Colours.Add(Tray.NotifyIconMain.Icon.ToBitmap.GetPixel(8, 8).ToArgb) AndAlso Colours.Count = 2))
         ' The agent brings the chat window forward (as the window manager reports it).
         F.OnUI(Function()
                    GetType(Form).GetMethod("OnActivated", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(C.Conversation_Form, {EventArgs.Empty})
@@ -192,14 +197,14 @@ Partial Public Class PanelTests
     End Sub
 
     <Fact>
-    Public Sub ServerSettingsClick_OpensTheSettingsDialog_UMSPickUpReachesThePanel()
+    Public Sub ServerSettingsClick_OpensTheSettingsDialogOnTheNamedPage_UMSPickUpReachesThePanel()
         Dim Opened As Boolean
         AnswerWhenOpen(Function() Application.OpenForms.OfType(Of FormSettings).FirstOrDefault,
                        Sub(FS)
-                           Opened = FS.Visible AndAlso CType(FS, FormSettings).UserSettings_TS_TreePropertyControl.TS_TreeView1.SelectedNode IsNot Nothing
+                           Opened = FS.Visible AndAlso TypeOf CType(FS, FormSettings).UserSettings_TS_TreePropertyControl.TS_TreeView1.SelectedNode.Tag Is myAppSettings.About
                            FS.DialogResult = DialogResult.Cancel
                        End Sub)
-        Push("settings")
+        Push("settings About")
         Assert.True(PanelFixture.WaitFor(Function() Opened))
 
         Dim Command As WF.Server.UMS.UMSCall_PickUp = Nothing

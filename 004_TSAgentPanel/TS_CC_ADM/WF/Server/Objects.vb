@@ -47,7 +47,7 @@ Namespace WF.Server.Conversation
         Public Function Add(ByVal Conversation As Conversation) As Conversation
             Dim Known As Conversation = Nothing
             If AllConversations.TryGetValue(Conversation.Id, Known) Then
-                Known.Messages = Conversation.Messages
+                Known.Messages.AddRange(Conversation.Messages)
                 Known.Seen = False
                 Return Known
             End If

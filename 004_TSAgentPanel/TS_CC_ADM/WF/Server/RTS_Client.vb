@@ -173,8 +173,20 @@ Namespace WF.Server.RTS
             RaiseEvent ObjectClicked(Me, e)
         End Sub
 
-        Public Sub ClickSettings(ByVal Sender As Object)
-            RaiseEvent SettingsClicked(Me, New RequestClientSettingsEventArgs)
+        ''' <summary>Server: opens the settings dialog on the page Page names by its node's type (UserSetting, About); none selects the first.</summary>
+        Public Sub ClickSettings(ByVal Sender As Object, Optional ByVal Page As String = "")
+            Dim e As New RequestClientSettingsEventArgs
+            If Page.Trim <> "" Then
+                For Each A In AppDomain.CurrentDomain.GetAssemblies
+                    Try
+                        Dim T = A.GetTypes.FirstOrDefault(Function(x) x.Name = Page.Trim AndAlso Not x.IsAbstract AndAlso GetType(Tree.I_TreeNodeBindable).IsAssignableFrom(x))
+                        If T IsNot Nothing Then e.SelectedSettings = CType(Activator.CreateInstance(T), Tree.I_TreeNodeBindable) : Exit For
+                    Catch ex As Exception
+                        ' An assembly whose types can't all be loaded holds no settings page.
+                    End Try
+                Next
+            End If
+            RaiseEvent SettingsClicked(Me, e)
         End Sub
 #End Region
 
