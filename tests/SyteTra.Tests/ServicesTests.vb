@@ -342,9 +342,12 @@ Public Class ServicesTests
                                          .EmailAddress1 = "hans@example.org"}
         Card.BusinessAddress = New vCard.Card.Address With {.Street = "Hauptstr. 1", .City = "Berlin", .PostalCode = "10115"}
         Card.SaveAs(FileName)
+        ' As Outlook writes it, with CRLF line ends.
+        File.WriteAllText(FileName, String.Join(vbCrLf, File.ReadAllLines(FileName)))
         Dim Back As New vCard.Card
         Back.Load(FileName)
         Assert.Equal("Müller", Back.Surname)
+        Assert.Equal("Hans", Back.GivenName)
         Assert.Equal("+4930123456", Back.BusinessPhone)
         Assert.Equal("Berlin", Back.BusinessAddress.City)
     End Sub

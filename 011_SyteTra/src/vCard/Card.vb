@@ -251,8 +251,8 @@ Public Class Card
             Dim lines As String() = content.Split(Environment.NewLine)
 
             For idx As Integer = 0 To lines.Length - 1
-                ' Any LF left after splitting is removed, so each entry holds only the line text.
-                lines(idx) = lines(idx).Replace(vbLf, "")
+                ' Any CR or LF left after splitting is removed, so each entry holds only the line text.
+                lines(idx) = lines(idx).Replace(vbLf, "").Replace(vbCr, "")
             Next
 
             Dim currentName As String = "", currentValue As String = ""
