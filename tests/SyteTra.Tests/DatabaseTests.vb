@@ -163,19 +163,17 @@ Public Class DatabaseTests
         Dim T = NewTable(Con, "(id integer primary key, name varchar(20))", {1, "Anna"}, {2, "Bernd"})
         Try
             Using Form As New Form
-                Dim Grid As New DataGridView With {.Dock = DockStyle.Fill}
+                Dim Source As New BindingSource
+                Dim Grid As New DataGridView With {.Dock = DockStyle.Fill, .DataSource = Source}
                 Dim Navigator As New BindingNavigator(True)
                 Dim Save As New ToolStripButton("Speichern")
                 Dim Refresh As New ToolStripButton("Neu laden")
                 Navigator.Items.AddRange({Save, Refresh})
                 Form.Controls.AddRange({Grid, Navigator})
-                Dim Source As New BindingSource
                 Dim Handler As New Kunden With {.TableName = T, .ConnectionName = "Liste"}
                 Dim GridHandler As New TS_GridHandler(Grid, Source, Navigator, Handler, Save, Refresh)
                 Form.Show()
                 GridHandler.Load("", , , "name")
-                ' Mono's grid takes the columns only when bound after the load.
-                Grid.DataSource = Source
                 Application.DoEvents()
 
                 Source.Position = 0

@@ -96,19 +96,17 @@ Public Class ServicesTests
 
             ' A grid bound through TS_GridHandler shows the row, and its save button writes an edit back.
             Using Form As New Form
-                Dim Grid As New DataGridView With {.Dock = DockStyle.Fill}
+                Dim Source As New BindingSource
+                Dim Grid As New DataGridView With {.Dock = DockStyle.Fill, .DataSource = Source}
                 Dim Navigator As New BindingNavigator(True)
                 Dim Save As New ToolStripButton("Speichern")
                 Navigator.Items.Add(Save)
                 Form.Controls.AddRange({Grid, Navigator})
-                Dim Source As New BindingSource
                 Dim Loaded As New DatabaseTests.Kunden With {.TableName = T, .ConnectionName = "Kunden"}
                 Dim GridHandler As New TS_GridHandler(Grid, Source, Navigator, Loaded, Save)
                 Form.Show()
                 Dim Rows = GridHandler.Load("")
                 Assert.Equal("Müller", CType(Rows(0), DBRowHandler)("name"))
-                ' Mono's grid takes the columns only when bound after the load.
-                Grid.DataSource = Source
                 Application.DoEvents()
                 Assert.Equal("Müller", Grid.Rows(0).Cells("name").Value)
                 Grid.CurrentCell = Grid.Rows(0).Cells("name")

@@ -62,6 +62,9 @@ Namespace DB
 			Dim ErrString As ArrayList = m_tablehandler.Load(Filter, LoadFilter, Reload, OrderBy, True, False)
 			m_bindingsource.DataSource = m_tablehandler
 			m_bindingsource.ResetBindings(True)
+			' A grid bound before the load (as a designer binds it) shows no rows under Mono until it is bound again.
+			m_datagridview.DataSource = Nothing
+			m_datagridview.DataSource = m_bindingsource
 			' Freshly loaded data has no edits, so Save starts disabled.
 			If m_savebutton IsNot Nothing Then
 				m_savebutton.Enabled = False
