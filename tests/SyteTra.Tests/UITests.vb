@@ -150,7 +150,9 @@ Public Class UITests
         Pump(100)
         Dim Mover = Panel.Controls.OfType(Of Desiner.HelpControl).First(Function(c) c.Width > 1 AndAlso c.Height > 1)
         Mouse(Mover, "MouseDown", MouseButtons.Left, 0, 0)
-        Mouse(Mover, "MouseMove", MouseButtons.Left, 17, 18)
+        ' Mono reports the moves of the hidden mover relative to its parent.
+        Cursor.Position = Mover.PointToScreen(New System.Drawing.Point(17, 18))
+        Mouse(Mover, "MouseMove", MouseButtons.Left, Mover.Left + 17, Mover.Top + 18)
         Mouse(Mover, "MouseUp", MouseButtons.Left, 17, 18)
         Pump(100)
     End Sub

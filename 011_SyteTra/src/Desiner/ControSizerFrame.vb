@@ -239,13 +239,19 @@ Public Class ControSizerFrame
     End Sub
     Dim Moving As Boolean
     Dim Pos As Point
+    Dim LastCursor As Point
     Private Sub Mover_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Mover.MouseMove
         If Moving = False Then Exit Sub
         Logging.TraceInformation(e.Location.ToString)
 
         ' The offset is the distance of the pointer from the frame's starting corner. It is added
-        ' to Org_Loacation and snapped to the grid.
-        Dim offset As Point = New Point(e.X - Pos.X, e.Y - Pos.Y)
+        ' to Org_Loacation and snapped to the grid. The pointer is read from the cursor, because
+        ' Mono reports the moves of the hidden handle relative to its parent, and keeps sending
+        ' moves while the guide lines are laid out under a pointer that stays put.
+        If Cursor.Position = LastCursor Then Exit Sub
+        LastCursor = Cursor.Position
+        Dim P As Point = Mover.PointToClient(LastCursor)
+        Dim offset As Point = New Point(P.X - Pos.X, P.Y - Pos.Y)
         For Each CS1 As ControlSizer In ListOfControlSizer
             With CS1
                 Try

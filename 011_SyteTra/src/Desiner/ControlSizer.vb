@@ -152,13 +152,20 @@ Class ControlSizer
     End Sub
     Dim Sizeing As Boolean
     Dim Pos As Point
+    Dim LastCursor As Point
     Private Sub Sizer_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
         ' Moving is True only while SizerChanged is being raised, so the change handlers can tell
         ' sizer-driven updates apart.
         Moving = True
-        If Sizeing Then
+        If Sizeing AndAlso Cursor.Position <> LastCursor Then
+            LastCursor = Cursor.Position
             Dim SizeOffset As New Point()
             Dim LocationOffset As New Point()
+            ' The pointer is read from the cursor, because Mono reports the moves of the hidden
+            ' handle relative to its parent, and keeps sending moves while the guide lines are
+            ' laid out under a pointer that stays put.
+            Dim P As Point = sender.PointToClient(LastCursor)
+            e = New MouseEventArgs(e.Button, e.Clicks, P.X, P.Y, e.Delta)
 
             ' Pos and e are both in the handle's own coordinates, so each delta is the distance
             ' from the mouse-down point. Left and top handles move the location by the delta and
