@@ -72,6 +72,9 @@ Public Class Form_DataBinding
     End Property
     Dim _CollecionOfItems As Collection
     Dim _Control As Control
+    ' The node picked last, kept because Mono's TreeView falls back to its earlier selection when
+    ' the dialog closes.
+    Dim PickedNode As TreeNode
 
     Public Overloads Shared Function ShowDialog(ByVal Owner As Object, ByVal Control As Control, ByVal CollecionOfItems As Collection) As System.Windows.Forms.DialogResult
 
@@ -90,7 +93,7 @@ Public Class Form_DataBinding
         BS_Frm.Control.DataBindings.Clear()
 
         Try
-            Dim SelectedNode As TreeNode = BS_Frm.BS_TreeView.SelectedNode
+            Dim SelectedNode As TreeNode = If(BS_Frm.PickedNode, BS_Frm.BS_TreeView.SelectedNode)
             ' Only column nodes carry a DataColumn tag. The "Keine Zuweisung" node and table nodes
             ' add no binding.
             If TypeOf (SelectedNode.Tag) Is DataColumn Then
@@ -162,6 +165,10 @@ Public Class Form_DataBinding
                 End If
             End If
         Next
+    End Sub
+
+    Private Sub BS_TreeView_AfterSelect(ByVal sender As Object, ByVal e As TreeViewEventArgs) Handles BS_TreeView.AfterSelect
+        PickedNode = e.Node
     End Sub
 
     Private Sub ComboBox1_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles BS_ComboBox.SelectedIndexChanged

@@ -19,13 +19,17 @@ Public Class Form_SearchForTreeObject
         Return MyBase.WIZ_GetNextPage(Actual_Page, Next_Page, CanGoBack)
     End Function
 
+    ' The node picked last, kept because Mono's TreeView falls back to its earlier selection when
+    ' the dialog closes.
+    Private PickedNode As TreeNode
+
     Public Property SelectedNodeObject As SyteTra.Tree.I_TreeNodeBindable
         Get
             ' The Tag type must equal TypeOfSearchedObject exactly, so derived types and other
             ' node kinds read as no selection.
-            If Not TS_TreeView1.SelectedNode Is Nothing AndAlso Not TS_TreeView1.SelectedNode.Tag Is Nothing _
-                AndAlso TS_TreeView1.SelectedNode.Tag.GetType.Equals(TypeOfSearchedObject) Then
-                Return TS_TreeView1.SelectedNode.Tag
+            If Not PickedNode Is Nothing AndAlso Not PickedNode.Tag Is Nothing _
+                AndAlso PickedNode.Tag.GetType.Equals(TypeOfSearchedObject) Then
+                Return PickedNode.Tag
             Else
                 Return Nothing
             End If
@@ -37,11 +41,13 @@ Public Class Form_SearchForTreeObject
                     ' the object.
                     If Node.Tag Is value Then
                         TS_TreeView1.SelectedNode = Node
+                        PickedNode = Node
                         Exit For
                     End If
                 Next
             Else
                 TS_TreeView1.SelectedNode = Nothing
+                PickedNode = Nothing
             End If
         End Set
     End Property
@@ -117,6 +123,7 @@ Public Class Form_SearchForTreeObject
     End Sub
 
     Private Sub TS_TreeView1_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TS_TreeView1.AfterSelect
+        PickedNode = e.Node
         ' OK is enabled only for a node whose Tag is exactly the searched type; other nodes can be
         ' browsed but not confirmed.
         If Not SelectedNodeObject Is Nothing Then

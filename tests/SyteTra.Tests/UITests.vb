@@ -65,12 +65,21 @@ Public Class UITests
     End Sub
 
     <Fact>
-    Public Sub SearchDialogSelectsTheObjectNamedAndReturnsTheTickedOnes()
+    Public Sub SearchDialogSelectsTheObjectNamedAndReturnsThePickedAndTheTickedOnes()
         Dim List As New List(Of Folder) From {New Folder("Nord"), New Folder("Süd")}
         Using F As New Form_SearchForTreeObject("Ordner wählen", GetType(Folder), List, "Süd")
-            F.Show()
-            Pump(100)
-            Assert.Same(List(1), F.SelectedNodeObject)
+            Dim Named As Object = Nothing
+            Dim Timer As New Timer With {.Interval = 200}
+            AddHandler Timer.Tick, Sub()
+                                       Timer.Stop()
+                                       Named = F.SelectedNodeObject
+                                       F.TS_TreeView1.SelectedNode = F.TS_TreeView1.Nodes(0)
+                                       F.OK_Button.PerformClick()
+                                   End Sub
+            Timer.Start()
+            F.ShowDialog()
+            Assert.Same(List(1), Named)
+            Assert.Same(List(0), F.SelectedNodeObject)
             F.CheckBoxes = True
             Assert.Empty(F.CheckedNodeObjects)
         End Using
@@ -270,7 +279,7 @@ Public Class UITests
     End Sub
 
     <Fact>
-    Public Sub DataBindingDialogOpensOnTheColumnTheControlIsBoundTo()
+    Public Sub DataBindingDialogOpensOnTheColumnTheControlIsBoundToAndBindsThePickedOne()
         Dim Table As New System.Data.DataTable("Kunden")
         Table.Columns.Add("Ort")
         Table.Columns.Add("Name")
@@ -287,14 +296,17 @@ Public Class UITests
                                        Dim Dialog = Application.OpenForms.OfType(Of Form_DataBinding).FirstOrDefault
                                        If Dialog Is Nothing Then Exit Sub
                                        Timer.Stop()
-                                       Column = CType(Dialog.Controls.Find("BS_TreeView", True)(0), TreeView).SelectedNode?.Text
+                                       Dim Tree = CType(Dialog.Controls.Find("BS_TreeView", True)(0), TreeView)
+                                       Column = Tree.SelectedNode?.Text
                                        Member = Dialog.Controls.Find("BS_ComboBox", True)(0).Text
-                                       CType(Dialog.Controls.Find("Cancel_Button", True)(0), Button).PerformClick()
+                                       Tree.SelectedNode = Tree.Nodes(1).Nodes(0)
+                                       CType(Dialog.Controls.Find("OK_Button", True)(0), Button).PerformClick()
                                    End Sub
             Timer.Start()
             Dim Items As New Collection
             Items.Add(Source)
             Form_DataBinding.ShowDialog(F, Box, Items)
+            Assert.Equal("Ort", Box.DataBindings("Text").BindingMemberInfo.BindingField)
         End Using
         Assert.Equal("Name", Column)
         Assert.Equal("Text", Member)
