@@ -166,7 +166,7 @@ Public Class TS_RTF_Textmanager_old
             Try
                 If value IsNot Nothing Then
                     If _AllowRTF Then
-                        If Me.Value.ToLower.StartsWith("{\rtf1") Then
+                        If value.ToLower.StartsWith("{\rtf1") Then
                             Try
                                 RTF_Box.Rtf = value
                             Catch ex As Exception

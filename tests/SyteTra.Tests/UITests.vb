@@ -618,6 +618,8 @@ Public Class UITests
             Dim Manager As New TS_RTF_Textmanager_old With {.RTF = F.rtf.Rtf}
             Assert.Equal("Notiz", Manager.Text.TrimEnd())
             Assert.Contains("\b", Manager.RTF)
+            Manager.Value = "Ärger"
+            Assert.Equal("Ärger", Manager.Text.TrimEnd())
         End Using
     End Sub
 #End Region
