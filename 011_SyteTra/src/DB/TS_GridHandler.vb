@@ -63,8 +63,10 @@ Namespace DB
 			m_bindingsource.DataSource = m_tablehandler
 			m_bindingsource.ResetBindings(True)
 			' A grid bound before the load (as a designer binds it) shows no rows under Mono until it is bound again.
-			m_datagridview.DataSource = Nothing
-			m_datagridview.DataSource = m_bindingsource
+			If m_datagridview.DataSource Is m_bindingsource Then
+				m_datagridview.DataSource = Nothing
+				m_datagridview.DataSource = m_bindingsource
+			End If
 			' Freshly loaded data has no edits, so Save starts disabled.
 			If m_savebutton IsNot Nothing Then
 				m_savebutton.Enabled = False
