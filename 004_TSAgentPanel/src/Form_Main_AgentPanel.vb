@@ -62,6 +62,12 @@ Public Class Form_Main_AgentPanel
 
     Private Sub Form_Main_AgentPanel_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Try
+            ' The application ends with this form: its tray icon goes, and warnings logged from here
+            ' on go to the log only, so that neither SetIcons nor 011's Notifier shows an icon again.
+            ShutDown = True
+            NotifyIconMain.Visible = False
+            Logging.LogWriter.DisablePopUpWarnings = True
+
             If My.Application.RTS_Client.RTS_Client_Config IsNot Nothing Then
                 If My.Application.RTS_Client.RTS_Client_Config.UserSetting.Modified Then
                     My.Application.RTS_Client.Send_SaveUserSetting()
@@ -296,7 +302,7 @@ Public Class Form_Main_AgentPanel
             Text = DefaultCaption
 
 
-            NotifyIconMain.Visible = My.Settings.ShowIcon
+            NotifyIconMain.Visible = My.Settings.ShowIcon AndAlso Not ShutDown
             If My.Application.RTS_Client.Connected Then
                 If My.Application._RTS_Client.PresenceInfo IsNot Nothing Then
                     If My.Application.RTS_Client.myQueueMonitor IsNot Nothing Then

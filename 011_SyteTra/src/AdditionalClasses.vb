@@ -367,7 +367,10 @@ Public Class HotKeys
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If Not Me.disposedValue Then
             If disposing Then
-                DestroyHandle()
+                ' Off Windows, Mono's DestroyHandle takes every window it destroys for a control's and
+                ' throws InvalidCastException for this plain NativeWindow: there the handle is
+                ' released, and its hidden window ends with the process.
+                If Environment.OSVersion.Platform = PlatformID.Win32NT Then DestroyHandle() Else ReleaseHandle()
             End If
 
         End If
