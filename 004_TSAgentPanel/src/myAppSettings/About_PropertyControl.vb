@@ -105,17 +105,34 @@ Public Class About_PropertyControl
 
 
     Private Sub LinkLabelLogFile_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles LinkLabelLogFile.LinkClicked
-        ' Process.Start opens the file with its associated application. It is skipped when the log
-        ' file does not exist yet.
+        ' Opens the file with its associated application. It is skipped when the log file does not
+        ' exist yet.
         If Not String.IsNullOrEmpty(Logging.LogWriter.FullName) AndAlso IO.File.Exists(Logging.LogWriter.FullName) Then
-            Process.Start(Logging.LogWriter.FullName)
+            OpenWithShell(Logging.LogWriter.FullName)
         End If
     End Sub
 
     Private Sub ButtonLogFolder_Click(sender As Object, e As EventArgs) Handles ButtonLogFolder.Click
         If Not String.IsNullOrEmpty(Logging.LogWriter.FolderPath) AndAlso IO.Directory.Exists(Logging.LogWriter.FolderPath) Then
-            Process.Start(Logging.LogWriter.FolderPath)
+            OpenWithShell(Logging.LogWriter.FolderPath)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Opens a file or folder with the desktop's opener. Mono's shell start (Process.Start on a
+    ''' document) looks up xdg-open but never runs it, and throws the error of starting the document
+    ''' itself: off Windows xdg-open is started directly, on the path as the file system spells it.
+    ''' </summary>
+    Private Shared Sub OpenWithShell(ByVal FileOrFolder As String)
+        Try
+            If Environment.OSVersion.Platform = PlatformID.Win32NT Then
+                Process.Start(FileOrFolder)
+            Else
+                Process.Start("xdg-open", """" & IO.Path.GetFullPath(FileOrFolder) & """")
+            End If
+        Catch ex As Exception
+            Logging.TraceError(ex)
+        End Try
     End Sub
 
 End Class
