@@ -307,6 +307,8 @@ Public Class PanelTests
         Assert.True(Tray.IsDisposed)
 
         F.ShutDown()
+        ' The shutdown ran to its end: TAPI is shut down, so its handler threads let the process end.
+        Assert.False(CTI.IsInitialised)
         Assert.False(CBool(Main.Invoke(Function() F.App.RTS_Client.Connected)))
         Assert.Equal(Mark, New TS_AgentPanel.My.MySettings().last_selected_queue)
     End Sub
