@@ -139,23 +139,22 @@ namespace ENetCLRLib
                         {
                             InvokePDU rejInvoke = castedInvokePDU as InvokePDU;
                             RejectPDU_invokedID reasoninvokedID = null;
-                            // The reject reports which invokedID choice applied: 1 when the failed
-                            // invoke carried an ID, 2 when it did not. The numeric value inside is
-                            // the same constant as the choice.
+                            // The reject carries the failed invoke's ID when it was decoded, so
+                            // the sender's waiter completes; otherwise it carries NULL.
                             if (rejInvoke.invokeID != null)
                             {
                                 //  invokePDU-InvokeIDType
-                                reasoninvokedID = new RejectPDU_invokedID((byte)1, new Asn1Integer(1));
+                                reasoninvokedID = new RejectPDU_invokedID((byte)1, rejInvoke.invokeID);
                             }
                             else
                             {
                                 // invokePDU-NULL
-                                reasoninvokedID = new RejectPDU_invokedID((byte)2, new Asn1Integer(2));
+                                reasoninvokedID = new RejectPDU_invokedID((byte)2, Asn1Null.NULL_VALUE);
                             }
 
                             // Problem choice 2 selects the invoke-problem branch. This is the same
                             // branch that SendInvoke tests with problem.ChoiceID.Equals(2).
-                            RejectPDU_problem reasonproblem = new RejectPDU_problem((byte)2, new Asn1Integer(2));
+                            RejectPDU_problem reasonproblem = new RejectPDU_problem((byte)2, new InvokeProblem(InvokeProblem.mistypedArgument));
 
                             RejectPDU rejectPDU = new RejectPDU(reasoninvokedID, reasonproblem);
                             SendReject(rejectPDU);

@@ -300,6 +300,22 @@ namespace ENetCLRLib.Tests
         }
 
         [Fact]
+        public void MalformedInvoke_DrawsRejectWithItsInvokeId()
+        {
+            Connect(rosePeer: false);
+            m_rawPeer.Send(new byte[] { 0xA1, 0x03, 0x02, 0x01, 0x07 });   // invoke 7 without its operation
+
+            m_rawPeer.ReceiveTimeout = 5000;
+            var received = new byte[256];
+            int count = m_rawPeer.Receive(received);
+            var pdu = new RosePDU();
+            pdu.Decode(new Asn1BerDecodeBuffer(received.Take(count).ToArray()));
+            var reject = (RejectPDU)pdu.GetElement();
+            Assert.Equal(7, ((InvokeIDType)reject.invokedID.GetElement()).mValue);
+            Assert.Equal(InvokeProblem.mistypedArgument, ((InvokeProblem)reject.problem.GetElement()).mValue);
+        }
+
+        [Fact]
         public void StartTLS_SwitchesTheConnectionToTls()
         {
             m_client.Handler = (p, invoke) => SnaccROSEBase.ROSE_NOERROR;
