@@ -36,7 +36,15 @@ static class Program
 
         app.SetServer(server, port);
         app.SetLogin(user, password);
-        app.Connect();
+        try
+        {
+            app.Connect();
+        }
+        catch (System.Runtime.InteropServices.COMException e)
+        {
+            Console.WriteLine("log-on of " + user + " at " + server + ":" + port + " refused: " + e.Message);
+            return;
+        }
         Console.WriteLine("logged on as " + user + " at " + server + ":" + port);
 
         Line line = stand_in.Lines.Cast<Line>().First();

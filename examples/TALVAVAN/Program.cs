@@ -1,5 +1,6 @@
 // A caller of the TALVAVAN interop: takes the application object and the agent phone from the stand-in
-// server, subscribes to their events, logs the agent on, makes a call and prints each event as it arrives.
+// server, subscribes to their events, logs the agent on, makes a call, answers an incoming one and prints each
+// event as it arrives.
 // Usage: TALVAVAN.Example.exe [agent] [team] [password] [number]
 using System;
 using System.Threading;
@@ -59,11 +60,19 @@ static class Program
         recorder.OnNiceStopRecordPossible += status => Print("OnNiceStopRecordPossible " + status);
 
         server.Application.ServersStatusChanged((short)(ServerStatus.RALLAREX_PHONE_SERVER_OK | ServerStatus.RALLAREX_STATISTICS_SERVER_OK | ServerStatus.RALLAREX_OLE_SERVER_OK));
-        Print("AgentLogon " + phone.AgentLogon(agent, team, password));
+        if (!phone.AgentLogon(agent, team, password))
+        {
+            Print("AgentLogon refused for agent " + agent + " in team " + team);
+            return;
+        }
+        Print("AgentLogon True");
         Print("Ready " + phone.Ready(0));
         Print("MakeCall " + phone.MakeCall(number));
         server.AgentPhone.RemoteAnswer();
         Print("NiceStartRecord " + phone.NiceStartRecord("example"));
+        Print("ClearConnection " + phone.ClearConnection());
+        server.AgentPhone.OfferCall("0698765432");
+        Print("AnswerCall " + phone.AnswerCall());
         Print("ClearConnection " + phone.ClearConnection());
         Print("AgentLogoff " + phone.AgentLogoff(agent, team, password));
         Print("XDelay " + app.XDelay(1, 7));

@@ -43,6 +43,13 @@ namespace TALVAVAN.Stub
             Establish(c);
         }
 
+        // A call from Calling rings at this extension.
+        public void OfferCall(string Calling)
+        {
+            Add(State.Alerting, Calling, device).Values["AlertingDevice"] = device;
+            Raise<IAgentPhoneEvents>(s => s.OnDeliveredIn());
+        }
+
         public bool AgentLogon(string Agent, string Team, string Password)
         {
             if (agent != null || !server.IsAgent(Agent, Team, Password))
