@@ -107,6 +107,12 @@ namespace JallavikSharedCommon.Tests
                 Assert.False(NetworkTools.GetSIPSrvRecordFromLocal("other.test", ref server, ref port));
                 Assert.Equal("unchanged", server);
             }
+
+            // no DNS server answers
+            string none = "unchanged";
+            int nonePort = 0;
+            Assert.False(NetworkTools.GetSIPSrvRecordFromLocal("example.test", ref none, ref nonePort));
+            Assert.Equal("unchanged", none);
         }
     }
 

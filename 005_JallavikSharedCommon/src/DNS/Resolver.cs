@@ -81,10 +81,19 @@ namespace Jallavik.Shared.Common.DNS
             m_Client = new LookupClient(new LookupClientOptions(servers.ToArray()) { UseCache = false });
         }
 
+        /// <summary>The answer; one with no records when no name server answers.</summary>
         public Response Query(string name, QType qtype)
         {
             var response = new Response();
-            IDnsQueryResponse answer = m_Client.Query(name, (QueryType)(int)qtype);
+            IDnsQueryResponse answer;
+            try
+            {
+                answer = m_Client.Query(name, (QueryType)(int)qtype);
+            }
+            catch (DnsResponseException)
+            {
+                return response;
+            }
             response.RecordsRR = answer.Answers.Select(ToRR).ToArray();
             return response;
         }
