@@ -47,6 +47,11 @@ internal static class Program
         {
             var item = new UCServerItem("", ConfigurationManager.AppSettings["PresenceDomain"]);
             item.ResolveDns();
+            if (string.IsNullOrEmpty(item.ServerName))
+            {
+                Console.WriteLine("No UC server found for presence domain {0} (no SRV record _ctiserver._tcp.{0}).", item.PresenceDomain);
+                return 1;
+            }
             s_Host = item.ServerName;
             s_Port = item.ServerPort;
         }
@@ -112,7 +117,7 @@ internal static class Program
         Job("chat: bob's unread", bob, () => bob.Conversation.GetUnreadMessageCount(true) + " unread");
 
         Job("capabilities", alice, () => alice.Capabilities.SetClientCapabilities(alice.Capabilities.GetClientCapabilityXML_AVChat(true, true).ToString()));
-        Job("licensed features", alice, () => alice.ServerSettings.GetLicensedFeatureCount(out var licences) ? licences.GetFeatureCountInfo.Count + " features" : "!failed");
+        Job("licensed features", alice, () => alice.ServerSettings.GetLicensedFeatureCount(out var licences) ? string.Join(", ", licences.GetFeatureCountInfo.Select(f => f.Feature + " " + f.Count)) : "!failed");
 
         var admin = new User(Guid.NewGuid(), "example-admin", E_CLIENTAPPID.MOBILE_SDK, "");
         Job("admin: log-on", admin, () => admin.Admin.Login("admin", "admin", s_Host, s_Port));

@@ -57,7 +57,7 @@ namespace UCServerStandIn
         public readonly Dictionary<string, Tuple<List<AsnConversationParty>, List<AsnConversationMessage>, HashSet<string>>> Chats =
             new Dictionary<string, Tuple<List<AsnConversationParty>, List<AsnConversationMessage>, HashSet<string>>>();
         public AsnConfigSTUNandTURN Stun = new AsnConfigSTUNandTURN(3600, 1, L(new[] { "stun:127.0.0.1:3478" }), null, "turnpass", "turnuser");
-        public readonly AsnIntegerPairList Licences = new AsnIntegerPairList(new AsnIntegerPair(0, 25), new AsnIntegerPair(1, 50), new AsnIntegerPair(2, 25), new AsnIntegerPair(3, 1), new AsnIntegerPair(4, 0));
+        public readonly AsnIntegerPairList Licences = new AsnIntegerPairList(new AsnIntegerPair(1, 25), new AsnIntegerPair(2, 50), new AsnIntegerPair(3, 25), new AsnIntegerPair(4, 1), new AsnIntegerPair(5, 0));
         public AsnMetaDirectorySettings MetaSettings = new AsnMetaDirectorySettings { iMetaPort = new Asn1Integer(389), u8sMetaServer = S("127.0.0.1"), u8sBaseDN = S("dc=uc,dc=test") };
         public AsnMetaDirectorySettings PhoneBookSettings = new AsnMetaDirectorySettings { iMetaPort = new Asn1Integer(389), u8sMetaServer = S("127.0.0.1"), u8sBaseDN = S("ou=phonebooks,dc=uc,dc=test") };
         public AsnGetUserManagerSettingsResult UserManagerSettings = new AsnGetUserManagerSettingsResult { bAutoBindFirstLine = new Asn1Boolean(true), iSelectedUMMode = new Asn1Integer(1), u8slistPresenceDomain = L(new[] { "uc.test" }) };
@@ -408,7 +408,7 @@ namespace UCServerStandIn
                 }
                 return new AsnNegotiateServerConnectionResult(Math.Min(30, a.iClientProtocolVersion.mValue), 0, Params(answer.ToArray()), Encoding.ASCII.GetBytes(s.Challenge));
             });
-            On<AsnStartTLSArgument>(Op.StartTLS, (s, a) => { throw Fail(1, "TLS is not enabled on this server"); });
+            On<AsnStartTLSArgument>(Op.StartTLS, (s, a) => { s.Transport.ExpectTls(Certificate); return null; });
             On<AsnSetClientAuthenticationArgument>(Op.SetClientAuthentication, (s, a) => new AsnSetClientAuthenticationResult());
             On<AsnKeepAliveArgument>(Op.KeepAlive, (s, a) => { s.KeepAlives++; return null; });
             On<AsnLogonArgument>(Op.Logon, (s, a) =>
@@ -422,6 +422,7 @@ namespace UCServerStandIn
                     || !(auth is AsnAuthenticationSimple || auth is AsnAuthenticationSimpleCrypt))
                     throw Fail(1, "Invalid user name or password");
                 s.User = u;
+                Console.WriteLine("{0} logged on over {1}", u.Name, s.Transport.Tls ? "TLS" : "plain TCP");
                 PresenceChanged(u);
                 return new AsnLogonResult(ContactOf(u));
             });

@@ -3,14 +3,18 @@
 // ENetAsnFraming, SnaccROSEBase) and ENetASNLibV4, keeps users, contacts, presence, journal,
 // tasks, appointments, lines, chats and settings in memory and answers the operations in its
 // dispatch table (Operations.cs) from that state; any other operation gets a ROSE reject.
-// It offers no TLS: StartTLS is refused, so clients carry on over plain TCP.
+// StartTLS is accepted: the connection goes on over TLS with a self-signed certificate for CN=localhost
+// made at start (clients that validate the certificate refuse it).
 using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Linq;
 using System.Net;
+using System.Net.Security;
 using System.Net.Sockets;
 using System.Reflection;
 using System.Security.Cryptography;
+using System.Security.Cryptography.X509Certificates;
 using System.Text;
 using System.Threading;
 using Com.Garlabex.Asn1.Runtime;
@@ -28,13 +32,119 @@ namespace UCServerStandIn
         public Refusal(long code, string text, AsnOptionalParameters details = null) : base(text) { Code = code; Details = details; }
     }
 
-    /// <summary>The server's transport over a socket the listener accepted.</summary>
-    public sealed class AcceptedTransport : TransportLayer_TCP
+    /// <summary>
+    /// The server's transport over a socket the listener accepted. It hands what it reads to the
+    /// framing; after StartTLS it takes the server's side of the TLS handshake and reads and
+    /// writes through TLS from then on.
+    /// </summary>
+    public sealed class AcceptedTransport : TransportLayer_TCP, ITransportLayerDataSink
     {
-        public AcceptedTransport(Socket socket) : base("127.0.0.1", ((IPEndPoint)socket.LocalEndPoint).Port)
+        private readonly ITransportLayerDataSink m_Framing;
+        private X509Certificate2 m_Certificate;
+        private SslStream m_Tls;
+
+        /// <summary>Without the framing given here, the caller sets dataSink, and there is no TLS.</summary>
+        public AcceptedTransport(Socket socket, ITransportLayerDataSink framing = null) : base("127.0.0.1", ((IPEndPoint)socket.LocalEndPoint).Port)
         {
             m_TcpSocket = socket;
             m_eStatus = E_STATUSTYP.CONNECTED;
+            m_Framing = framing;
+            if (framing != null)
+                dataSink = this;
+        }
+
+        public bool Tls { get { return m_Tls != null; } }
+
+        ITransportLayer ITransportLayerDataSink.transportLayer { get { return this; } set { } }
+
+        /// <summary>
+        /// Called before StartTLS is answered: the read already waiting gets the client's TLS
+        /// hello, and reading through the plain socket stops after it.
+        /// </summary>
+        internal void ExpectTls(X509Certificate2 certificate)
+        {
+            m_Certificate = certificate;
+            PrepareStartTLS(true);
+        }
+
+        public bool OnData(byte[] data)
+        {
+            X509Certificate2 certificate = m_Certificate;
+            if (certificate == null)
+                return m_Framing.OnData(data);
+            m_Certificate = null;
+            var tls = new SslStream(new PrefixedStream(data, new NetworkStream(m_TcpSocket)));
+            new Thread(() => ReadTls(tls, certificate)) { IsBackground = true, Name = "UCServer TLS" }.Start();
+            return true;
+        }
+
+        private void ReadTls(SslStream tls, X509Certificate2 certificate)
+        {
+            try
+            {
+                tls.AuthenticateAsServer(certificate);
+                m_Tls = tls;
+                var buffer = new byte[8192];
+                int count;
+                while ((count = tls.Read(buffer, 0, buffer.Length)) > 0)
+                    m_Framing.OnData(buffer.Take(count).ToArray());
+            }
+            catch (Exception) { }
+            m_Listner_DisconnectEvent(this, m_TcpSocket);
+        }
+
+        public override long Send(byte[] data)
+        {
+            if (m_Tls == null)
+                return base.Send(data);
+            try
+            {
+                lock (m_Tls)
+                    m_Tls.Write(data);
+                return 0;
+            }
+            catch (Exception e)
+            {
+                m_sLastError = e.Message;
+                return 1;
+            }
+        }
+
+        /// <summary>The socket's stream with the bytes already read from it in front.</summary>
+        private sealed class PrefixedStream : Stream
+        {
+            private readonly byte[] m_Prefix;
+            private readonly Stream m_Inner;
+            private int m_Read;
+
+            public PrefixedStream(byte[] prefix, Stream inner) { m_Prefix = prefix; m_Inner = inner; }
+
+            public override int Read(byte[] buffer, int offset, int count)
+            {
+                if (m_Read >= m_Prefix.Length)
+                    return m_Inner.Read(buffer, offset, count);
+                count = Math.Min(count, m_Prefix.Length - m_Read);
+                Array.Copy(m_Prefix, m_Read, buffer, offset, count);
+                m_Read += count;
+                return count;
+            }
+
+            // TLS reads and writes asynchronously: the socket's own asynchronous calls hold no pool thread while they wait.
+            public override System.Threading.Tasks.Task<int> ReadAsync(byte[] buffer, int offset, int count, CancellationToken token)
+            {
+                return m_Read >= m_Prefix.Length ? m_Inner.ReadAsync(buffer, offset, count, token) : System.Threading.Tasks.Task.FromResult(Read(buffer, offset, count));
+            }
+
+            public override System.Threading.Tasks.Task WriteAsync(byte[] buffer, int offset, int count, CancellationToken token) { return m_Inner.WriteAsync(buffer, offset, count, token); }
+            public override void Write(byte[] buffer, int offset, int count) { m_Inner.Write(buffer, offset, count); }
+            public override void Flush() { m_Inner.Flush(); }
+            public override bool CanRead { get { return true; } }
+            public override bool CanWrite { get { return true; } }
+            public override bool CanSeek { get { return false; } }
+            public override long Length { get { throw new NotSupportedException(); } }
+            public override long Position { get { throw new NotSupportedException(); } set { throw new NotSupportedException(); } }
+            public override long Seek(long offset, SeekOrigin origin) { throw new NotSupportedException(); }
+            public override void SetLength(long value) { throw new NotSupportedException(); }
         }
     }
 
@@ -42,7 +152,7 @@ namespace UCServerStandIn
     public sealed class Session : SnaccROSEBase
     {
         internal readonly UCServer Server;
-        internal readonly TransportLayer_TCP Transport;
+        public readonly AcceptedTransport Transport;
         internal readonly string Challenge = Guid.NewGuid().ToString("N");
         internal readonly Dictionary<string, string> Negotiated = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
         public readonly HashSet<string> OpenedContacts = new HashSet<string>();
@@ -58,11 +168,10 @@ namespace UCServerStandIn
         internal Session(UCServer server, Socket socket)
         {
             Server = server;
-            Transport = new AcceptedTransport(socket);
             var framing = new ENetAsnFraming();
+            Transport = new AcceptedTransport(socket, framing);
             framing.transportLayer = Transport;
             transportLayer = framing;
-            Transport.dataSink = framing;
             framing.dataSink = this;
             framing.StartProcessing();
             Transport.DisconnectEvent += (o, e) => server.Closed(this);
@@ -104,6 +213,8 @@ namespace UCServerStandIn
         private readonly Dictionary<ENetUCOperation, Func<Session, Asn1Type, Asn1Type>> m_Table = new Dictionary<ENetUCOperation, Func<Session, Asn1Type, Asn1Type>>();
         private List<Action> m_After;
         internal readonly object m_Sync = new object();
+        /// <summary>The certificate StartTLS goes on with: self-signed for CN=localhost, made at start.</summary>
+        internal readonly X509Certificate2 Certificate;
 
         public int Port { get { return ((IPEndPoint)m_Listener.LocalEndpoint).Port; } }
 
@@ -111,6 +222,10 @@ namespace UCServerStandIn
         public UCServer(int port = 0)
         {
             BuildTable();
+            Certificate = SelfSigned("localhost");
+            // Mono's TLS streams wait for pool threads in their synchronous reads and writes, and answers
+            // are sent under the state's lock: enough pool threads from the start keep them from queueing.
+            ThreadPool.SetMinThreads(100, 100);
             m_Listener = new TcpListener(IPAddress.Loopback, port);
             m_Listener.Start();
             m_AcceptThread = new Thread(Accept) { IsBackground = true, Name = "UCServer accept" };
@@ -126,8 +241,13 @@ namespace UCServerStandIn
             {
                 server.AddUser("alice", "alice", "Alice Adams", "201");
                 server.AddUser("bob", "bob", "Bob Brown", "202");
-                Console.WriteLine("UC server stand-in on 127.0.0.1:{0} (users alice/alice, bob/bob; admin/admin){1}; Enter ends it.",
-                    server.Port, dns == null ? "" : string.Format(", SRV record of {0} on 127.0.0.1:{1}/udp", server.Domain, dns.Port));
+                Console.WriteLine("UC server stand-in on 127.0.0.1:{0} (users alice/alice, bob/bob; admin/admin){1}; {2}.",
+                    server.Port, dns == null ? "" : string.Format(", SRV record of {0} on 127.0.0.1:{1}/udp", server.Domain, dns.Port),
+                    Console.IsInputRedirected ? "it runs until it is stopped" : "Enter ends it");
+                // Without a console (standard input at its end or closed, as when started in the
+                // background) it runs until it is stopped.
+                if (Console.IsInputRedirected)
+                    Thread.Sleep(Timeout.Infinite);
                 Console.ReadLine();
             }
         }
@@ -168,6 +288,31 @@ namespace UCServerStandIn
             session.Disconnected = true;
             if (session.User != null && !session.LoggedOff)
                 ThreadPool.QueueUserWorkItem(_ => { lock (m_Sync) PresenceChanged(session.User); });
+        }
+
+        /// <summary>A self-signed certificate with its RSA key, made with BouncyCastle (Mono has no CertificateRequest).</summary>
+        private static X509Certificate2 SelfSigned(string host)
+        {
+            var random = new Org.BouncyCastle.Security.SecureRandom();
+            var keys = new Org.BouncyCastle.Crypto.Generators.RsaKeyPairGenerator();
+            keys.Init(new Org.BouncyCastle.Crypto.KeyGenerationParameters(random, 2048));
+            var pair = keys.GenerateKeyPair();
+            var name = new Org.BouncyCastle.Asn1.X509.X509Name("CN=" + host);
+            var generator = new Org.BouncyCastle.X509.X509V3CertificateGenerator();
+            generator.SetSerialNumber(Org.BouncyCastle.Math.BigInteger.ValueOf(DateTime.UtcNow.Ticks));
+            generator.SetIssuerDN(name);
+            generator.SetSubjectDN(name);
+            generator.SetNotBefore(DateTime.UtcNow.AddDays(-1));
+            generator.SetNotAfter(DateTime.UtcNow.AddYears(1));
+            generator.SetPublicKey(pair.Public);
+            var certificate = generator.Generate(new Org.BouncyCastle.Crypto.Operators.Asn1SignatureFactory("SHA256WITHRSA", pair.Private, random));
+            var store = new Org.BouncyCastle.Pkcs.Pkcs12StoreBuilder().Build();
+            store.SetKeyEntry(host, new Org.BouncyCastle.Pkcs.AsymmetricKeyEntry(pair.Private), new[] { new Org.BouncyCastle.Pkcs.X509CertificateEntry(certificate) });
+            using (var pfx = new MemoryStream())
+            {
+                store.Save(pfx, new char[0], random);
+                return new X509Certificate2(pfx.ToArray(), "", X509KeyStorageFlags.Exportable);
+            }
         }
 
         private static Dictionary<ENetUCOperation, Operation> ReadOperations()

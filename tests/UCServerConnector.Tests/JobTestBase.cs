@@ -23,7 +23,7 @@ namespace UCServerConnector.Tests
             return Server.AddUser(name + n, "pw-" + name + n, name + " Tester" + n, (300 + n).ToString());
         }
 
-        /// <summary>The user logged on to the stand-in (plain TCP after the server refuses StartTLS).</summary>
+        /// <summary>The user logged on to the stand-in (over TLS, the stand-in's certificate taken unvalidated).</summary>
         protected static User LogOn(UCUser account)
         {
             var user = new User(Guid.NewGuid(), account.Name + "-device", E_CLIENTAPPID.MOBILE_SDK, "");

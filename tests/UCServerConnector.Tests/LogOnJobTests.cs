@@ -15,7 +15,7 @@ namespace UCServerConnector.Tests
             User alice = LogOn(account);
             Assert.Equal(account.ContactId, alice.GetMyContact().sContactId);
             Assert.Equal("1.0", alice.UCServerVersion);
-            Assert.Single(Server.Sessions(account));
+            Assert.True(Server.Sessions(account).Single().Transport.Tls);
 
             // The same server, user and device share one session.
             var again = new User(alice.DeviceIdentifier, alice.DeviceName, E_CLIENTAPPID.MOBILE_SDK, "");
@@ -40,7 +40,7 @@ namespace UCServerConnector.Tests
             Assert.NotNull(user.LastError);
             Assert.Empty(Server.Sessions(account));
 
-            // A server that offers no TLS refuses a client that insists on a trusted one.
+            // A client that insists on a trusted certificate refuses the stand-in's self-signed one.
             user.ClearLastError();
             Assert.False(user.Login(account.Name, account.Password, "127.0.0.1", Server.Port, E_TLSSecurityOption.TLS_Trusted));
             Assert.Empty(Server.Sessions(account));

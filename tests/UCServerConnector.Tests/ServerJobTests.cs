@@ -25,7 +25,7 @@ namespace UCServerConnector.Tests
             Assert.Equal(xml, data.sXMLContent.ToString());
 
             Assert.True(quinnUser.ServerSettings.GetLicensedFeatureCount(out LicensedFeatureCount licences), quinnUser.LastError?.sError);
-            Assert.Equal(Server.Licences.elements.Length, licences.GetFeatureCountInfo.Count);
+            Assert.Equal("USER LINES CLIENTS REPLICATOR ANALYTICS", string.Join(" ", licences.GetFeatureCountInfo.Select(f => f.Feature)));
             Assert.Equal("127.0.0.1", quinnUser.ServerSettings.GetMetaSettings().sMetaServer);
             Assert.True(quinnUser.ServerSettings.GetSettingsGlobalDynamicRights(out UserDynamicRights global));
 
