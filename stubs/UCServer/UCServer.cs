@@ -213,8 +213,10 @@ namespace UCServerStandIn
         private readonly Dictionary<ENetUCOperation, Func<Session, Asn1Type, Asn1Type>> m_Table = new Dictionary<ENetUCOperation, Func<Session, Asn1Type, Asn1Type>>();
         private List<Action> m_After;
         internal readonly object m_Sync = new object();
-        /// <summary>The certificate StartTLS goes on with: self-signed for CN=localhost, made at start.</summary>
-        internal readonly X509Certificate2 Certificate;
+        /// <summary>The certificate StartTLS goes on with: self-signed for CN=localhost, made at start
+        /// while the server already listens.</summary>
+        private readonly System.Threading.Tasks.Task<X509Certificate2> m_Certificate = System.Threading.Tasks.Task.Run(() => SelfSigned("localhost"));
+        internal X509Certificate2 Certificate { get { return m_Certificate.Result; } }
 
         public int Port { get { return ((IPEndPoint)m_Listener.LocalEndpoint).Port; } }
 
@@ -222,7 +224,6 @@ namespace UCServerStandIn
         public UCServer(int port = 0)
         {
             BuildTable();
-            Certificate = SelfSigned("localhost");
             // Mono's TLS streams wait for pool threads in their synchronous reads and writes, and answers
             // are sent under the state's lock: enough pool threads from the start keep them from queueing.
             ThreadPool.SetMinThreads(100, 100);
