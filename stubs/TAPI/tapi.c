@@ -6,19 +6,23 @@
  * The functions follow the declarations in TK/TAPI/TAPI32.vb and ECSTA/ECSTA.vb as the code
  * calls them. Asynchronous requests return a positive request ID and a LINE_REPLY whose
  * dwParam3 carries the new call handle. A remote party answers an outgoing call after
- * TAPISTUB_ANSWER_MS (default 1500 ms) of ringing.
+ * TAPISTUB_ANSWER_MS (default 1500 ms) of ringing; a number listed in TAPISTUB_BUSY (separated by
+ * commas) is busy. TAPISTUB_ADDRESS sets the line's address (default 201).
  * For tests: tapistub_offer(caller, called) offers an incoming call and returns its handle;
- * tapistub_hangup(hCall) lets the remote party hang up (DISCONNECTED until the agent drops it). */
+ * tapistub_hangup(hCall) lets the remote party hang up (DISCONNECTED until the agent drops it).
+ * From outside the process: the lines "offer <caller> [called]" and "hangup [hCall]" (without a
+ * handle the connected, else the offered call) appended to the file or FIFO that TAPISTUB_COMMANDS names. */
 #include <pthread.h>
 #include <stdlib.h>
 #include <string.h>
 #include <stdio.h>
 #include <time.h>
+#include <unistd.h>
 
 #include "structs.h"
 
 enum { LINE_CALLINFO = 1, LINE_CALLSTATE = 2, LINE_DEVSPECIFIC = 4, LINE_REPLY = 12 };
-enum { S_IDLE = 1, S_OFFERING = 2, S_DIALTONE = 8, S_DIALING = 0x10, S_RINGBACK = 0x20,
+enum { S_IDLE = 1, S_OFFERING = 2, S_DIALTONE = 8, S_DIALING = 0x10, S_RINGBACK = 0x20, S_BUSY = 0x40,
        S_CONNECTED = 0x100, S_PROCEEDING = 0x200, S_ONHOLD = 0x400, S_CONFERENCED = 0x800,
        S_ONHOLDPENDCONF = 0x1000, S_ONHOLDPENDTRANSFER = 0x2000, S_DISCONNECTED = 0x4000 };
 enum { F_ACCEPT = 1, F_ADDTOCONF = 2, F_ANSWER = 4, F_BLINDTRANSFER = 8, F_COMPLETETRANSF = 0x20,
@@ -38,10 +42,10 @@ enum { O_OUTBOUND = 1, O_INTERNAL = 2, O_EXTERNAL = 4, O_CONFERENCE = 0x40, O_IN
 
 #define LINEAPP 1
 #define HLINE 1001
-#define ADDRESS "201"
+#define ADDRESS address()
 #define MAXCALLS 16
 #define API_VERSION 0x20000
-#define BUSYSTATES (S_CONNECTED | S_DIALTONE | S_DIALING | S_PROCEEDING | S_RINGBACK)
+#define BUSYSTATES (S_CONNECTED | S_DIALTONE | S_DIALING | S_PROCEEDING | S_RINGBACK | S_BUSY)
 
 typedef struct { int used, h, state, origin, related; char caller[64], called[64], connected[64], redirection[64]; } call_t;
 typedef struct msg { LPLINEMESSAGE m; double due; int applied; struct msg *next; } msg_t;
@@ -56,6 +60,13 @@ static char agent_no[32], agent_group[32], agent_pw[32], agent_proacd[32];
 
 static double now_ms(void) { struct timespec t; clock_gettime(CLOCK_REALTIME, &t); return t.tv_sec * 1000.0 + t.tv_nsec / 1e6; }
 static int answer_ms(void) { const char *e = getenv("TAPISTUB_ANSWER_MS"); return e ? atoi(e) : 1500; }
+static const char *address(void) { const char *e = getenv("TAPISTUB_ADDRESS"); return e && e[0] ? e : "201"; }
+static int busy(const char *n) {
+    const char *e = getenv("TAPISTUB_BUSY"); size_t l = strlen(n);
+    for (const char *p = e; l && p && (p = strstr(p, n)); p++)
+        if ((p == e || p[-1] == ',') && (p[l] == ',' || !p[l])) return 1;
+    return 0;
+}
 
 static call_t *find_any(int h);
 /* A call takes the state of a LINE_CALLSTATE once that message is due. Caller holds mx. */
@@ -106,7 +117,10 @@ static void copy_str(char *buf, int header, int total, int *used, int *off, int 
 }
 static call_t *find_any(int h) { for (int i = 0; i < MAXCALLS; i++) if (calls[i].h == h) return &calls[i]; return NULL; }
 
+static void start_commands(void);
 int lineInitializeExA(int *app, int inst, void *cb, const char *name, int *numdevs, int *api, void *p) {
+    static pthread_once_t once = PTHREAD_ONCE_INIT;
+    pthread_once(&once, start_commands);
     *app = LINEAPP; *numdevs = 1; *api = API_VERSION; return 0;
 }
 int lineShutdown(int app) { return app == LINEAPP ? 0 : (int)0x80000015; }
@@ -152,7 +166,8 @@ int lineGetDevCapsA(int app, int dev, int api, int ext, LINEDEVCAPS *c) {
     memset(c, 0, sizeof *c); c->dwTotalSize = total;
     copy_str(c->Buffer, header, total, &used, &c->dwProviderInfoOffset, &c->dwProviderInfoSize, "ECSTA TAPI stand-in");
     copy_str(c->Buffer, header, total, &used, &c->dwSwitchInfoOffset, &c->dwSwitchInfoSize, "simulated switch");
-    copy_str(c->Buffer, header, total, &used, &c->dwLineNameOffset, &c->dwLineNameSize, "Simulated Line " ADDRESS);
+    char name[80]; snprintf(name, sizeof name, "Simulated Line %s", ADDRESS);
+    copy_str(c->Buffer, header, total, &used, &c->dwLineNameOffset, &c->dwLineNameSize, name);
     c->dwNeededSize = c->dwUsedSize = used + 1;
     c->dwPermanentLineID = 0x10000; c->dwStringFormat = 1; c->dwAddressModes = 1; c->dwNumAddresses = 1;
     c->dwBearerModes = 1; c->dwMediaModes = 4; c->dwMaxNumActiveCalls = 1; c->dwAnswerMode = 2;
@@ -178,7 +193,8 @@ int lineGetLineDevStatusA(int hline, LINEDEVSTATUS *s) {
     s->dwTotalSize = total; s->dwNeededSize = s->dwUsedSize = (int)offsetof(LINEDEVSTATUS, Buffer);
     s->dwNumOpens = line_open; s->dwOpenMediaModes = 4; s->dwNumActiveCalls = active_calls();
     s->dwNumOnHoldCalls = find_state(S_ONHOLD | S_ONHOLDPENDTRANSFER | S_ONHOLDPENDCONF, NULL) ? 1 : 0;
-    s->dwLineFeatures = 0x1 | 0x2 | 0x8; s->dwDevStatusFlags = 1; s->dwAvailableMediaModes = 4;
+    /* MAKECALL only while no call is talking or being set up: then 011 sets up a consultation call */
+    s->dwLineFeatures = 0x1 | 0x2 | (find_state(BUSYSTATES, NULL) ? 0 : 0x8); s->dwDevStatusFlags = 1; s->dwAvailableMediaModes = 4;
     pthread_mutex_unlock(&mx);
     return 0;
 }
@@ -199,7 +215,7 @@ static int features(call_t *c) {
     switch (c->state) {
     case S_OFFERING: return F_ACCEPT | F_ANSWER | F_DROP | F_REDIRECT;
     case S_DIALTONE: return F_DIAL | F_DROP;
-    case S_DIALING: case S_PROCEEDING: return F_DROP;
+    case S_DIALING: case S_PROCEEDING: case S_BUSY: return F_DROP;
     case S_RINGBACK: return F_DROP | (held ? F_COMPLETETRANSF : 0);
     case S_CONNECTED: return F_DROP | F_HOLD | F_BLINDTRANSFER | F_SETUPTRANSFER | F_SETUPCONF | (held ? F_COMPLETETRANSF | F_SWAPHOLD : 0);
     case S_ONHOLD: case S_ONHOLDPENDTRANSFER: return F_DROP | F_UNHOLD | (talking ? F_COMPLETETRANSF | F_SWAPHOLD : 0);
@@ -248,6 +264,7 @@ int lineSetCallPrivilege(int hcall, int priv) { return find(hcall) ? 0 : ERR_INV
 static void ring_and_connect(call_t *c) {
     set_state(c, S_PROCEEDING, 0);
     post(c->h, LINE_CALLINFO, I_CALLEDID | I_ORIGIN, 0, 0, 0);
+    if (busy(c->called)) { post(c->h, LINE_CALLSTATE, S_BUSY, 1 /* LINEBUSYMODE_STATION */, 0, 200); return; }
     set_state(c, S_RINGBACK, 200);
     /* the remote party answers */
     snprintf(c->connected, sizeof c->connected, "%s", c->called);
@@ -448,4 +465,31 @@ int tapistub_hangup(int hcall) {
     if (c->state & (S_IDLE | S_DISCONNECTED)) REFUSE(ERR_INVALCALLSTATE);
     post(c->h, LINE_CALLSTATE, S_DISCONNECTED, 1 /* LINEDISCONNECTMODE_NORMAL */, 0, 0);
     DONE(0);
+}
+
+/* ----- the two test hooks from outside the process (TAPISTUB_COMMANDS): lines appended to the
+ * file or written to the FIFO are read as they come ----- */
+static void *read_commands(void *path) {
+    FILE *f = NULL; char line[256], cmd[16], a[64], b[64];
+    for (;;) {
+        if (!f && !(f = fopen(path, "r"))) { sleep(1); continue; }
+        if (!fgets(line, sizeof line, f)) { clearerr(f); usleep(200000); continue; }
+        int n = sscanf(line, "%15s %63s %63s", cmd, a, b);
+        if (n >= 2 && !strcmp(cmd, "offer")) {
+            fprintf(stderr, "tapistub: offer %s: call %d\n", a, tapistub_offer(a, n > 2 ? b : ""));
+        } else if (n >= 1 && !strcmp(cmd, "hangup")) {
+            int h = n > 1 ? atoi(a) : 0;
+            pthread_mutex_lock(&mx); advance();
+            call_t *c = h ? NULL : find_state(S_CONNECTED, NULL);
+            if (!h && !c) c = find_state(S_OFFERING, NULL);
+            if (c) h = c->h;
+            pthread_mutex_unlock(&mx);
+            fprintf(stderr, "tapistub: hangup %d: %d\n", h, tapistub_hangup(h));
+        } else if (n >= 1) fprintf(stderr, "tapistub: unknown command %s\n", cmd);
+    }
+    return NULL;
+}
+static void start_commands(void) {
+    pthread_t t; char *path = getenv("TAPISTUB_COMMANDS");
+    if (path && path[0] && !pthread_create(&t, NULL, read_commands, path)) pthread_detach(t);
 }

@@ -8,7 +8,11 @@
  * client window the handle names), through a connection of their own to the X display; Mono
  * takes the new place from the ConfigureNotify the server sends it. Z-order and show flags are
  * not carried out. The other window calls change nothing and return FALSE, the answer Windows
- * gives for a call it did not carry out, and no global hotkey can be registered.
+ * gives for a call it did not carry out.
+ * RegisterHotKey grabs the key (F1-F24, A-Z, 0-9 with the MOD_ flags) on the root window through a
+ * connection of its own; a thread waits for the presses and posts WM_HOTKEY (wParam the id) to the
+ * registering window as the ClientMessage that Mono takes for a posted message (_SWF_PostMessageAtom:
+ * window, message, wParam, lParam). UnregisterHotKey releases the grab.
  * GetSystemMetrics reads the screen size from the X display.
  * SHAppBarMessage keeps the shell's list of app bars: a docked bar reserves its rectangle at its
  * screen edge, and a bar asking for a position on an edge gets the strip beside the bars already
@@ -20,6 +24,9 @@
 #include <unistd.h>
 #include <sys/syscall.h>
 #include <stdlib.h>
+#include <pthread.h>
+#include <poll.h>
+#include <string.h>
 
 /* the few Xlib calls used (linked against libX11.so.6, no headers needed) */
 typedef struct _XDisplay Display;
@@ -38,6 +45,21 @@ extern int XTranslateCoordinates(Display *dpy, Window src, Window dest, int x, i
 extern int XMoveWindow(Display *dpy, Window w, int x, int y);
 extern int XResizeWindow(Display *dpy, Window w, unsigned int width, unsigned int height);
 extern int XSync(Display *dpy, int discard);
+extern Window XDefaultRootWindow(Display *dpy);
+extern unsigned char XKeysymToKeycode(Display *dpy, unsigned long keysym);
+extern int XGrabKey(Display *dpy, int keycode, unsigned int modifiers, Window w, int owner_events, int pointer_mode, int keyboard_mode);
+extern int XUngrabKey(Display *dpy, int keycode, unsigned int modifiers, Window w);
+extern unsigned long XInternAtom(Display *dpy, const char *name, int only_if_exists);
+extern int XConnectionNumber(Display *dpy);
+extern int XPending(Display *dpy);
+extern int XFlush(Display *dpy);
+typedef struct { int type; unsigned long serial; int send_event; Display *display; Window window, root, subwindow;
+                 unsigned long time; int x, y, x_root, y_root; unsigned int state, keycode; int same_screen; } XKeyEvent;
+typedef struct { int type; unsigned long serial; int send_event; Display *display; Window window;
+                 unsigned long message_type; int format; long l[5]; } XClientMessageEvent;
+typedef union { int type; XKeyEvent key; XClientMessageEvent client; long pad[24]; } XEvent;
+extern int XNextEvent(Display *dpy, XEvent *e);
+extern int XSendEvent(Display *dpy, Window w, int propagate, long mask, XEvent *e);
 
 static Display *display(void)
 {
@@ -123,12 +145,92 @@ int GetWindowRect(int hWnd, RECT *rc)
     rc->left = x; rc->top = y; rc->right = x + (int)w + dw; rc->bottom = y + (int)h + dh;
     return x_end(dpy);
 }
+
+/* Hotkeys: their own connection (hk), used under hk_mx by the registering thread and the waiting one. */
+#define MAX_KEYS 32
+static Display *hk;
+static pthread_mutex_t hk_mx = PTHREAD_MUTEX_INITIALIZER;
+static struct { int hWnd, id, code; unsigned int mods, lparam; } keys[MAX_KEYS];
+static int nkeys;
+static const unsigned int lock_masks[] = { 0, 2 /* LockMask */, 16 /* Mod2Mask: NumLock */, 18 };
+
+static void *hk_wait(void *arg)
+{
+    (void)arg;
+    struct pollfd p = { XConnectionNumber(hk), POLLIN, 0 };
+    for (;;) {
+        pthread_mutex_lock(&hk_mx);
+        while (XPending(hk)) {
+            XEvent e, m;
+            XNextEvent(hk, &e);
+            if (e.type != 2 /* KeyPress */) continue;
+            for (int i = 0; i < nkeys; i++)
+                if ((int)e.key.keycode == keys[i].code && (e.key.state & ~18u) == keys[i].mods) {
+                    memset(&m, 0, sizeof m);
+                    m.client.type = 33; /* ClientMessage */
+                    m.client.window = (Window)(unsigned int)keys[i].hWnd;
+                    m.client.message_type = XInternAtom(hk, "_SWF_PostMessageAtom", 0);
+                    m.client.format = 32;
+                    m.client.l[0] = keys[i].hWnd; m.client.l[1] = 0x312 /* WM_HOTKEY */;
+                    m.client.l[2] = keys[i].id; m.client.l[3] = keys[i].lparam;
+                    XSendEvent(hk, m.client.window, 0, 0, &m);
+                }
+            XFlush(hk);
+        }
+        pthread_mutex_unlock(&hk_mx);
+        poll(&p, 1, 100);
+    }
+    return NULL;
+}
+
+/* (un)grabs key i under the lock variants; returns FALSE when the server refuses (another client holds it) */
+static int hk_grab(int i, int grab)
+{
+    Window root = XDefaultRootWindow(hk);
+    x_failed = 0; x_previous = XSetErrorHandler(x_ignore);
+    for (int k = 0; k < 4; k++)
+        if (grab) XGrabKey(hk, keys[i].code, keys[i].mods | lock_masks[k], root, 0, 1 /* GrabModeAsync */, 1);
+        else XUngrabKey(hk, keys[i].code, keys[i].mods | lock_masks[k], root);
+    return x_end(hk);
+}
+
 int RegisterHotKey(int hWnd, int id, int fsModifiers, int vk)
 {
-    (void)hWnd; (void)id; (void)fsModifiers; (void)vk;
-    return 0;
+    unsigned long sym = vk >= 0x70 && vk <= 0x87 ? 0xFFBE + (vk - 0x70) /* F1-F24 */
+                      : vk >= 'A' && vk <= 'Z' ? (unsigned long)(vk + 32) : vk >= '0' && vk <= '9' ? (unsigned long)vk : 0;
+    int ok = 0;
+    pthread_mutex_lock(&hk_mx);
+    if (!hk && (hk = XOpenDisplay(getenv("DISPLAY")))) {
+        pthread_t t;
+        pthread_create(&t, NULL, hk_wait, NULL);
+        pthread_detach(t);
+    }
+    if (hk && sym && nkeys < MAX_KEYS) {
+        int i = nkeys, taken = 0;
+        keys[i].hWnd = hWnd; keys[i].id = id; keys[i].code = XKeysymToKeycode(hk, sym);
+        keys[i].mods = (fsModifiers & 1 ? 8 /* Mod1: Alt */ : 0) | (fsModifiers & 2 ? 4 /* Control */ : 0)
+                     | (fsModifiers & 4 ? 1 /* Shift */ : 0) | (fsModifiers & 8 ? 64 /* Mod4: Win */ : 0);
+        keys[i].lparam = (unsigned int)(fsModifiers & 0xFFFF) | (unsigned int)vk << 16;
+        for (int k = 0; k < nkeys; k++)
+            taken |= (keys[k].hWnd == hWnd && keys[k].id == id) || (keys[k].code == keys[i].code && keys[k].mods == keys[i].mods);
+        if (!taken && keys[i].code && hk_grab(i, 1)) { nkeys++; ok = 1; }
+    }
+    pthread_mutex_unlock(&hk_mx);
+    return ok;
 }
-int UnregisterHotKey(int hWnd, int id) { (void)hWnd; (void)id; return 0; }
+int UnregisterHotKey(int hWnd, int id)
+{
+    int ok = 0;
+    pthread_mutex_lock(&hk_mx);
+    for (int i = 0; i < nkeys; i++)
+        if (keys[i].hWnd == hWnd && keys[i].id == id) {
+            hk_grab(i, 0);
+            keys[i--] = keys[--nkeys];
+            ok = 1;
+        }
+    pthread_mutex_unlock(&hk_mx);
+    return ok;
+}
 
 int GetSystemMetrics(int nIndex)
 {

@@ -233,6 +233,34 @@ Public Class TelephonyTests
     End Sub
 
     <Fact>
+    Public Sub BusyConsultationCallIsAFailedSubCall()
+        Dim CTI As I_CTI = Line()
+        Dim Failed As I_Call = Nothing
+        Dim Handler As I_CTI.CallStateChangedEventHandler =
+            Sub(L, C)
+                If C IsNot Nothing AndAlso C.State = I_CTI.CallStates.SubCall_failed Then Failed = C
+            End Sub
+        AddHandler CTI.CallStateChanged, Handler
+        Environment.SetEnvironmentVariable("TAPISTUB_BUSY", "299")
+        Try
+            Dim First As String = Offer(CTI, "030555555")
+            Answer(CTI, First)
+            ' While a call talks, a new number sets up a consultation call; 299 is busy.
+            CTI.MakeCall("299", "", "", True)
+            WaitFor(Function() Failed IsNot Nothing, "failed sub-call")
+            Assert.False(Failed.Incoming)
+            Assert.Equal(I_CTI.CallStates.HELD, State(CTI, First))
+            For Each C As I_Call In CTI.Calls
+                CTI.ReleaseCall(C.CallId)
+            Next
+            WaitFor(Function() CTI.Calls.Count = 0, "dropped calls")
+        Finally
+            RemoveHandler CTI.CallStateChanged, Handler
+            Environment.SetEnvironmentVariable("TAPISTUB_BUSY", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AgentLogsOnGoesNotReadyWithACauseAndReadyAgain()
         Dim CTI As I_CTI = Line()
         Dim Agent As New T_Agent_RALLAREX4400(_Line)

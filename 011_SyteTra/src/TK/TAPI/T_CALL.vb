@@ -1031,6 +1031,7 @@ Public Class T_CALL
             TraceMessage = TraceMessage & " LineName: " & Me.Line.LineName
         End If
         TraceMessage = TraceMessage & " CallState--> " & CallState.ToString
+        Dim Before As I_CTI.CallStates = Me._State
         Select Case CallState
             Case LINECALLSTATE.UNKNOWN
                 Me._State = I_CTI.CallStates.UNKNOWN
@@ -1117,6 +1118,10 @@ Public Class T_CALL
                 Me.Line.SetActiveCall(Me)
             Case Else
         End Select
+        ' An outgoing call beside another call on the line (a consultation call) that is busy, or is
+        ' disconnected before it was connected, has failed.
+        If (CallState = LINECALLSTATE.BUSY Or (CallState = LINECALLSTATE.DISCONNECTED And {I_CTI.CallStates.DIALTONE, I_CTI.CallStates.DIALING, I_CTI.CallStates.RINGING}.Contains(Before))) _
+           AndAlso Not Me.Incoming AndAlso Me.Line IsNot Nothing AndAlso Me.Line.Calls.Count > 1 Then Me._State = I_CTI.CallStates.SubCall_failed
         ' The status is refreshed after the state switch and before the checks below, because the
         ' pending-conference and recording logic reads CallFeatures and CallState from this
         ' refreshed status.
