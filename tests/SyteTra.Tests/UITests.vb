@@ -554,13 +554,13 @@ Public Class UITests
 
     <Fact>
     Public Sub HotKeyMessageRaisesKeyPressedWithItsId()
-        ' Not disposed: Mono's NativeWindow.DestroyHandle fails for a window that is no control's.
-        Dim Keys As New HotKeys
-        Dim Pressed As Integer = -1
-        AddHandler Keys.KeyPressed, Sub(s, e) Pressed = e.ID
-        Dim HotKey = Message.Create(Keys.Handle, &H312, New IntPtr(7), IntPtr.Zero)
-        GetType(HotKeys).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Keys, {HotKey})
-        Assert.Equal(7, Pressed)
+        Using Keys As New HotKeys
+            Dim Pressed As Integer = -1
+            AddHandler Keys.KeyPressed, Sub(s, e) Pressed = e.ID
+            Dim HotKey = Message.Create(Keys.Handle, &H312, New IntPtr(7), IntPtr.Zero)
+            GetType(HotKeys).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Keys, {HotKey})
+            Assert.Equal(7, Pressed)
+        End Using
     End Sub
 
     <Fact>
