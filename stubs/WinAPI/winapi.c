@@ -10,9 +10,10 @@
  * not carried out. The other window calls change nothing and return FALSE, the answer Windows
  * gives for a call it did not carry out.
  * RegisterHotKey grabs the key (F1-F24, A-Z, 0-9 with the MOD_ flags) on the root window through a
- * connection of its own; a thread waits for the presses and posts WM_HOTKEY (wParam the id) to the
- * registering window as the ClientMessage that Mono takes for a posted message (_SWF_PostMessageAtom:
- * window, message, wParam, lParam). UnregisterHotKey releases the grab.
+ * connection of its own, freezing the keyboard; a thread waits for the presses, ends each grab as it
+ * reads the press (so the keys released after it reach the focused window, as on Windows) and posts
+ * WM_HOTKEY (wParam the id) to the registering window as the ClientMessage that Mono takes for a
+ * posted message (_SWF_PostMessageAtom: window, message, wParam, lParam). UnregisterHotKey releases the grab.
  * GetSystemMetrics reads the screen size from the X display.
  * SHAppBarMessage keeps the shell's list of app bars: a docked bar reserves its rectangle at its
  * screen edge, and a bar asking for a position on an edge gets the strip beside the bars already
@@ -49,6 +50,7 @@ extern Window XDefaultRootWindow(Display *dpy);
 extern unsigned char XKeysymToKeycode(Display *dpy, unsigned long keysym);
 extern int XGrabKey(Display *dpy, int keycode, unsigned int modifiers, Window w, int owner_events, int pointer_mode, int keyboard_mode);
 extern int XUngrabKey(Display *dpy, int keycode, unsigned int modifiers, Window w);
+extern int XUngrabKeyboard(Display *dpy, unsigned long time);
 extern unsigned long XInternAtom(Display *dpy, const char *name, int only_if_exists);
 extern int XConnectionNumber(Display *dpy);
 extern int XPending(Display *dpy);
@@ -164,6 +166,7 @@ static void *hk_wait(void *arg)
             XEvent e, m;
             XNextEvent(hk, &e);
             if (e.type != 2 /* KeyPress */) continue;
+            XUngrabKeyboard(hk, e.key.time); /* the key events after the press go to the focused window again */
             for (int i = 0; i < nkeys; i++)
                 if ((int)e.key.keycode == keys[i].code && (e.key.state & ~18u) == keys[i].mods) {
                     memset(&m, 0, sizeof m);
@@ -189,7 +192,7 @@ static int hk_grab(int i, int grab)
     Window root = XDefaultRootWindow(hk);
     x_failed = 0; x_previous = XSetErrorHandler(x_ignore);
     for (int k = 0; k < 4; k++)
-        if (grab) XGrabKey(hk, keys[i].code, keys[i].mods | lock_masks[k], root, 0, 1 /* GrabModeAsync */, 1);
+        if (grab) XGrabKey(hk, keys[i].code, keys[i].mods | lock_masks[k], root, 0, 1 /* GrabModeAsync */, 0 /* GrabModeSync */);
         else XUngrabKey(hk, keys[i].code, keys[i].mods | lock_masks[k], root);
     return x_end(hk);
 }
