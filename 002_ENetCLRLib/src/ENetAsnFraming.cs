@@ -17,8 +17,8 @@ namespace ENetCLRLib
         private static Logger m_Log = LogManager.GetCurrentClassLogger();
 
         /// <summary>
-        /// Guards only the framing status. The byte buffer is locked separately, through its
-        /// collection SyncRoot, while its length header is read.
+        /// Guards only the framing status. The byte buffer is locked separately, through
+        /// _bufferSync.
         /// </summary>
         volatile Object _syncroot;
 
@@ -26,6 +26,7 @@ namespace ENetCLRLib
         
         private ITransportLayerDataSink _DataSink;
         private volatile List<byte> _DataBuffer;
+        private readonly Object _bufferSync = new Object();
 
         private E_STATUSTYP m_eFramingStatus = E_STATUSTYP.DISCONNECTED;
 
@@ -44,10 +45,13 @@ namespace ENetCLRLib
         {
             try
             {
+                lock(_bufferSync)
+                {
                 if(_DataBuffer != null)
                 {
                     _DataBuffer.Clear();
                     _DataBuffer = null;
+                }
                 }
             }
             catch(Exception e)
@@ -119,10 +123,13 @@ namespace ENetCLRLib
             {
                 // Clears any partial message so that stale bytes are not joined to new data after
                 // a restart.
+                lock(_bufferSync)
+                {
                 if(_DataBuffer != null)
                     _DataBuffer.Clear();
 
                 SetFramingStatus(E_STATUSTYP.DISCONNECTED);
+                }
             }
             catch(Exception e)
             {
@@ -319,6 +326,8 @@ namespace ENetCLRLib
                 if(m_Log.IsDebugEnabled)
                     m_Log.Debug("incoming data size {0} bytes",data.Length);
 
+                lock(_bufferSync)
+                {
                 if(_DataBuffer == null)
                 {
                     m_Log.Warn("_DataBuffer is null!");
@@ -384,6 +393,7 @@ namespace ENetCLRLib
                     {
                         break;
                     }
+                }
                 }
             }
             catch (Exception e)
