@@ -348,6 +348,8 @@ namespace ENetCLRLib
                         m_TcpSocket.Dispose();
                         m_TcpSocket = null;
                     }
+                    m_SslStream = null;
+                    m_NetworkStream = null;
                 }
                 m_eStatus = E_STATUSTYP.DISCONNECTED;
             }
@@ -484,7 +486,9 @@ namespace ENetCLRLib
             }
             catch (Exception ex)
             {
-                m_Log.DebugException("Error sending data to UCServer", ex);
+                m_Log.ErrorException("Error sending data to UCServer", ex);
+                m_sLastError = ex.Message;
+                return -1;
             }
 
             return 0;
@@ -540,6 +544,8 @@ namespace ENetCLRLib
                             m_TcpSocket.Dispose();
                             m_TcpSocket = null;
                         }
+                        m_SslStream = null;
+                        m_NetworkStream = null;
                     }
 
                     m_UCAddressInformation.bIsValid = false;
