@@ -94,7 +94,14 @@ namespace Jallavik.Shared.Common
             if (!LoadFromRegistry())
             {
                 m_Log.Warn("Can't read Registry Values");
-                this.Save();
+                try
+                {
+                    this.SaveToRegistry();
+                }
+                catch (Exception ex)
+                {
+                    m_Log.ErrorException("Can't write Registry Values", ex);
+                }
             }
         }
         #region public Subs
