@@ -107,7 +107,7 @@ namespace Jallavik.Shared.Common
             // One-shot timer: due time in milliseconds (for example 300 s gives 300000 ms) with no
             // period. A later GetLock restarts the countdown.
             m_timer.Change(lockTimeoutSec * 1000, Timeout.Infinite);
-            return m_LockDisposer;
+            return new TimedLock(this, m_LockDisposer);
         }
 
         /// <summary>
@@ -136,6 +136,37 @@ namespace Jallavik.Shared.Common
             m_timer.Change(Timeout.Infinite, Timeout.Infinite);
             m_bTimerElapsed = true;
             FireLockTimerElapsed();
+        }
+
+        /// <summary>
+        /// Lock handed to the caller: stops the timer before releasing the underlying lock.
+        /// </summary>
+        private sealed class TimedLock : System.IDisposable
+        {
+            private readonly LockObjectAutoDispose m_owner;
+            private readonly System.IDisposable m_inner;
+            private bool m_bDisposed;
+
+            public TimedLock(LockObjectAutoDispose owner, System.IDisposable inner)
+            {
+                m_owner = owner;
+                m_inner = inner;
+            }
+
+            public void Dispose()
+            {
+                if (m_bDisposed)
+                    return;
+                m_bDisposed = true;
+                try
+                {
+                    m_owner.m_timer.Change(Timeout.Infinite, Timeout.Infinite);
+                }
+                catch (ObjectDisposedException)
+                {
+                }
+                m_inner.Dispose();
+            }
         }
 
         private void FireLockTimerElapsed()
