@@ -74,8 +74,10 @@ namespace Jallavik.Shared.Common
         public void Exception(Exception ex, string fmt, params object[] parameter)
         {
             // The exception text becomes part of the format string, so braces in the message or
-            // stack trace can make string.Format throw.
-            string new_fmt = string.Format("{0}\r\nException:\r\n{1}\r\n\r\nStacktrace:\r\n{2}\r\n\r\n", fmt, ex.Message, ex.StackTrace);
+            // stack trace are doubled to be kept as literal text.
+            string new_fmt = string.Format("{0}\r\nException:\r\n{1}\r\n\r\nStacktrace:\r\n{2}\r\n\r\n", fmt,
+                (ex.Message ?? String.Empty).Replace("{", "{{").Replace("}", "}}"),
+                (ex.StackTrace ?? String.Empty).Replace("{", "{{").Replace("}", "}}"));
             WriteEventLogEntry(System.Diagnostics.EventLogEntryType.Error, new_fmt, parameter);
         }
 
