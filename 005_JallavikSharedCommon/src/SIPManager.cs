@@ -13,7 +13,7 @@ namespace Jallavik.Shared.Common
                 return string.Empty;
             }
             // Check for SIPURI - if result is false exit
-            if (!IsSIPAddress(sSipAddress))
+            if (!IsSIPAddress(sSipAddress.Trim()))
             {
                 return string.Empty;
             }
