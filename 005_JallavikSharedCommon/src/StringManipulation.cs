@@ -178,7 +178,7 @@ namespace Jallavik.Shared.Common
         }
 
 		/// <summary>
-		/// Compute MD5 hash of the given input string
+		/// Compute SHA1 hash of the given input string
 		/// </summary>
 		public static string ToSHA1HashBinHex(this string val, Encoding encoding = null)
 		{
@@ -187,13 +187,13 @@ namespace Jallavik.Shared.Common
             if (encoding == null)
                 encoding = new ASCIIEncoding();  
 
-			byte[] bytes = new MD5CryptoServiceProvider().ComputeHash(encoding.GetBytes(val));
+			byte[] bytes = new SHA1CryptoServiceProvider().ComputeHash(encoding.GetBytes(val));
 
 			// https://msdn.microsoft.com/en-us/library/system.security.cryptography.md5cryptoserviceprovider(v=vs.110).aspx
 			// Create a new Stringbuilder to collect the bytes and create a string.
 			StringBuilder sb = new StringBuilder();
 
-			for (int i = 0; i < 16; i++)
+			for (int i = 0; i < bytes.Length; i++)
 			{
 				// Loop through each byte of the hashed data and format each one as a hexadecimal string.
 				sb.Append(bytes[i].ToString("x02"));
