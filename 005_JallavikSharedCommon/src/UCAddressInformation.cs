@@ -106,12 +106,12 @@ namespace Jallavik.Shared.Common
         public bool UCAddressInformationFromString(string sInput)
         {
             string sRegEx =
-            string.Format("^(?<domain>({0})?)[:]+(?<hostname>({1})?)[:]+(?<port>({2})?)[:]+(?<ipaddress>({3})?)[:]+(?<family>({4})?)$",
+            string.Format("^(?<domain>({0})?)[:]+(?<hostname>({1})?)[:]+(?<port>({2})?)[:]+?(?<ipaddress>({3})?)[:]+(?<family>({4})?)$",
             "[a-zA-Z0-9][a-zA-Z0-9.\\-_]*"
-            , "(\\[[a-zA-Z0-9\\%:][a-zA-Z0-9.\\%:\\-_]*\\])|([a-zA-Z0-9:][a-zA-Z0-9.:\\-_]*)"
+            , "(\\[[a-zA-Z0-9\\%:][a-zA-Z0-9.\\%:\\-_]*\\])|([a-zA-Z0-9:][a-zA-Z0-9.:\\-_]*?)"
             , "[0-9]+"
             , "(\\[[a-zA-Z0-9\\%:][a-zA-Z0-9.\\%:\\-_]*\\])|([a-zA-Z0-9:][a-zA-Z0-9.:\\-_]*)"
-            , "[0-9]*");
+            , "-?[0-9]*");
 
             Regex testRegex = new Regex(sRegEx, RegexOptions.IgnorePatternWhitespace);
 
