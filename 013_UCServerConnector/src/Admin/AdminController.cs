@@ -564,7 +564,9 @@ namespace UCServerConnector.Admin
             if (m_Log.IsDebugEnabled)
                 m_Log.Debug("asn1Call Invoke_asnGetUserManagerSettings {0}", m_Client.ToLogString());
 
-            long RetVal = m_Connection.protocol.Invoke_asnGetUserManagerSettings(asn4Arg, asn4Result, asn4Error, -1);
+            long RetVal;
+            lock (_syncroot)
+                RetVal = m_Connection.protocol.Invoke_asnGetUserManagerSettings(asn4Arg, asn4Result, asn4Error, -1);
 
             switch ((E_PROTOCOLERROR)RetVal)
             {
@@ -600,7 +602,9 @@ namespace UCServerConnector.Admin
             if (m_Log.IsDebugEnabled)
                 m_Log.Debug("asn1Call Invoke_asnGetDatabaseManagerSettings {0}", m_Client.ToLogString());
 
-            long RetVal = m_Connection.protocol.Invoke_asnGetDatabaseManagerSettings(asn4Arg, asn4Result, asn4Error, -1);
+            long RetVal;
+            lock (_syncroot)
+                RetVal = m_Connection.protocol.Invoke_asnGetDatabaseManagerSettings(asn4Arg, asn4Result, asn4Error, -1);
 
             switch ((E_PROTOCOLERROR)RetVal)
             {
