@@ -779,7 +779,8 @@ namespace UCServerConnector
                 }
                 finally
                 {
-                    _Connection.SrvDisconnect -= new SrvDisconnectHandler(connectionState_Disconnect);
+                    if (_Connection != null)
+                        _Connection.SrvDisconnect -= new SrvDisconnectHandler(connectionState_Disconnect);
                     eConnectionStatus = E_STATUSTYP.STATUS_INIT;
                 }
             }
