@@ -146,7 +146,7 @@ namespace UCServerConnector
             {
                 strUserName = GetClientLockIdentifier(user.LoginUCServer,            // [hostname] or [ip-Adresse]
                                                       user._UCServerPort,
-                                                      user.LoginUserName,            //[Username as login]
+                                                      user.LoginUserName ?? "",      //[Username as login]
                                                       user.LoginUserAnonymousHintData,
                                                       user._eAuthentificationType,
                                                       user._TlsSecurityOption,
@@ -329,7 +329,7 @@ namespace UCServerConnector
             // The user name and server name are lowercased so that the key matches the one built
             // at creation time, where both are lowercased as well. The anonymous hint keeps its
             // case, so only an exact match on the hint finds the client.
-            string sUserName = user.LoginUserName.ToLower();
+            string sUserName = user.LoginUserName != null ? user.LoginUserName.ToLower() : "";
             string sServerName = user.LoginUCServer.ToLower();
 
             //---------------------------------------------------------------------------
@@ -503,8 +503,9 @@ namespace UCServerConnector
                     m_Log.Error("CreateNewClient Failed: invalid password {0} {1}", 
                                                 user.ToLogString(), 
                                                 client.ToLogString());
-                    // On a password mismatch the client is dropped without Disconnect, even though
+                    // On a password mismatch the client is disconnected before it is dropped, because
                     // ConnectAndLoginClient left it connected and logged in.
+                    client.Disconnect();
                     client = null;
                     return false;
                 }
