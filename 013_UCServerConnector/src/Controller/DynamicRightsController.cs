@@ -265,11 +265,12 @@ namespace UCServerConnector.Controller
                     string contactID = ENetCLRLib.Common.Asn1ToString(dynamicRight.u8sObjectID);
 
                     var targetContact = this.m_Client._ContactController.GetOpenedContact(contactID);
-                    // Entries for contacts that are not currently opened are skipped here, so they
-                    // never reach the individual list passed to ReplaceIndividualRights below;
-                    // they are still written to the content cache by the second loop.
+                    // Entries for contacts that are not currently opened are kept in the individual
+                    // list passed to ReplaceIndividualRights below but produce no old/new contact
+                    // pair; they are still written to the content cache by the second loop.
                     if (targetContact == null)
                     {
+                        dynamicUserIndividualRights.Add(new UserDynamicRights(dynamicRight));
                         continue;
                     }
                     UserDynamicRights effectiveOldRights = GetEffectivUserRights(contactID, dynamicOldUserData);
@@ -300,7 +301,7 @@ namespace UCServerConnector.Controller
                     dynamicCachedRights.Add(userDynamicRight);
                     bRightsChanged = true;
                 }
-                // Only entries for opened contacts are stored as individual rights, and the stored
+                // All entries are stored as individual rights, and the stored
                 // list is replaced, not merged, for this owner ID. An empty list clears all
                 // individual rights of that owner.
                 ReplaceIndividualRights(ContactId, dynamicUserIndividualRights);
@@ -356,11 +357,11 @@ namespace UCServerConnector.Controller
                         try
                         {
                             // A subscriber that is a UI control needing marshalling is called
-                            // through Invoke, which blocks this thread while the controller lock
-                            // is still held.
+                            // through BeginInvoke, so this thread does not wait on the UI thread
+                            // while the controller lock is still held.
                             if ((target != null) && target.InvokeRequired)
                             {
-                                target.Invoke(actionReceiver, new Object[] { this, e });
+                                target.BeginInvoke(actionReceiver, new Object[] { this, e });
                             }
                             else
                             {
