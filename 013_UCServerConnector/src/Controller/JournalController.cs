@@ -124,7 +124,7 @@ namespace UCServerConnector.Controller
             // Creates the list for this counter type on first use, so the add and remove steps
             // below always have a list to work on, even before GetMissedCalls has ever filled the
             // dictionary.
-            lock (_syncroot)
+            lock (((ICollection)m_missingCallJournalList).SyncRoot)
             {
                 if (m_missingCallJournalList.TryGetValue(counterType, out entries) == false)
                 {
@@ -132,7 +132,6 @@ namespace UCServerConnector.Controller
 
                     m_missingCallJournalList.Add(counterType, entries);
                 }
-            }
 
 
             // A DELETE removes the entry and clears isMissed, so the add step below is skipped. A
@@ -170,6 +169,7 @@ namespace UCServerConnector.Controller
 
             // update counters
             UpdateJournalMissedAndCounters(counterType, entries);
+            }
 
             // The value returned is the cached entry as it was before this change, or null when no
             // cached result held it. This value, not the new entry, is what gets stored with the
@@ -189,8 +189,8 @@ namespace UCServerConnector.Controller
 
         /// <summary>
         /// Replaces the missed list for one counter type and sets that counter to the list's count.
-        /// The two dictionaries are locked one after the other, never together, so a reader can
-        /// briefly see a list and a count that do not yet match.
+        /// The two dictionaries are locked one after the other, so a reader can briefly see a list
+        /// and a count that do not yet match.
         /// </summary>
         private void UpdateJournalMissedAndCounters(E_JOURNAL_COUNTER_TYPES counterType, List<NetDatabaseJournal> journalEntries)
         {
@@ -489,6 +489,10 @@ namespace UCServerConnector.Controller
                     {
                         m_Log.Debug("GetCountMissingIncomingCalls END [Forced={0}] [Counter={1}] {2}", bForceRefresh, m_nMissingCallCounter, m_Client.ToLogString());
                     }
+                }
+                else
+                {
+                    m_nMissingCallCounter = GetJournalCounters()[E_JOURNAL_COUNTER_TYPES.PBXCalls];
                 }
             }
 
