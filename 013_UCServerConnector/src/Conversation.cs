@@ -41,8 +41,7 @@ namespace UCServerConnector
         }
 
         /// <summary>
-        /// The finalizer calls CleanUp, which is empty, so it never unsubscribes from the
-        /// controller.
+        /// The finalizer calls CleanUp, which unsubscribes from the controller.
         /// </summary>
         ~Conversation()
         {
@@ -78,8 +77,9 @@ namespace UCServerConnector
                     return;    
                 }
 
-                // Repeated calls create a new empty filter and add another subscription, so each
-                // event is delivered once per call.
+                // Repeated calls create a new empty filter but keep a single subscription, so each
+                // event is delivered once.
+                m_User._Client._ConversationController.ConversationEvent -= _ConversationController_ConversationEvent;
                 m_User._Client._ConversationController.ConversationEvent += _ConversationController_ConversationEvent;
             } 
             catch (Exception ex)
@@ -91,7 +91,8 @@ namespace UCServerConnector
 
         internal void CleanUp()
         {
-            
+            if (m_User != null && m_User._Client != null && m_User._Client._ConversationController != null)
+                m_User._Client._ConversationController.ConversationEvent -= _ConversationController_ConversationEvent;
         }
 
         void _ConversationController_ConversationEvent(object o, ConversationEventArgs e)
