@@ -117,9 +117,11 @@ namespace UCServerConnector
                         }
                         else
                         {
-                            // Unlike the default branch, this reads iErrorDetail without a null
-                            // check, so a request error without a detail throws here.
-                            m_lErrorDetail = asn1Error.iErrorDetail.mValue;
+                            // A request error without a detail keeps the detail at 0.
+                            if (asn1Error.iErrorDetail != null)
+                            {
+                                m_lErrorDetail = asn1Error.iErrorDetail.mValue;
+                            }
                             m_sError = Common.Asn1ToString(asn1Error.u8sErrorString);
                         }
                         break;
