@@ -260,7 +260,12 @@ namespace UCServerConnector.Eventing
                 ClientEventSession uSession = null;
                 // A session removed after the key snapshot is simply skipped because the lookup
                 // fails.
-                if (m_EventSessions.TryGetValue(eSession, out uSession))
+                bool bFound;
+                lock (this.m_EventSessions)
+                {
+                    bFound = m_EventSessions.TryGetValue(eSession, out uSession);
+                }
+                if (bFound)
                 {
                     bRet = uSession.AddEvent(eventObject, eventArgument, type);
                     if (m_Log.IsDebugEnabled) m_Log.Debug("AddEvent [Session={0}] [Arg={1}] [Type={2}] [Added={3}] {4}", eSession, eventArgument, type, bRet, m_sClientLogIdentifier);
