@@ -86,10 +86,11 @@ namespace UCServerConnector
 
         internal void CleanUp()
         {
-            // Only the line-change handler is removed here; the location handler stays attached.
+            // Both the line-change and the location handlers are removed here.
             if (m_User._Client._LineController != null)
             {
                 m_User._Client._LineController.LineChangedEvent -= _LineController_LineChangedEvent;
+                m_User._Client._LineController.LocationChangedEvent -= _LineController_LocationChangedEvent;
             }
             if (m_FilterEvents != null)
             {
@@ -110,11 +111,10 @@ namespace UCServerConnector
                 else // remove lonely
                 {
                     int i;
-                    // MonitorStop removes each entry it stops successfully, which shifts the later
-                    // items down while the index still advances. Some entries may therefore be
-                    // skipped. The lock can be taken again because the same thread already holds
-                    // it.
-                    for (i = 0; i < m_MonitoredLines.Count; i++)
+                    // MonitorStop removes each entry it stops successfully, so the list is walked
+                    // from the end and no entry is skipped. The lock can be taken again because the
+                    // same thread already holds it.
+                    for (i = m_MonitoredLines.Count - 1; i >= 0; i--)
                     {
                         this.MonitorStop(m_MonitoredLines[i]);
                     }
