@@ -63,7 +63,8 @@ namespace UCServerConnector.Model
             {
                 idco.contactGroupClusterId = String.Copy(this.contactGroupClusterId);
             }
-            // storeID is not carried over, so the clone's storeID is null.
+            // storeID is carried over as is.
+            idco.storeID = this.storeID;
             idco.ignoreLineContacts = this.ignoreLineContacts;
             return idco;
         }
