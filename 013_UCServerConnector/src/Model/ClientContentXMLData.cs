@@ -293,9 +293,13 @@ namespace UCServerConnector.Model
 				contactGroup2.GroupName = "Favorites";
 				contactGroupCluster.AddOrUpdateGroup(ref contactGroup2);
 			}
-			// The grouplist is appended without removing an existing one, so an existing Favorites
-			// cluster appears twice afterwards; the lookup below returns the first.
-			xelement.Add(contactGroupCluster.GetXmlContent(true, false));
+			// Any existing Favorites grouplist is removed before the rebuilt one, items included, is
+			// appended.
+			if (groupClusterElement != null)
+			{
+				groupClusterElement.Remove();
+			}
+			xelement.Add(contactGroupCluster.GetXmlContent(true, true));
 			groupClusterElement = this.GetGroupClusterElement(xmlDocument, "100");
 			if (groupClusterElement == null)
 			{
