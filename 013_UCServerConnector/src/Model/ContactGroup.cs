@@ -252,7 +252,7 @@ namespace UCServerConnector.Model
         ///<returns>A deep copy of this object.</returns>
         public object Clone()
         {
-            // Expanded and the item list are not copied, and the clone starts with no items.
+            // Expanded and the item list are copied, and the clone gets its own item list.
             // string.Copy throws if any of the copied strings is null.
             ContactGroup theClone = new ContactGroup();
             theClone.IsEditable = this.IsEditable;
@@ -260,6 +260,8 @@ namespace UCServerConnector.Model
             theClone.GroupName = string.Copy(this.GroupName);
             theClone.OrderBy = string.Copy(this.OrderBy);
             theClone.Autorefresh = this.Autorefresh;
+            theClone.Expanded = this.Expanded;
+            theClone.m_Items = GetIncludedItems();
             theClone.GroupClusterId = string.Copy(this.GroupClusterId);
 
             return theClone;
