@@ -243,9 +243,12 @@ namespace UCServerConnector.Model
 			ContactGroupList contactGroupList = new ContactGroupList(this.ID, this.Name);
 			contactGroupList.IsEditable = this.IsEditable;
 			contactGroupList.m_ContactGroups = new Dictionary<string, ContactGroup>();
-			foreach (ContactGroup contactGroup in this.m_ContactGroups.Values)
+			lock (((ICollection)this.m_ContactGroups).SyncRoot)
 			{
-				contactGroupList.m_ContactGroups.Add(contactGroup.GroupId, contactGroup);
+				foreach (ContactGroup contactGroup in this.m_ContactGroups.Values)
+				{
+					contactGroupList.m_ContactGroups.Add(contactGroup.GroupId, contactGroup);
+				}
 			}
 			return contactGroupList;
 		}
