@@ -98,8 +98,8 @@ namespace UCServerConnector.Model
 
         /// <summary>
         /// Copy constructor used by Clone. Contacts and optionalParams are cloned, so the copy
-        /// shares no mutable references with the source. projectPinRule is not copied, so it stays
-        /// null in the copy.
+        /// shares no mutable references with the source. projectPinRule is copied through its
+        /// encoded form, and stays null in the copy when it is null on the source.
         /// </summary>
         protected CtiCallInformation(CtiCallInformation ctiCallInformation)
         {
@@ -131,6 +131,11 @@ namespace UCServerConnector.Model
             dateCallConnected = ctiCallInformation.dateCallConnected;
             dateCallCreated = ctiCallInformation.dateCallCreated;
             dateCallDisconnected = ctiCallInformation.dateCallDisconnected;
+
+            if ( ctiCallInformation.projectPinRule != null )
+            {
+                projectPinRule = new ProjectPinRule( ctiCallInformation.projectPinRule.GetAsnObject() );
+            }
 
             // Contacts that are null on the source stay null in the copy.
             if ( ctiCallInformation.pRemoteContact != null )
