@@ -20,7 +20,7 @@ namespace UCServerConnector.Model
 
 		#endregion
 
-		private OptionalParameters optionalParams = new OptionalParameters();
+		internal OptionalParameters optionalParams = new OptionalParameters();
 
 		/// <summary>
 		/// True means no rights were ever assigned. This is distinct from LOCKED, which is a level
@@ -592,16 +592,15 @@ namespace UCServerConnector.Model
 		}
 
 		/// <summary>
-		/// Restores owner fields after the copy constructor, which leaves them empty. NotSet is
-		/// recomputed as false, not copied.
+		/// Copies every field, including owner fields, NotSet and the optional parameters, and
+		/// gives the copy its own lock.
 		/// </summary>
 		public new object Clone()
         {
-			return new DynamicRights((UserDynamicRights)base.Clone())
-			{
-				_isServerUser = _isServerUser,
-				_owner = _owner
-			};
+			var copy = (DynamicRights)MemberwiseClone();
+			copy._syncroot = new object();
+			copy.optionalParams = (OptionalParameters)optionalParams.Clone();
+			return copy;
 		}
     }
 }
