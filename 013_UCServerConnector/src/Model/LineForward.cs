@@ -26,7 +26,7 @@ namespace UCServerConnector.Model
 
 
         /// <summary>
-        /// optionalParams stays null here, and the copy constructor calls Clone on it.
+        /// optionalParams stays null here, and the copy constructor then leaves it null.
         /// </summary>
         public LineForward() { }
 
@@ -55,7 +55,7 @@ namespace UCServerConnector.Model
             this.lForwardMode = lineForward.lForwardMode;
             this.lInternalID = lineForward.lInternalID;
             this.lNoAnswerTime = lineForward.lNoAnswerTime;
-            this.optionalParams = (OptionalParameters)lineForward.optionalParams.Clone();
+            this.optionalParams = lineForward.optionalParams == null ? null : (OptionalParameters)lineForward.optionalParams.Clone();
             // The caller ID array is shared rather than copied, so replacing an entry in one
             // instance shows in the other.
             this.sCallerIDList = lineForward.sCallerIDList;
