@@ -33,8 +33,7 @@ namespace UCServerConnector.Model
 			lMetaForceSSL = asnMetaDirectorySettings.iMetaForceSSL.mValue;
 			lMetaUseAccount = asnMetaDirectorySettings.iMetaUseAccount.mValue;
 			sMetaUser = ENetCLRLib.Common.Asn1ToString(asnMetaDirectorySettings.u8sMetaUser);
-			// Read from the wire, but GetAsnObject always sends encryption value 0 regardless of
-			// this field.
+			// Read from the wire; GetAsnObject sends this value back with the password.
 			ePasswordEncryption = (E_META_DIRECTORY_PASSWORD_ENCRYPTION)(long)asnMetaDirectorySettings.ePasswordEncryption.mValue;
 			sMetaPassword = ENetCLRLib.Common.Asn1ToString(asnMetaDirectorySettings.u8sMetaPassword);
 			lMetaUseInServer = asnMetaDirectorySettings.iMetaUseInServer.mValue;
@@ -70,7 +69,7 @@ namespace UCServerConnector.Model
 				iMetaForceSSL = new Com.Garlabex.Asn1.Runtime.Asn1Integer(lMetaForceSSL),
 				iMetaUseAccount = new Com.Garlabex.Asn1.Runtime.Asn1Integer(lMetaUseAccount),
 				u8sMetaUser = ENetCLRLib.Common.EnsureAsn1String(sMetaUser),
-				ePasswordEncryption = new ENetASNLibV4.AsnMetaDirectoryPasswordEncryption(0),
+				ePasswordEncryption = new ENetASNLibV4.AsnMetaDirectoryPasswordEncryption((int)this.ePasswordEncryption),
 				u8sMetaPassword = ENetCLRLib.Common.EnsureAsn1String(sMetaPassword),
 				iMetaUseInServer = new Com.Garlabex.Asn1.Runtime.Asn1Integer(lMetaUseInServer),
 				iMetaUseInClient = new Com.Garlabex.Asn1.Runtime.Asn1Integer(lMetaUseInClient)
