@@ -241,9 +241,11 @@ namespace UCServerConnector.Model
         public object Clone()
         {
             // MemberwiseClone copies strings, numbers and rights by value. remoteContact,
-            // propertyBag and userMonitorLineList are still the same instances in the original and
-            // the copy.
+            // propertyBag and userMonitorLineList are replaced by copies below.
             UserProfile ret = (UserProfile)this.MemberwiseClone();
+            ret.remoteContact = this.remoteContact != null ? (NetDatabaseContact)this.remoteContact.Clone() : null;
+            ret.propertyBag = this.propertyBag != null ? (UserPropertyBag)this.propertyBag.Clone() : null;
+            ret.userMonitorLineList = this.userMonitorLineList != null ? new List<string>(this.userMonitorLineList) : null;
             ret.optionalParams = this.optionalParams != null ? (OptionalParameters)this.optionalParams.Clone() : null;
             // The dynamic rights get a new list with cloned items, so changes to the copy's rights
             // do not reach the original.
