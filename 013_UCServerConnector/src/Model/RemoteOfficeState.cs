@@ -37,10 +37,10 @@ namespace UCServerConnector.Model
 		public object Clone()
         {
 			// The shallow copy shares nothing mutable except optionalParams, which is cloned
-			// separately. This throws when optionalParams is null, as it is after the
-			// parameterless constructor.
+			// separately. A null optionalParams, as after the parameterless constructor,
+			// stays null in the copy.
 			RemoteOfficeState ret = (RemoteOfficeState)MemberwiseClone();
-			ret.optionalParams = (OptionalParameters)optionalParams.Clone();
+			ret.optionalParams = optionalParams != null ? (OptionalParameters)optionalParams.Clone() : null;
 			return ret;
 		}
 	}
