@@ -1248,7 +1248,7 @@ namespace UCServerConnector
                     if (null != err.errorDetail)
                     {
                         lErrorVal = ((Com.Garlabex.Asn1.Runtime.Asn1Enumerated) err.errorDetail).mValue;
-                        sLastErrorString = err.u8sErrorString.ToString();
+                        sLastErrorString = null != err.u8sErrorString ? ENetCLRLib.Common.Asn1ToString(err.u8sErrorString) : "";
                         if (!string.IsNullOrEmpty(sLastErrorString))
                         {
                             if (m_Log.IsDebugEnabled)
