@@ -13,7 +13,7 @@ namespace UCServerConnector
 
         /// <summary>
         /// Returns the cached entry when there is one; otherwise resolves the host and tries each
-        /// endpoint, filling AddressInformation from the last endpoint that connected. A timeout of
+        /// endpoint, filling AddressInformation from the first endpoint that connected. A timeout of
         /// zero or less uses a blocking Connect with no limit.
         /// </summary>
         public static bool GetUCAddressInformation(ref Jallavik.Shared.Common.UCAddressInformation AddressInformation, 
@@ -38,8 +38,7 @@ namespace UCServerConnector
                 List<IPEndPoint> eps = GetHostIPAddresses(AddressInformation.sHostName, AddressInformation.iPort, out AddressInformation.sLastError, out socketError, bAllowIPV6Addresses);
                 if (socketError == SocketError.Success)
                 {
-                    // The loop does not stop at the first success, so a later failing endpoint
-                    // sets bHasError and socketError again while bRet stays true.
+                    // The loop stops at the first endpoint that connects.
                     foreach (var ep in eps)
                     {
 
@@ -80,7 +79,9 @@ namespace UCServerConnector
                             // sometimes it will be good to get/know the new port
                             AddressInformation.iPort = ep.Port;
 
+                            socketError = SocketError.Success;
                             bRet = true;
+                            break;
 
 
 
