@@ -40,6 +40,23 @@ namespace JallavikSharedCommon.Tests
         }
 
         [Fact]
+        public void UCAddressInformation_ResolvedAddressesReadBack()
+        {
+            var ipv6 = new UCAddressInformation();
+            Assert.True(ipv6.UCAddressInformationFromString(
+                new UCAddressInformation("2001:db8::5", "example.com", "ucsrv", 7225, AddressFamily.InterNetworkV6).ToString()));
+            Assert.Equal("ucsrv", ipv6.sHostName);
+            Assert.Equal(7225, ipv6.iPort);
+            Assert.Equal("2001:db8::5", ipv6.sIPAddress);
+
+            var unresolved = new UCAddressInformation();
+            Assert.True(unresolved.UCAddressInformationFromString(
+                new UCAddressInformation("::1", "", "ucsrv", 7222, AddressFamily.Unknown).ToString()));
+            Assert.Equal("::1", unresolved.sIPAddress);
+            Assert.Equal(AddressFamily.Unknown, unresolved.eAddressFamily);
+        }
+
+        [Fact]
         public void SipAddressChecks()
         {
             Assert.True(SIPManager.IsSIPAddress("sip:alice@example.com"));
@@ -248,6 +265,19 @@ namespace JallavikSharedCommon.Tests
                 held.Dispose();
                 Assert.True(taken.Wait(5000));
                 other.Join();
+            }
+        }
+
+        [Fact]
+        public void LockObjectAutoDispose_ReleasedInTimeDoesNotFire()
+        {
+            var fired = new ManualResetEventSlim();
+            using (var lockObject = new LockObjectAutoDispose())
+            {
+                lockObject.LockTimerElapsed += (s, e) => fired.Set();
+                lockObject.GetLock(1).Dispose();
+                Assert.False(fired.Wait(2000));
+                Assert.False(lockObject.IsTimerElapsed());
             }
         }
 
