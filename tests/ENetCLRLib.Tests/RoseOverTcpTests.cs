@@ -257,6 +257,16 @@ namespace ENetCLRLib.Tests
             Assert.False(string.IsNullOrEmpty(transport.GetLastErrorString()));
         }
 
+        [Fact]
+        public void Send_OnClosedSocketReportsFailure()
+        {
+            Connect(rosePeer: false);
+            var transport = new AcceptedTransport(m_rawPeer);
+            m_rawPeer.Close();
+            Assert.NotEqual(0, transport.Send(new byte[] { 0x30, 0x00 }));
+            Assert.False(string.IsNullOrEmpty(transport.GetLastErrorString()));
+        }
+
         private static byte[] EncodeInvoke(long invokeId, long operation, string argument)
         {
             var buffer = new Asn1BerEncodeBuffer();
