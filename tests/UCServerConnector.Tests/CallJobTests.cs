@@ -130,5 +130,17 @@ namespace UCServerConnector.Tests
             Assert.True(gusUser.Journal.MarkAllEntriesAsRead());
             Assert.Equal(1, gus.Journal.Single().iReadFlag.mValue);
         }
+
+        [Fact]
+        public void MissedCallCountFollowsTheJournalEvents()
+        {
+            UCUser ivo = NewUser("ivo"), jay = NewUser("jay");
+            User ivoUser = LogOn(ivo), jayUser = LogOn(jay);
+            Assert.Equal(0, jayUser.Journal.GetCountMissingIncomingCalls(false));
+
+            Assert.True(ivoUser.PhoneLines.MakeCall(ivo.Line, jay.Line, false, out string call));
+            Assert.True(ivoUser.PhoneLines.DropCall(call));
+            Assert.True(Eventually(() => jayUser.Journal.GetCountMissingIncomingCalls(false) == 1));
+        }
     }
 }
