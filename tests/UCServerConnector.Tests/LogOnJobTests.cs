@@ -56,5 +56,13 @@ namespace UCServerConnector.Tests
             Assert.True(Server.Users[guest.LoginUserName].Anonymous);
             Assert.Single(Server.Sessions(Server.Users[guest.LoginUserName]));
         }
+
+        [Fact]
+        public void AnonymousLogOnWithoutAUserNameGetsAUserFromTheServer()
+        {
+            var guest = new User(Guid.NewGuid(), "kiosk", E_CLIENTAPPID.MOBILE_SDK, "");
+            Assert.True(guest.Login(null, null, "web-visitor", "127.0.0.1", Server.Port, E_AUTHENTIFICATION_TYPE.ANONYMOUS), guest.LastError == null ? "" : guest.LastError.sError);
+            Assert.StartsWith("anonymous-", guest.LoginUserName);
+        }
     }
 }
