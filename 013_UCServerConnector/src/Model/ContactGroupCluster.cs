@@ -215,9 +215,12 @@ namespace UCServerConnector.Model
             ContactGroupCluster cluster = new ContactGroupCluster(this.ClusterId, this.ClusterName);
             cluster.IsEditable = this.IsEditable;
             cluster.m_ContactGroups = new Dictionary<string, ContactGroup>();
-            foreach (var item in m_ContactGroups.Values)
+            lock (((ICollection)m_ContactGroups).SyncRoot)
             {
-                cluster.m_ContactGroups.Add(item.GroupId, item);
+                foreach (var item in m_ContactGroups.Values)
+                {
+                    cluster.m_ContactGroups.Add(item.GroupId, item);
+                }
             }
 
             return cluster;
