@@ -130,8 +130,8 @@ namespace UCServerConnector.Model
         }
 
         /// <summary>
-        /// This is a shallow copy. Only optionalParams is cloned. memberDNPathList and both
-        /// UserDynamicRights objects are still shared with the original.
+        /// optionalParams, memberDNPathList and both UserDynamicRights objects are copied, so the
+        /// copy shares nothing mutable with the original.
         /// </summary>
         public object Clone()
         {
@@ -140,6 +140,9 @@ namespace UCServerConnector.Model
             {
                 groupProfile.optionalParams = (OptionalParameters)this.optionalParams.Clone();
             }
+            groupProfile.memberDNPathList = this.memberDNPathList != null ? new List<string>(this.memberDNPathList) : null;
+            groupProfile.groupRightDetails = this.groupRightDetails != null ? (UserDynamicRights)this.groupRightDetails.Clone() : null;
+            groupProfile.groupLeaderRightDetails = this.groupLeaderRightDetails != null ? (UserDynamicRights)this.groupLeaderRightDetails.Clone() : null;
 
             return groupProfile;
         }
