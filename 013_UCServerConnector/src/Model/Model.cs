@@ -144,9 +144,8 @@ namespace UCServerConnector.Model
                 // directly.
                 foreach (var element in asnUserProfile.userMonitorLineList.elements)
                 {
-                    // Each monitor line keeps only its phone number, produced by the ASN.1
-                    // string's ToString.
-                    this.userMonitorLineList.Add(element.u8sPhoneNumber.ToString());
+                    // Each monitor line keeps only its phone number.
+                    this.userMonitorLineList.Add(ENetCLRLib.Common.Asn1ToString(element.u8sPhoneNumber));
                 }
             }
         }
