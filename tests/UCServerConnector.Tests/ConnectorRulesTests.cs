@@ -56,5 +56,36 @@ namespace UCServerConnector.Tests
             Assert.Equal(new byte[] { 1, 2, 3 }, received.GetByteArrayParam("Photo"));
             Assert.False(received.TryGetParamValue("ClientDeviceName", out long _));
         }
+
+        [Fact]
+        public void CopiesKeepEveryStateOfTheirSource()
+        {
+            var rights = new DynamicRights("sip:ann@uc.test", "sip:bob@uc.test", true);
+            var rightsCopy = (DynamicRights)rights.Clone();
+            Assert.Equal(E_DYNAMIC_RIGHT_LEVEL.NOT_SET, rightsCopy.eDynamicRightLevel);
+            Assert.Equal("sip:ann@uc.test", rightsCopy.Owner);
+            Assert.True(rightsCopy.Equals(rights));
+
+            var group = new ContactGroup { GroupClusterId = "100", GroupId = "g:G780", GroupName = "Team", Expanded = false };
+            group.AddItem("sip:bob@uc.test", false);
+            var groupCopy = (ContactGroup)group.Clone();
+            groupCopy.AddItem("sip:eve@uc.test", false);
+            Assert.False(groupCopy.Expanded);
+            Assert.Equal(new[] { "sip:bob@uc.test", "sip:eve@uc.test" }, groupCopy.GetIncludedItems());
+            Assert.Equal(new[] { "sip:bob@uc.test" }, group.GetIncludedItems());
+        }
+
+        [Fact]
+        public void ProfileCopySharesNothingWithItsSource()
+        {
+            var profile = new UserProfile { remoteContact = new NetDatabaseContact { sDisplayName = "Ann" } };
+            var copy = (UserProfile)profile.Clone();
+            copy.userMonitorLineList.Add("201");
+            copy.propertyBag.Properties.Add(new StringPair("desk", "3"));
+            copy.remoteContact.sDisplayName = "Bob";
+            Assert.Empty(profile.userMonitorLineList);
+            Assert.Empty(profile.propertyBag.Properties);
+            Assert.Equal("Ann", profile.remoteContact.sDisplayName);
+        }
     }
 }
