@@ -1,5 +1,5 @@
 // Stand-in for the UC server (see UCServer.cs): its in-memory state and the dispatch table of the
-// operations that 013_UCServerConnector's jobs use, each answered from that state.
+// operations that 013_UCServerConnector uses, each answered from that state.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -391,7 +391,7 @@ namespace UCServerStandIn
             };
         }
 
-        /// <summary>The dispatch table: the operations the jobs use, each answered from the state above.</summary>
+        /// <summary>The dispatch table: the operations the connector uses, each answered from the state above.</summary>
         private void BuildTable()
         {
             // Log-on

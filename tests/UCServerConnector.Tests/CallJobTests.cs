@@ -8,7 +8,7 @@ using Xunit;
 
 namespace UCServerConnector.Tests
 {
-    /// <summary>Jobs 6 and 7: CTI lines on the stand-in's simulated lines, and the journal the calls leave.</summary>
+    /// <summary>CTI lines on the stand-in's simulated lines, and the journal the calls leave.</summary>
     public class CallJobTests : JobTestBase
     {
         private static List<LineChangeArgs> Follow(User user)

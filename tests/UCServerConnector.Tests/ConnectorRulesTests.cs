@@ -8,7 +8,7 @@ using Xunit;
 
 namespace UCServerConnector.Tests
 {
-    /// <summary>Rules of the connector's own code that the jobs rest on.</summary>
+    /// <summary>Rules of the connector's own code that its calls rest on.</summary>
     public class ConnectorRulesTests
     {
         [Fact]

@@ -8,7 +8,7 @@ using Xunit;
 
 namespace UCServerConnector.Tests
 {
-    /// <summary>Job 4: contact search, opened contacts with their presence changes, contact-status searches.</summary>
+    /// <summary>Contact search, opened contacts with their presence changes, contact-status searches.</summary>
     public class ContactJobTests : JobTestBase
     {
         [Fact]

@@ -7,7 +7,7 @@ using Xunit;
 namespace UCServerConnector.Tests
 {
     /// <summary>
-    /// The jobs' tests run against one UC server stand-in on 127.0.0.1 at a port the system picks
+    /// These tests run against one UC server stand-in on 127.0.0.1 at a port the system picks
     /// (the connector keeps one address per host name, as its host cache does), each test with
     /// users of its own, logged on through User.Login as the example does.
     /// </summary>

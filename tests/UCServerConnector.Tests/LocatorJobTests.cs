@@ -6,7 +6,7 @@ using Xunit;
 
 namespace UCServerConnector.Tests
 {
-    /// <summary>Job 2: locating the server through the host cache file and the DNS SRV record.</summary>
+    /// <summary>Locating the server through the host cache file and the DNS SRV record.</summary>
     public class LocatorJobTests : JobTestBase
     {
         [Fact]

@@ -5,7 +5,7 @@ using Xunit;
 
 namespace UCServerConnector.Tests
 {
-    /// <summary>Job 1: log-on, keep-alive and log-off; refusal, anonymous log-on, session reuse.</summary>
+    /// <summary>Log-on, keep-alive and log-off; refusal, anonymous log-on, session reuse.</summary>
     public class LogOnJobTests : JobTestBase
     {
         [Fact]

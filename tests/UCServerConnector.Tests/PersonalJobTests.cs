@@ -10,7 +10,7 @@ using Xunit;
 
 namespace UCServerConnector.Tests
 {
-    /// <summary>Jobs 5, 8, 9 and 10: buddy list and favourites, tasks and appointments, AV signalling, chat.</summary>
+    /// <summary>Buddy list and favourites, tasks and appointments, AV signalling, chat.</summary>
     public class PersonalJobTests : JobTestBase
     {
         [Fact]

@@ -7,7 +7,7 @@ using Xunit;
 
 namespace UCServerConnector.Tests
 {
-    /// <summary>Jobs 3 and 4: own presence and rights; contacts, their presence and contact-status searches.</summary>
+    /// <summary>Own presence and rights; contacts, their presence and contact-status searches.</summary>
     public class PresenceJobTests : JobTestBase
     {
         [Fact]

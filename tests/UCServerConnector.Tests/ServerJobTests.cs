@@ -9,7 +9,7 @@ using Xunit;
 
 namespace UCServerConnector.Tests
 {
-    /// <summary>Jobs 11, 12 and 13: capabilities and server settings, admin, the event store and diagnostics.</summary>
+    /// <summary>Capabilities and server settings, admin, the event store and diagnostics.</summary>
     public class ServerJobTests : JobTestBase
     {
         [Fact]
