@@ -133,7 +133,7 @@ namespace ENetCLRLib
         {
             if (ucAddressInformationIN.iPort <= 0)
             {
-                ucAddressInformationIN.iPort = 7222;
+                ucAddressInformationIN.iPort = Constants.UCServerDefaultPort;
             }
             m_UCAddressInformation = ucAddressInformationIN;
 
@@ -141,11 +141,11 @@ namespace ENetCLRLib
                 m_Log.Debug("Constructor for Transport Layer ([{0}])", m_UCAddressInformation.GetInfoForLog());
         }
 
-        public TransportLayer_TCP(string sHostIPAddress, int iPortnumber = 7222)
+        public TransportLayer_TCP(string sHostIPAddress, int iPortnumber = Constants.UCServerDefaultPort)
         {
             if (iPortnumber <= 0)
             {
-                iPortnumber = 7222;
+                iPortnumber = Constants.UCServerDefaultPort;
             }
             m_UCAddressInformation.sIPAddress = sHostIPAddress;
             m_UCAddressInformation.iPort = iPortnumber;

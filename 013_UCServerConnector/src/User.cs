@@ -403,7 +403,7 @@ namespace UCServerConnector
     String                    m_sPassword = "";
     String                    m_sAnonymousHintData = string.Empty;
     String                    m_sUCServer = "";
-    int                       m_iPort = 7222;
+    int                       m_iPort = Constants.UCServerDefaultPort;
     E_TLSSecurityOption       m_TlsSecurityOption = E_TLSSecurityOption.TLS_Secured;
     Guid                      m_deviceIdentifier = Guid.Empty;
     String                    m_sDeviceName = string.Empty;
@@ -1081,7 +1081,7 @@ namespace UCServerConnector
     public bool Login(String sLogin, String sPassword,
                       String sAnonymousHintData,
                       String sUCServer,
-                      int iPort = 7222,
+                      int iPort = Constants.UCServerDefaultPort,
                       E_AUTHENTIFICATION_TYPE authentificationType = E_AUTHENTIFICATION_TYPE.SIMPLE_CRYPT,
                       E_TLSSecurityOption tlsSecurityOption = E_TLSSecurityOption.TLS_Secured,
                       bool autoLogoffUser = false)

@@ -64,7 +64,7 @@ namespace UCServerConnector.Model
             // yields srv, 7222, example.com.
             if (!int.TryParse(serverport, out port)) 
             {
-                port = 7222;
+                port = Constants.UCServerDefaultPort;
             }
             string presenceDomain = resultMatch.Groups["domain"].Value; 
             InitializeData(servername, port, presenceDomain);
@@ -73,7 +73,7 @@ namespace UCServerConnector.Model
         ///<summary>Resolves the IP address of the uc server based on a DNS lookup.</summary>
         public bool ResolveDns()
         {
-            int iServerPort = 7222;
+            int iServerPort = Constants.UCServerDefaultPort;
             string sServerName = "";
 
             // Without a presence domain there is nothing to look up, so the current name and port
@@ -97,7 +97,7 @@ namespace UCServerConnector.Model
         /// </summary>
         /// <param name="presenceDomain">The Domain of users that the uc server serves.</param>
         /// <param name="name">Hostname of the uc server. This can be an IPaddress or a Hostname.</param>
-        public UCServerItem(string name, string presenceDomain): this(name, 7222, presenceDomain)
+        public UCServerItem(string name, string presenceDomain): this(name, Constants.UCServerDefaultPort, presenceDomain)
         {
             
         }
@@ -119,7 +119,7 @@ namespace UCServerConnector.Model
         /// </summary>
         internal UCServerItem()
         {
-            ServerPort = 7222; // this is the default fall back setting
+            ServerPort = Constants.UCServerDefaultPort; // this is the default fall back setting
         }
 
         #region ICloneable Members
@@ -154,7 +154,7 @@ namespace UCServerConnector.Model
         {
             ServerName = name.ToLowerTrimmedString();
             // Zero or a negative port falls back to 7222, so ServerPort is always positive.
-            if (port > 0) ServerPort = port; else ServerPort = 7222;
+            if (port > 0) ServerPort = port; else ServerPort = Constants.UCServerDefaultPort;
             PresenceDomain = presenceDomain.ToLowerTrimmedString();
         }
     }
