@@ -69,7 +69,7 @@ namespace Jallavik.Shared.Common.DNS
             foreach (string sServer in sServers.Split(new[] { ',', ';' }, StringSplitOptions.RemoveEmptyEntries))
             {
                 string sHost = sServer.Trim();
-                int port = 53;
+                int port = NameServer.DefaultPort;
                 int iColon = sHost.LastIndexOf(':');
                 if (iColon > 0 && sHost.IndexOf(':') == iColon)
                 {
@@ -88,7 +88,7 @@ namespace Jallavik.Shared.Common.DNS
             IDnsQueryResponse answer;
             try
             {
-                answer = m_Client.Query(name, (QueryType)(int)qtype);
+                answer = m_Client.Query(name, (QueryType)qtype);
             }
             catch (DnsResponseException)
             {
