@@ -1,4 +1,4 @@
-// The rest of the SelneNo interop: the event interface that _IApplicationEvents_EventProvider implements,
+// The event side of the SelneNo interop: the event interface that _IApplicationEvents_EventProvider implements,
 // its event accessors and Dispose cleanup, and the events of ApplicationClass.
 
 namespace SelneNo

@@ -1,4 +1,4 @@
-// The rest of the TALVAVAN interop: the event interfaces (*_Event) that the event providers implement,
+// The event side of the TALVAVAN interop: the event interfaces (*_Event) that the event providers implement,
 // the providers' event accessors and Dispose cleanup, and the events of the coclasses that raise them.
 
 namespace TALVAVAN
