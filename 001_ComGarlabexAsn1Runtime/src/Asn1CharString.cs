@@ -79,9 +79,9 @@ namespace Com.Garlabex.Asn1.Runtime {
         public static readonly Asn1Tag _TAG = new Asn1Tag(Asn1Tag.UNIV, Asn1Tag.PRIM, 12);
         private static readonly Encoding Utf8 = new UTF8Encoding(false);
 
-        public Asn1UTF8String() : base((short)12) {}
+        public Asn1UTF8String() : base(12) {}
 
-        public Asn1UTF8String(string data) : base(data, (short)12) {}
+        public Asn1UTF8String(string data) : base(data, 12) {}
 
         protected override Encoding CharEncoding {
             get { return Utf8; }
