@@ -95,10 +95,10 @@ namespace ENetASNLibV4
     public abstract class AsnSeq : Asn1Type
     {
         /// <summary>Sets the fields in declaration order from the values given.</summary>
-        protected AsnSeq(object[] a)
+        protected AsnSeq(object[] values)
         {
-            if (a == null || a.Length > 0)
-                AsnCodec.Fill(this, a);
+            if (values == null || values.Length > 0)
+                AsnCodec.Fill(this, values);
         }
 
         public override int Encode(Asn1BerEncodeBuffer buffer, bool explicitTagging)
@@ -157,18 +157,18 @@ namespace ENetASNLibV4
     {
         public T[] elements;
 
-        protected AsnList(object[] a)
+        protected AsnList(object[] values)
         {
-            if (a is T[])
-                elements = (T[])a;
-            else if (a != null && a.Length == 1 && a[0] is int)
-                elements = new T[(int)a[0]];
-            else if (a != null && a.Length == 1 && a[0] is T[])
-                elements = (T[])a[0];
-            else if (a == null || a.Length == 0 || (a.Length == 1 && a[0] == null))
+            if (values is T[])
+                elements = (T[])values;
+            else if (values != null && values.Length == 1 && values[0] is int)
+                elements = new T[(int)values[0]];
+            else if (values != null && values.Length == 1 && values[0] is T[])
+                elements = (T[])values[0];
+            else if (values == null || values.Length == 0 || (values.Length == 1 && values[0] == null))
                 elements = new T[0];
             else
-                elements = a.Cast<T>().ToArray();
+                elements = values.Cast<T>().ToArray();
         }
 
         public override int Encode(Asn1BerEncodeBuffer buffer, bool explicitTagging)
