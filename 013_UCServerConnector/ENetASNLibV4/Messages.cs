@@ -34,8 +34,8 @@ namespace ENetASNLibV4
     }
     public class AsnAVCallOrConnection : AsnChoiceBase
     {
-        static readonly Type[] T = { typeof(Asn1UTF8String), typeof(AsnAVCallAndConnectionID), typeof(AsnAVCallAndLogConnectionID) };
-        protected override Type[] Alternatives => T;
+        static readonly Type[] s_Alternatives = { typeof(Asn1UTF8String), typeof(AsnAVCallAndConnectionID), typeof(AsnAVCallAndLogConnectionID) };
+        protected override Type[] Alternatives => s_Alternatives;
         public AsnAVCallOrConnection() { }
         public AsnAVCallOrConnection(byte choiceId, Asn1Type element) : base(choiceId, element) { }
     }
@@ -67,8 +67,8 @@ namespace ENetASNLibV4
     }
     public class AsnAVEndpointID : AsnChoiceBase
     {
-        static readonly Type[] T = { typeof(Asn1UTF8String), typeof(AsnAVLogEndpointID) };
-        protected override Type[] Alternatives => T;
+        static readonly Type[] s_Alternatives = { typeof(Asn1UTF8String), typeof(AsnAVLogEndpointID) };
+        protected override Type[] Alternatives => s_Alternatives;
         public AsnAVEndpointID() { }
         public AsnAVEndpointID(byte choiceId, Asn1Type element) : base(choiceId, element) { }
     }
@@ -186,8 +186,8 @@ namespace ENetASNLibV4
     }
     public class AsnAdminGetUserProfileArgument_identifier : AsnChoiceBase
     {
-        static readonly Type[] T = { typeof(Asn1UTF8String), typeof(Asn1UTF8String) };
-        protected override Type[] Alternatives => T;
+        static readonly Type[] s_Alternatives = { typeof(Asn1UTF8String), typeof(Asn1UTF8String) };
+        protected override Type[] Alternatives => s_Alternatives;
     }
     public class AsnAdminGetUserProfileError : AsnRequestError { public AsnAdminGetUserProfileError(params object[] values) : base(values) { } }
     public class AsnAdminGetUserProfileResult : AsnSeq
@@ -213,8 +213,8 @@ namespace ENetASNLibV4
     }
     public class AsnAdminLoginArgument_adminPassword : AsnChoiceBase
     {
-        static readonly Type[] T = { typeof(Asn1UTF8String) };
-        protected override Type[] Alternatives => T;
+        static readonly Type[] s_Alternatives = { typeof(Asn1UTF8String) };
+        protected override Type[] Alternatives => s_Alternatives;
         public void Set_u8sAdminPassword(Asn1UTF8String value) { SetElement(1, value); }
     }
     public class AsnAdminLoginResult : AsnSeq
@@ -309,8 +309,8 @@ namespace ENetASNLibV4
     public class AsnAppsRegisterPushResult : AsnSeq { public AsnAppsRegisterPushResult(params object[] values) : base(values) { } }
     public class AsnAuthenticationChoice : AsnChoiceBase
     {
-        static readonly Type[] T = { typeof(AsnAuthenticationSimple), typeof(AsnAuthenticationSimpleCrypt), typeof(AsnAuthenticationWinuser) };
-        protected override Type[] Alternatives => T;
+        static readonly Type[] s_Alternatives = { typeof(AsnAuthenticationSimple), typeof(AsnAuthenticationSimpleCrypt), typeof(AsnAuthenticationWinuser) };
+        protected override Type[] Alternatives => s_Alternatives;
         public void Set_simple(AsnAuthenticationSimple value) { SetElement(1, value); }
         public void Set_simplecrypt(AsnAuthenticationSimpleCrypt value) { SetElement(2, value); }
         public void Set_winuser(AsnAuthenticationWinuser value) { SetElement(3, value); }
@@ -1244,8 +1244,8 @@ namespace ENetASNLibV4
     }
     public class AsnOptionalParamChoice : AsnChoiceBase
     {
-        static readonly Type[] T = { typeof(Asn1Integer), typeof(Asn1OctetString), typeof(Asn1UTF8String) };
-        protected override Type[] Alternatives => T;
+        static readonly Type[] s_Alternatives = { typeof(Asn1Integer), typeof(Asn1OctetString), typeof(Asn1UTF8String) };
+        protected override Type[] Alternatives => s_Alternatives;
         public void Set_integerdata(Asn1Integer value) { SetElement(1, value); }
         public void Set_stringdata(Asn1UTF8String value) { SetElement(3, value); }
     }
