@@ -114,7 +114,7 @@ namespace UCServerConnector
 
 
 
-            XNamespace vcardd = "urn:ietf:params:xml:ns:pidf";
+            XNamespace pidf = "urn:ietf:params:xml:ns:pidf";
             XNamespace pidfcaps = "urn:ietf:params:xml:ns:pidf:caps";
 
             if (string.IsNullOrWhiteSpace(sEntityId))
@@ -122,20 +122,20 @@ namespace UCServerConnector
                 sEntityId = m_User.sContactId;
             }
 
-            XElement xmlPresence = new XElement(vcardd + "presence");            
+            XElement xmlPresence = new XElement(pidf + "presence");            
             xmlPresence.SetAttributeValue("entity", sEntityId);
             // The default namespace is also written as an attribute, matching the element
             // namespace so serialization does not conflict.
-            xmlPresence.SetAttributeValue("xmlns", vcardd.NamespaceName);
+            xmlPresence.SetAttributeValue("xmlns", pidf.NamespaceName);
             xmlPresence.SetAttributeValue(XNamespace.Xmlns + "caps", pidfcaps.NamespaceName);
 
             outDoc.Add(xmlPresence);
 
-            XElement tupleelement = new XElement(vcardd + "tuple");
+            XElement tupleelement = new XElement(pidf + "tuple");
             tupleelement.SetAttributeValue("id", "AVChat");
             xmlPresence.Add(tupleelement);
 
-            XElement statusElement = new XElement(vcardd + "status");
+            XElement statusElement = new XElement(pidf + "status");
             tupleelement.Add(statusElement);
 
             XElement servicecapsElement = new XElement(pidfcaps + "servcaps");

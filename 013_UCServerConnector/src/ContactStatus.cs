@@ -272,11 +272,11 @@ namespace UCServerConnector
             contactsStateList = null;
             long searchId;
 
-            var cresult = false;
+            var bCreateNew = false;
 
             // Passing false asks only to look up an existing id. An unknown guid returns false and
             // contactsStateList stays null.
-            var success = m_User._Client._ContactStatusController.TryGetSearchId(clientSearchGuid, out searchId, ref cresult);
+            var success = m_User._Client._ContactStatusController.TryGetSearchId(clientSearchGuid, out searchId, ref bCreateNew);
             if (!success)
                 return false;
 
