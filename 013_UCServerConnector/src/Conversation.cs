@@ -408,35 +408,35 @@ namespace UCServerConnector
         /// <returns></returns>
         public List<ConversationLog> GetLog(string conversationID, DateTime? datefrom, DateTime? dateto)
         {
-            var m_conversationLogQuery = new ConversationLogFilter();
+            var conversationLogQuery = new ConversationLogFilter();
             // A missing start date means all history, and a missing end date means now in UTC.
             // Passing neither returns every conversation.
             datefrom = datefrom ?? DateTime.MinValue;
             dateto = dateto ?? DateTime.UtcNow;
 
-            m_conversationLogQuery.boAppendAnyUnreadMessage = false;
+            conversationLogQuery.boAppendAnyUnreadMessage = false;
 
             // Only a non-null id filters the query. An empty string is still added as a filter id.
             if (conversationID != null)
             {
-                m_conversationLogQuery.listsConversationIDs = new List<string>
+                conversationLogQuery.listsConversationIDs = new List<string>
                 {
                     conversationID
                 };
 
-                m_conversationLogQuery.boAppendAnyUnreadMessage = false;
+                conversationLogQuery.boAppendAnyUnreadMessage = false;
             }
 
-            m_conversationLogQuery.dateUTCTimeStart = datefrom.Value;
-            m_conversationLogQuery.dateUTCTimeEnd = dateto.Value;
-            m_conversationLogQuery.sFilter = "";
-            m_conversationLogQuery.boOnlyUnread = false;
-            m_conversationLogQuery.boAppendOnlineConversationsMatchingConversationIDs = true;
+            conversationLogQuery.dateUTCTimeStart = datefrom.Value;
+            conversationLogQuery.dateUTCTimeEnd = dateto.Value;
+            conversationLogQuery.sFilter = "";
+            conversationLogQuery.boOnlyUnread = false;
+            conversationLogQuery.boAppendOnlineConversationsMatchingConversationIDs = true;
 
             List<ConversationLog> newconversationLogs = new List<ConversationLog>();
             // Returns null on failure, where the filter-only overload returns an empty list.
             // Callers must handle both forms.
-            if (GetLog(m_conversationLogQuery, false, ref newconversationLogs))
+            if (GetLog(conversationLogQuery, false, ref newconversationLogs))
             {
                 return newconversationLogs;
             }

@@ -40,9 +40,9 @@ namespace UCServerConnector.Caching
         {
             if(m_tasks != null)
             {
-                List<NetDatabaseTask> m_tasks_Cloned = new List<NetDatabaseTask>();
-                m_tasks.ForEach(item => m_tasks_Cloned.Add((NetDatabaseTask)item.Clone()));
-                return m_tasks_Cloned;
+                List<NetDatabaseTask> clonedTasks = new List<NetDatabaseTask>();
+                m_tasks.ForEach(item => clonedTasks.Add((NetDatabaseTask)item.Clone()));
+                return clonedTasks;
             }
             else
             {
