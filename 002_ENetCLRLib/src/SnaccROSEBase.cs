@@ -74,7 +74,7 @@ namespace ENetCLRLib
         /// Default wait of 60000 ms (one minute). It is used when a caller passes -1 as the
         /// timeout.
         /// </summary>
-        private int	                            m_lMaxInvokeTimeoutMilliSec = 60000;
+        private int	                            m_lMaxInvokeTimeoutMilliSec = Common.AsnROSEProtocolTimeoutMilliSec;
         private bool                            m_bEnableRoseLogOutput;
         private string                          m_sSrvConnectionId = string.Empty;
         private readonly AsnPendingOperationManager m_AsnPendingOperationManager;
@@ -86,7 +86,7 @@ namespace ENetCLRLib
             _syncroot = new object();
 
             m_lInvokeCounter = 0;
-            m_lMaxInvokeTimeoutMilliSec = 60000;
+            m_lMaxInvokeTimeoutMilliSec = Common.AsnROSEProtocolTimeoutMilliSec;
 
             m_AsnPendingOperationManager = new AsnPendingOperationManager();
             m_invokeMessage = new AsnInvokeMessageManager(this);
