@@ -121,7 +121,7 @@ namespace ENetCLRLib
 
             // A length of -9999 marks the indefinite-length form, so the closing end-of-contents
             // marker must be read here.
-            if (explicitTagging && elemLen == -9999)
+            if (explicitTagging && elemLen == Asn1BerDecodeBuffer.INDEFLEN)
                 MatchTag(buffer, Asn1Tag.EOC);
         }
 

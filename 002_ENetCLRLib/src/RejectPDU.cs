@@ -83,7 +83,7 @@ namespace ENetCLRLib
 
             // A length of -9999 marks the indefinite-length form, so the end-of-contents marker
             // must be consumed here.
-            if(explicitTagging && elemLen == -9999)
+            if(explicitTagging && elemLen == Asn1BerDecodeBuffer.INDEFLEN)
                 MatchTag(buffer, Asn1Tag.EOC);
         }
 
