@@ -23,21 +23,21 @@ Module Module1
 
     Public Function ColorBright(ByVal mColor As Color, ByVal Dark As Single) As Color
 
-        Dim tarka As Integer = mColor.R
-        Dim taraa As Integer = mColor.G
-        Dim tarab As Integer = mColor.B
+        Dim red As Integer = mColor.R
+        Dim green As Integer = mColor.G
+        Dim blue As Integer = mColor.B
         ' Each channel is scaled and clamped to 0..255, and alpha is always 255. Example:
         ' (200,100,50) times 1.5 gives (255,150,75).
-        tarka = tarka * Dark
-        taraa = taraa * Dark
-        tarab = tarab * Dark
-        If tarka > 255 Then tarka = 255
-        If taraa > 255 Then taraa = 255
-        If tarab > 255 Then tarab = 255
-        If tarka < 0 Then tarka = 0
-        If taraa < 0 Then taraa = 0
-        If tarab < 0 Then tarab = 0
-        Return Color.FromArgb(tarka, taraa, tarab)
+        red = red * Dark
+        green = green * Dark
+        blue = blue * Dark
+        If red > 255 Then red = 255
+        If green > 255 Then green = 255
+        If blue > 255 Then blue = 255
+        If red < 0 Then red = 0
+        If green < 0 Then green = 0
+        If blue < 0 Then blue = 0
+        Return Color.FromArgb(red, green, blue)
 
     End Function
 
