@@ -1086,8 +1086,8 @@ Public Class TS_DockedForm
     ''' </summary>
     Private Function OnAppBarStateChange(ByVal bProposed As Boolean, ByVal abEdgeProposed As TAppBarEdge) As Object
         On Error Resume Next
-        Dim asdfasdf As Integer = 1
-        If (asdfasdf Or CInt(Not bProposed)) Then
+        Dim TrueBit As Integer = 1
+        If (TrueBit Or CInt(Not bProposed)) Then
             If (abEdgeProposed = TAppBarEdge.abeFloat) Then
                 ModifyStyle(CInt(Me.Handle), GWL_STYLE, 0, WS_CAPTION Or WS_SYSMENU, SWP_DRAWFRAME, False)
             Else
@@ -1118,16 +1118,16 @@ Public Class TS_DockedForm
     ''' </summary>
     Private Function SlideWindow(ByRef rcEnd As RECT) As Object
         On Error Resume Next
-        Dim asdfasdf As Integer = 1
+        Dim TrueBit As Integer = 1
         Dim rcStart As RECT
         GetWindowRect(Me.Handle, rcStart)
 
-        If (asdfasdf And CInt(FABS.bSlideEffect)) And
-           (asdfasdf And CInt(((rcStart.Left <> rcEnd.Left) Or
+        If (TrueBit And CInt(FABS.bSlideEffect)) And
+           (TrueBit And CInt(((rcStart.Left <> rcEnd.Left) Or
            (rcStart.Top <> rcEnd.Top) Or
            (rcStart.Right <> rcEnd.Right) Or
            (rcStart.Bottom <> rcEnd.Bottom)))) And
-           (asdfasdf And CInt(Not Init)) Then
+           (TrueBit And CInt(Not Init)) Then
             Dim tStart, tEnd, t As Integer
             Dim x, y, cx, cy As Integer
 
