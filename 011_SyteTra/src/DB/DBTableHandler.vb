@@ -443,7 +443,6 @@ Public Class DBTableHandler
 	Private Sub mTable_RowChanged(ByVal sender As Object, ByVal e As System.Data.DataRowChangeEventArgs) Handles mTable.RowChanged
 
 		If e.Action = DataRowAction.ChangeCurrentAndOriginal Then
-			Dim asdf As Object = e.Row
 
 
 		End If
