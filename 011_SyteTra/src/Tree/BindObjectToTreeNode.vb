@@ -820,8 +820,8 @@ Namespace Tree
                     ' Takes the value of the first xmlns attribute that directly closes a tag, as
                     ' in <Root xmlns="Namespace.TypeName">. That value is treated as the full type
                     ' name. The file must be written that way or nothing is loaded.
-                    Dim xmlsdf As New System.Text.RegularExpressions.Regex("\sxmlns=""(\S+)"">")
-                    Dim Result As System.Text.RegularExpressions.Match = xmlsdf.Match(a)
+                    Dim XmlnsPattern As New System.Text.RegularExpressions.Regex("\sxmlns=""(\S+)"">")
+                    Dim Result As System.Text.RegularExpressions.Match = XmlnsPattern.Match(a)
                     If Result.Success And Result.Groups.Count >= 1 Then
 
 
@@ -835,9 +835,9 @@ Namespace Tree
                             ' for a later manual paste.
                             Dim c = MyBase.GetType.Assembly.GetType(TypeName)
                             Dim Res_Add As I_TreeNodeBindable = SyteTra.xml_Serializer.Deserializer(a, c, True)
-                            Dim ffff As New Form_SearchForTreeObject("Auswahl einer Berechtigung", MyBase.GetType, Res_Add, "", False)
-                            ffff.ShowDialog()
-                            Dim ce As New Clipboard_Object(ffff.SelectedNodeObject)
+                            Dim SearchForm As New Form_SearchForTreeObject("Auswahl einer Berechtigung", MyBase.GetType, Res_Add, "", False)
+                            SearchForm.ShowDialog()
+                            Dim ce As New Clipboard_Object(SearchForm.SelectedNodeObject)
                             ce.CopieToClipboard("TS_CONFIG")
                         End If
                     End If
