@@ -1045,87 +1045,85 @@ Namespace Tree
 
             If Me.GetType.ToString = TargetObject.GetType.ToString Then
                 Try
-                    For Each aaa As System.Reflection.PropertyInfo In Me.GetType.GetProperties
-                        If Not aaa.PropertyType.IsGenericParameter And aaa.CanRead And aaa.CanWrite Then
-                            If aaa.GetSetMethod.IsStatic Then
+                    For Each Prop As System.Reflection.PropertyInfo In Me.GetType.GetProperties
+                        If Not Prop.PropertyType.IsGenericParameter And Prop.CanRead And Prop.CanWrite Then
+                            If Prop.GetSetMethod.IsStatic Then
                                 Continue For
                             End If
-                            Dim isIgnoreSeriableBla As Boolean = False
-                            For Each att As System.Reflection.CustomAttributeData In aaa.GetCustomAttributesData
-                                Dim str = att.ToString
+                            Dim IsXmlIgnored As Boolean = False
+                            For Each att As System.Reflection.CustomAttributeData In Prop.GetCustomAttributesData
                                 ' The attribute is compared by its text form, so only a
                                 ' parameterless XmlIgnore matches.
                                 If att.ToString = "[System.Xml.Serialization.XmlIgnoreAttribute()]" Then
-                                    isIgnoreSeriableBla = True
+                                    IsXmlIgnored = True
                                 Else
 
                                 End If
 
                             Next
 
-                            If isIgnoreSeriableBla Then
+                            If IsXmlIgnored Then
                                 Continue For
                             End If
 
-                            Dim o1 = aaa.GetValue(Me, Nothing)
-                            Dim o2 = aaa.GetValue(TargetObject, Nothing)
+                            Dim o1 = Prop.GetValue(Me, Nothing)
+                            Dim o2 = Prop.GetValue(TargetObject, Nothing)
                             ' Equal values are skipped, so setters such as Name are not called
                             ' needlessly.
                             If Not Object.Equals(o1, o2) Then
                                 If Not o1 Is Nothing AndAlso Not o2 Is Nothing Then
 
-                                    TraceInformation("Changed PropertyValue " & aaa.Name & " from " & o2.ToString & " to " & o1.ToString)
+                                    TraceInformation("Changed PropertyValue " & Prop.Name & " from " & o2.ToString & " to " & o1.ToString)
 
                                 ElseIf o1 Is Nothing Then
-                                    TraceInformation("Changed PropertyValue " & aaa.Name & " from " & o2.ToString & " to NOTHING")
+                                    TraceInformation("Changed PropertyValue " & Prop.Name & " from " & o2.ToString & " to NOTHING")
 
                                 ElseIf o2 Is Nothing Then
-                                    TraceInformation("Changed PropertyValue " & aaa.Name & " from NOTHING to " & o1.ToString)
+                                    TraceInformation("Changed PropertyValue " & Prop.Name & " from NOTHING to " & o1.ToString)
 
                                 End If
-                                TargetObject.GetType.GetProperty(aaa.Name).SetValue(TargetObject, o1, Nothing)
+                                TargetObject.GetType.GetProperty(Prop.Name).SetValue(TargetObject, o1, Nothing)
                             End If
                         Else
 
                         End If
                     Next
 
-                    For Each aaa As System.Reflection.FieldInfo In Me.GetType.GetFields
-                        If aaa.FieldType.IsPublic AndAlso Not aaa.FieldType.IsGenericParameter Then
-                            If aaa.IsStatic Then
+                    For Each Field As System.Reflection.FieldInfo In Me.GetType.GetFields
+                        If Field.FieldType.IsPublic AndAlso Not Field.FieldType.IsGenericParameter Then
+                            If Field.IsStatic Then
                                 Continue For
                             End If
-                            Dim isIgnoreSeriableBla As Boolean = False
-                            For Each att As System.Reflection.CustomAttributeData In aaa.GetCustomAttributesData
-                                Dim str = att.ToString
+                            Dim IsXmlElement As Boolean = False
+                            For Each att As System.Reflection.CustomAttributeData In Field.GetCustomAttributesData
                                 If att.ToString = "[System.Xml.Serialization.XmlIgnoreAttribute()]" Then
                                     ' Only fields that carry an XmlElement attribute are copied.
                                     ' Fields with no attribute are skipped.
-                                    isIgnoreSeriableBla = False
+                                    IsXmlElement = False
                                 ElseIf att.ToString.StartsWith("[System.Xml.Serialization.XmlElementAttribute") Then
-                                    isIgnoreSeriableBla = True
+                                    IsXmlElement = True
                                 Else
 
                                 End If
 
                             Next
 
-                            If Not isIgnoreSeriableBla Then
+                            If Not IsXmlElement Then
                                 Continue For
                             End If
-                            Dim o1 = aaa.GetValue(Me)
-                            Dim o2 = aaa.GetValue(TargetObject)
+                            Dim o1 = Field.GetValue(Me)
+                            Dim o2 = Field.GetValue(TargetObject)
                             If Not Object.Equals(o1, o2) Then
                                 If Not o1 Is Nothing AndAlso Not o2 Is Nothing Then
 
-                                    TraceInformation("Changed FieldValue " & aaa.Name & " from " & o2.ToString & " to " & o1.ToString)
+                                    TraceInformation("Changed FieldValue " & Field.Name & " from " & o2.ToString & " to " & o1.ToString)
                                 ElseIf o1 Is Nothing Then
-                                    TraceInformation("Changed FieldValue " & aaa.Name & " from " & o2.ToString & " to NOTHING")
+                                    TraceInformation("Changed FieldValue " & Field.Name & " from " & o2.ToString & " to NOTHING")
                                 ElseIf o2 Is Nothing Then
 
-                                    TraceInformation("Changed FieldValue " & aaa.Name & " from NOTHING to " & o1.ToString)
+                                    TraceInformation("Changed FieldValue " & Field.Name & " from NOTHING to " & o1.ToString)
                                 End If
-                                TargetObject.GetType.GetField(aaa.Name).SetValue(TargetObject, o1)
+                                TargetObject.GetType.GetField(Field.Name).SetValue(TargetObject, o1)
                             End If
                         End If
 
