@@ -179,7 +179,6 @@ Namespace Tree
                         If TypeOf ObjList.ObjectList Is I_TreeNodeBindable Then
                         Else
                             If ObjList.ObjectList IsNot Nothing AndAlso ObjList.ObjectList.GetType.IsGenericType Then
-                                Dim aaa As String = ObjList.ObjectList.ToString
                                 If ObjList.ObjectList.ToString.EndsWith("[SyteTra.Tree.BindObjectToTreeNode]") Then
                                     _ParentList = ObjList.ObjectList
                                     Exit For
@@ -369,8 +368,8 @@ Namespace Tree
                 'Wenn das Object der Liste vom Typ I_TreeNodeBindable ist, ersetze, weil eine liste in .net kein I_TreeNodeBindable ist,
                 'also ist die liste eigentlich das Object selbst!
 
-                Dim ccc As I_TreeNodeBindable = CType(List, I_TreeNodeBindable)
-                ccc.Force_Remove(List, List)
+                Dim OldObject As I_TreeNodeBindable = CType(List, I_TreeNodeBindable)
+                OldObject.Force_Remove(List, List)
 
                 List = ObjectToInsert
 
@@ -677,13 +676,13 @@ Namespace Tree
         Private Sub MenuItem_PASTE_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem_PASTE.Click
             Try
                 Dim ido As IDataObject
-                Dim aa As Clipboard_Object
+                Dim ClipObject As Clipboard_Object
                 ido = Clipboard.GetDataObject()
                 ' GetData returns Nothing when no "TS_CONFIG" data is present, and then nothing is
                 ' pasted.
-                aa = ido.GetData("TS_CONFIG")
-                If Not aa Is Nothing Then
-                    Me.Paste(aa.ClassName, aa.SerialationText, Me)
+                ClipObject = ido.GetData("TS_CONFIG")
+                If Not ClipObject Is Nothing Then
+                    Me.Paste(ClipObject.ClassName, ClipObject.SerialationText, Me)
                 End If
             Catch ex As Exception
                 TraceError(ex)
@@ -1146,8 +1145,8 @@ Namespace Tree
         ''' </summary>
         Function Clone() As I_TreeNodeBindable Implements I_TreeNodeBindable.Clone
             Try
-                Dim aaa As String = SyteTra.xml_Serializer.Serializer(Me, True, "")
-                Return SyteTra.xml_Serializer.Deserializer(aaa, Me.GetType, True)
+                Dim XmlText As String = SyteTra.xml_Serializer.Serializer(Me, True, "")
+                Return SyteTra.xml_Serializer.Deserializer(XmlText, Me.GetType, True)
 
             Catch ex As Exception
                 TraceError(ex)
