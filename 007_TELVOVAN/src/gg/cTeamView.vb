@@ -830,7 +830,7 @@ Public Class cTeamView
             If My.Computer.Screen.BitsPerPixel >= 16 Then
                 g.FillRectangle(Lgb1, R)
             End If
-            Dim aaa As String
+            Dim DayLabel As String
 
             Dim width_ As Integer = R.Width
 
@@ -839,18 +839,18 @@ Public Class cTeamView
             ' a smaller font.
             If width_ < 45 Then
                 F1 = New Font("Arial", 8, FontStyle.Regular)
-                aaa = Format(Day1.DayDate, "dd.MM")
+                DayLabel = Format(Day1.DayDate, "dd.MM")
             ElseIf width_ < 60 Then
-                aaa = Format(Day1.DayDate, "dd.MM")
+                DayLabel = Format(Day1.DayDate, "dd.MM")
             ElseIf width_ < 140 Then
-                aaa = Format(Day1.DayDate, "ddd dd.MM")
+                DayLabel = Format(Day1.DayDate, "ddd dd.MM")
             ElseIf width_ < 350 Then
-                aaa = Format(Day1.DayDate, "dddd d.MMMM ")
+                DayLabel = Format(Day1.DayDate, "dddd d.MMMM ")
             Else
 
-                aaa = Format(Day1.DayDate, "dddd d.MMMM yyyy")
+                DayLabel = Format(Day1.DayDate, "dddd d.MMMM yyyy")
             End If
-            g.DrawString(aaa, F1, B, R, SF)
+            g.DrawString(DayLabel, F1, B, R, SF)
 
             g.DrawRectangle(Pens.Black, R)
 
