@@ -137,13 +137,13 @@ Public Class Form_DataBinding
                             DT = DS.Tables(0)
                         End If
                     ElseIf TypeOf (BS_Source) Is BindingSource Then
-                        Dim Bla As Object = BS_Source.DataSource
+                        Dim Source As Object = BS_Source.DataSource
                         If TypeOf (BS_Source.DataSource) Is DataTable Then
                             DT = BS_Source.DataSource
                         End If
 
                         If BS_Source.DataSource.GetType().BaseType().Equals(GetType(Type)) Then
-                            Dim Bla2 As Object = Bla.Memo1
+                            Dim Memo As Object = Source.Memo1
                         End If
 
 
