@@ -84,9 +84,9 @@ Public Class Form_SearchForTreeObject
     End Property
 
     Public Sub AddNodeObject(ByVal NodeObject As SyteTra.Tree.I_TreeNodeBindable)
-        Dim goodie As New SyteTra.TS_TreeNode(NodeObject)
-        goodie.CreateSubNodes(3)
-        TS_TreeView1.Nodes.Add(goodie)
+        Dim NewNode As New SyteTra.TS_TreeNode(NodeObject)
+        NewNode.CreateSubNodes(3)
+        TS_TreeView1.Nodes.Add(NewNode)
     End Sub
 
     Public Sub AddNodeObject(ByVal ListOfNodeObject As Object)
@@ -99,15 +99,15 @@ Public Class Form_SearchForTreeObject
                 Try
                     If TypeOf Object1 Is SyteTra.Tree.I_TreeNodeBindable Then
                         Dim NodeObject As SyteTra.Tree.I_TreeNodeBindable = Object1
-                        Dim goodie As New SyteTra.TS_TreeNode(NodeObject)
-                        goodie.CreateSubNodes(9999)
-                        TS_TreeView1.Nodes.Add(goodie)
+                        Dim NewNode As New SyteTra.TS_TreeNode(NodeObject)
+                        NewNode.CreateSubNodes(9999)
+                        TS_TreeView1.Nodes.Add(NewNode)
                     ElseIf Not Object1.GetType.GetProperty("Value") Is Nothing Then
                         If TypeOf Object1.Value Is SyteTra.Tree.I_TreeNodeBindable Then
                             Dim NodeObject As SyteTra.Tree.I_TreeNodeBindable = Object1.Value
-                            Dim goodie As New SyteTra.TS_TreeNode(NodeObject)
-                            goodie.CreateSubNodes(3)
-                            TS_TreeView1.Nodes.Add(goodie)
+                            Dim NewNode As New SyteTra.TS_TreeNode(NodeObject)
+                            NewNode.CreateSubNodes(3)
+                            TS_TreeView1.Nodes.Add(NewNode)
                         End If
                     End If
                 Catch ex As Exception
@@ -116,9 +116,9 @@ Public Class Form_SearchForTreeObject
             Next
         ElseIf Not ListOfNodeObject Is Nothing AndAlso TypeOf ListOfNodeObject Is SyteTra.Tree.BindObjectToTreeNode Then
             Dim NodeObject As SyteTra.Tree.I_TreeNodeBindable = ListOfNodeObject
-            Dim goodie As New SyteTra.TS_TreeNode(NodeObject)
-            goodie.CreateSubNodes(3)
-            TS_TreeView1.Nodes.Add(goodie)
+            Dim NewNode As New SyteTra.TS_TreeNode(NodeObject)
+            NewNode.CreateSubNodes(3)
+            TS_TreeView1.Nodes.Add(NewNode)
         End If
     End Sub
 
