@@ -763,16 +763,16 @@ Public Class TCP_Client
                 If IsConnected Then
                     Try
                         If SendQueue IsNot Nothing Then
-                            Dim ssened As String = Nothing
+                            Dim ToSend As String = Nothing
 
                             For cc = 0 To 50
                                 If SendQueue.Count = 0 Or cc > 20 Then
                                     Exit For
                                 Else
-                                    ssened &= SendQueue.Dequeue & vbCrLf & LineEndChar
+                                    ToSend &= SendQueue.Dequeue & vbCrLf & LineEndChar
                                 End If
                             Next
-                            If ssened IsNot Nothing Then Me.Send(ssened)
+                            If ToSend IsNot Nothing Then Me.Send(ToSend)
                         End If
                     Catch ex As Exception
                         TraceError(ex)
@@ -842,15 +842,15 @@ Public Class TCP_Client
             If IsConnected Then
                 Try
                     If SendQueue IsNot Nothing Then
-                        Dim ssened As String = Nothing
+                        Dim ToSend As String = Nothing
                         Dim cc As Int32 = 0
                         SyncLock (SendQueue)
                             While Not (SendQueue.Count = 0 Or cc > 20)
-                                ssened &= SendQueue.Dequeue & vbCrLf & LineEndChar
+                                ToSend &= SendQueue.Dequeue & vbCrLf & LineEndChar
                                 cc += 1
                             End While
                         End SyncLock
-                        If ssened IsNot Nothing Then Me.Send(ssened)
+                        If ToSend IsNot Nothing Then Me.Send(ToSend)
                     End If
                 Catch ex As Exception
                     TraceError(ex)
