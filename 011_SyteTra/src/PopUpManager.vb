@@ -12,8 +12,7 @@ Public Class PopUpManager
             Else
                 ' An unregistered control gets a new placeholder each call. The placeholder is not
                 ' stored in ListOfControls.
-                Dim LSchoolClass As New PopupInfo("NOT FOUND", "NOT FOUND")
-                Return LSchoolClass
+                Return New PopupInfo("NOT FOUND", "NOT FOUND")
             End If
         End Get
     End Property
