@@ -2,16 +2,16 @@ Imports System.Reflection
 Imports SyteTra.Log
 
 Namespace DB
-Public Class DorleZo
+Public Class DBDataTable
     Inherits DataTable
 
     Public Filling As Boolean
     ''' <summary>
-    ''' DataTable calls this whenever it creates a row, so every row of this table is a BrimeNix and
+    ''' DataTable calls this whenever it creates a row, so every row of this table is a DBDataRow and
     ''' carries a Valid flag.
     ''' </summary>
     Protected Overrides Function NewRowFromBuilder(ByVal builder As DataRowBuilder) As DataRow
-        Return New BrimeNix(builder)
+        Return New DBDataRow(builder)
     End Function
 
     Protected Overrides Sub OnRowChanged(ByVal e As System.Data.DataRowChangeEventArgs)
@@ -19,8 +19,8 @@ Public Class DorleZo
         ' values of a row that already exists. Only such a refresh marks a row valid again;
         ' ordinary edits leave the flag as it is.
         If e.Action = DataRowAction.ChangeCurrentAndOriginal Then
-            If TypeOf (e.Row) Is BrimeNix Then
-                CType(e.Row, BrimeNix).Valid = True
+            If TypeOf (e.Row) Is DBDataRow Then
+                CType(e.Row, DBDataRow).Valid = True
             End If
         End If
         ' The flag is set before the base call raises RowChanged, so handlers already see the
@@ -33,19 +33,19 @@ Public Class DorleZo
 
     ''' <summary>
     ''' Call this before a refill. Afterwards Valid stays False only on rows the refill did not
-    ''' overwrite. Rows that are not BrimeNix are skipped.
+    ''' overwrite. Rows that are not DBDataRow are skipped.
     ''' </summary>
     Public Sub SetAllUnValid()
         For Each r As DataRow In Rows
-            If TypeOf (r) Is BrimeNix Then
-                CType(r, BrimeNix).Valid = False
+            If TypeOf (r) Is DBDataRow Then
+                CType(r, DBDataRow).Valid = False
             End If
         Next
     End Sub
 End Class
 
 
-Public Class BrimeNix
+Public Class DBDataRow
     Inherits DataRow
     ''' <summary>
     ''' New rows start out valid.

@@ -54,7 +54,7 @@ Public Class DBTableHandler
 		End Set
 		Get
 			If mTable Is Nothing Then
-				mTable = New DorleZo
+				mTable = New DBDataTable
 			End If
 			Return mTable
 		End Get
@@ -177,8 +177,8 @@ Public Class DBTableHandler
 			DBConnection.BeginExecute()
 
 			Try
-				If TypeOf Me.mTable Is DorleZo Then
-					DirectCast(Me.mTable, DorleZo).SetAllUnValid()
+				If TypeOf Me.mTable Is DBDataTable Then
+					DirectCast(Me.mTable, DBDataTable).SetAllUnValid()
 				End If
 
 				DataAdapter.SelectCommand.CommandTimeout = 60
@@ -687,8 +687,8 @@ Public Class DBTableHandler
 	Private Function LoadDBObjects(ByVal Rows() As DataRow) As ArrayList
 		Dim Result As New ArrayList
 		For Each Row As DataRow In Rows
-			If TypeOf Row Is BrimeNix Then
-				If CType(Row, BrimeNix).Valid = True Then
+			If TypeOf Row Is DBDataRow Then
+				If CType(Row, DBDataRow).Valid = True Then
 					Result.Add(LoadDBObject(Row))
 				End If
 			Else
