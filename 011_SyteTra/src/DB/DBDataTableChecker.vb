@@ -2,7 +2,7 @@ Namespace DB
 	''' <summary>
 	''' Holds only a table name; the class defines no behavior.
 	''' </summary>
-	Public Class DorleZoChecker
+	Public Class DBDataTableChecker
 		Public TableName As String
 
 	End Class
