@@ -513,28 +513,28 @@ Public Class TS_OLAPCubeControl
                 If f.FieldType = enTS_OlapCubeFieldType.XDimension Then
                     For Each field As Field In DataCube1.XDimensions
                         If field.Expression = f.FieldExpression Then
-                            field.Filter = CType(fba, IFilter)
+                            field.Filter = fba
                         End If
                     Next
                 End If
                 If f.FieldType = enTS_OlapCubeFieldType.YDimension Then
                     For Each field As Field In DataCube1.YDimensions
                         If field.Expression = f.FieldExpression Then
-                            field.Filter = CType(fba, IFilter)
+                            field.Filter = fba
                         End If
                     Next
                 End If
                 If f.FieldType = enTS_OlapCubeFieldType.Fact Then
                     For Each field As Field In DataCube1.Facts
                         If field.Expression = f.FieldExpression Then
-                            field.Filter = CType(fba, IFilter)
+                            field.Filter = fba
                         End If
                     Next
                 End If
                 If f.FieldType = enTS_OlapCubeFieldType.InActive Then
                     For Each field As Field In DataCube1.InactiveFields
                         If field.Expression = f.FieldExpression Then
-                            field.Filter = CType(fba, IFilter)
+                            field.Filter = fba
                         End If
                     Next
                 End If
