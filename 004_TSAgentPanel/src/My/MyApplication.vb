@@ -462,7 +462,7 @@ Partial Friend Class MyApplication
     Private Sub INVOKE_RTS_Client_ReceivedConversation(ByVal Sender As Object, ByVal Conversation As TS_CC_ADM.WF.Server.Conversation.Conversation)
         Try
 
-            RTS_Client.ConversationManager.ShowConversation(CType(Conversation, TS_CC_ADM.WF.Server.Conversation.Conversation), Form_Main_AgentPanel.DefaultFormMain, False)
+            RTS_Client.ConversationManager.ShowConversation(Conversation, Form_Main_AgentPanel.DefaultFormMain, False)
         Catch ex As Exception
             Logging.TraceError(ex)
         End Try
