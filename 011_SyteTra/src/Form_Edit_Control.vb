@@ -727,7 +727,7 @@ Public Class Form_Edit_Control
                             tn.Tag = col
                             Root.Nodes.Add(tn)
                         Next
-                        Root.Tag = CType(bs, Object)
+                        Root.Tag = bs
                         DS_TreeView.Nodes.Add(Root)
                     Else
                         ' Reached when DataMember names no table in the DataSet, or when the

@@ -498,11 +498,11 @@ Public Class TS_ListSelector
                         If IsDate(strText) Then
                             Dim D As Date
                             D = CDate(strText)
-                            If CDate(D).Date = Today Then
+                            If D.Date = Today Then
                                 strText = "heute " & Format(D, "HH:mm")
-                            ElseIf CDate(D).Date = Today.AddDays(-1) Then
+                            ElseIf D.Date = Today.AddDays(-1) Then
                                 strText = "gestern " & Format(D, "HH:mm")
-                            ElseIf CDate(D).Date = Today.AddDays(1) Then
+                            ElseIf D.Date = Today.AddDays(1) Then
                                 strText = "morgen " & Format(D, "HH:mm")
                             ElseIf D.Year = Today.Year Then
                                 strText = Format(D, "dd.MMM HH:mm")

@@ -402,10 +402,10 @@ Public Class TS_RTF_Textmanager
             Dim Fostyle As System.Drawing.FontStyle = System.Drawing.FontStyle.Regular
             ' Only the exact names Italic and Bold are carried over. Oblique, SemiBold and similar
             ' values become Regular.
-            If CStr(Fstyle.ToString) = "Italic" Then Fostyle = Fostyle Or System.Drawing.FontStyle.Italic
-            If CStr(Fweight.ToString) = "Bold" Then Fostyle = Fostyle Or System.Drawing.FontStyle.Bold
+            If Fstyle.ToString = "Italic" Then Fostyle = Fostyle Or System.Drawing.FontStyle.Italic
+            If Fweight.ToString = "Bold" Then Fostyle = Fostyle Or System.Drawing.FontStyle.Bold
 
-            Return New System.Drawing.Font(CStr(Family.ToString), CSng(Fsize), Fostyle)
+            Return New System.Drawing.Font(Family.ToString, CSng(Fsize), Fostyle)
         Catch ex As Exception
             Logging.TraceError(ex)
         End Try

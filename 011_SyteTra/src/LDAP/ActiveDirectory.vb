@@ -434,7 +434,7 @@ Namespace LDAP
                 End If
 
                 ' specify cookie for next page, cookie stores the currently retrieved page of data
-                pagedControlRequest.Cookie = (DirectCast(pageResponse, PageResultResponseControl)).Cookie
+                pagedControlRequest.Cookie = pageResponse.Cookie
                 Exit While
             End While
 

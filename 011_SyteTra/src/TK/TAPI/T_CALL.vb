@@ -754,7 +754,7 @@ Public Class T_CALL
                 ' Val reads the leading digits only, e.g. "42abc" gives 42 and a non-numeric ID
                 ' gives 0.
                 CallId2 = CInt(Val(CallId_2))
-                LineErr = CType(TAPI32.lineCompleteTransfer(CInt(Me.CallId), CType(CallId2, Integer), Hold, Mode), TAPI32.LINEERR)
+                LineErr = CType(TAPI32.lineCompleteTransfer(CInt(Me.CallId), CallId2, Hold, Mode), TAPI32.LINEERR)
                 tErr = "lineCompleteTransfer" & Mode.ToString
                 HelpFunctions.CheckError(LineErr, tErr, TraceLevel.Error)
             End If
