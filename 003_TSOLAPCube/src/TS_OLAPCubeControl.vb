@@ -428,8 +428,8 @@ Public Class TS_OLAPCubeControl
             .ComboBox.DrawMode = DrawMode.OwnerDrawVariable
         End With
         For Each lname As String In CubeLayouts.Keys
-            Dim tstm As New ToolStripMenuItem
-            With tstm
+            Dim LayoutItem As New ToolStripMenuItem
+            With LayoutItem
                 .Text = lname
                 If CubeLayouts(lname).IsTemplate Then
                     .Image = My.Resources.TS_Pfeil_Down_BrightRed_16
@@ -438,7 +438,7 @@ Public Class TS_OLAPCubeControl
                 End If
             End With
             Try
-                If Not cboLayouts.Items.Contains(tstm) Then cboLayouts.Items.Add(tstm)
+                If Not cboLayouts.Items.Contains(LayoutItem) Then cboLayouts.Items.Add(LayoutItem)
             Catch ex As Exception
 
             End Try
@@ -498,43 +498,43 @@ Public Class TS_OLAPCubeControl
         Else
             For Each f As TS_OlapCubeFilter In CubeLayouts(Layout).OlapFilters
 
-                Dim fba As IFilter = Nothing
+                Dim NewFilter As IFilter = Nothing
                 If f.FilterType = enTS_OlapCubeFilterType.ByCondition Then
-                    fba = New FilterByCondition(f.Expression)
+                    NewFilter = New FilterByCondition(f.Expression)
                 Else
                     If f.FilterType = enTS_OlapCubeFilterType.ByValue Then
-                        fba = New FilterByValue
+                        NewFilter = New FilterByValue
                         Dim myHash As Hashtable = bin_Serializer.DeserializeHashTableFromString(f.ExcludedValues)
                         For Each key In myHash.Keys
-                            CType(fba, FilterByValue).ExcludedValues.Add(key, myHash(key))
+                            CType(NewFilter, FilterByValue).ExcludedValues.Add(key, myHash(key))
                         Next
                     End If
                 End If
                 If f.FieldType = enTS_OlapCubeFieldType.XDimension Then
                     For Each field As Field In DataCube1.XDimensions
                         If field.Expression = f.FieldExpression Then
-                            field.Filter = fba
+                            field.Filter = NewFilter
                         End If
                     Next
                 End If
                 If f.FieldType = enTS_OlapCubeFieldType.YDimension Then
                     For Each field As Field In DataCube1.YDimensions
                         If field.Expression = f.FieldExpression Then
-                            field.Filter = fba
+                            field.Filter = NewFilter
                         End If
                     Next
                 End If
                 If f.FieldType = enTS_OlapCubeFieldType.Fact Then
                     For Each field As Field In DataCube1.Facts
                         If field.Expression = f.FieldExpression Then
-                            field.Filter = fba
+                            field.Filter = NewFilter
                         End If
                     Next
                 End If
                 If f.FieldType = enTS_OlapCubeFieldType.InActive Then
                     For Each field As Field In DataCube1.InactiveFields
                         If field.Expression = f.FieldExpression Then
-                            field.Filter = fba
+                            field.Filter = NewFilter
                         End If
                     Next
                 End If
@@ -590,17 +590,17 @@ Public Class TS_OLAPCubeControl
     ''' raised, so handlers can read DoGenerateContactHandlers and DoGenerateContactHandlersLayout.
     ''' </summary>
     Private Sub _dropDown_ItemClicked(sender As Object, e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles GenerateContactHandlersdropDown.ItemClicked
-        Dim cub As String = e.ClickedItem.Text
-        DoGenerateContactHandlers = cub
+        Dim SourceModel As String = e.ClickedItem.Text
+        DoGenerateContactHandlers = SourceModel
         Dim newCubeLayout As New TS_OLAPCubeLayout
         With newCubeLayout
-            .Name = "AdvConHandlerLayout " & cub
+            .Name = "AdvConHandlerLayout " & SourceModel
             .Layout = SaveCubeLayout()
-            .LayoutDescription = "New CubeLayout from GenerateContactHandlers, Sourcemodel is '" & cub & "'."
+            .LayoutDescription = "New CubeLayout from GenerateContactHandlers, Sourcemodel is '" & SourceModel & "'."
             .OlapFilters = GetOlapFilters()
         End With
         DoGenerateContactHandlersLayout = newCubeLayout
-        RaiseEvent ButtonClicked(cub)
+        RaiseEvent ButtonClicked(SourceModel)
         RaiseEvent ToolStripItem_Clicked(e.ClickedItem)
     End Sub
 
