@@ -4,7 +4,7 @@ Imports SyteTra.DB
 Imports SyteTra.Tests.ServicesTests
 
 ''' <summary>
-''' Database jobs of the base library over DBConnection's ODBC branch, against the PostgreSQL DSN
+''' Database work of the base library over DBConnection's ODBC branch, against the PostgreSQL DSN
 ''' written by .ci/db-setup (name in SYTETRA_ODBC_DSN, default SyteTraTest).
 ''' </summary>
 Public Class DatabaseTests

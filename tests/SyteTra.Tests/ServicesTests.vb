@@ -3,7 +3,7 @@ Imports SyteTra
 Imports SyteTra.DB
 
 ''' <summary>
-''' The service jobs of the base library (logging, database, TCP, licensing, setup, updater,
+''' The services of the base library (logging, database, TCP, licensing, setup, updater,
 ''' mail, utilities, threads), called as the program parts call them.
 ''' </summary>
 Public Class ServicesTests

@@ -6,7 +6,7 @@ Imports SyteTra
 Imports SyteTra.Tests.ServicesTests
 
 ''' <summary>
-''' More service jobs of the base library: the TCP keep-alive, the progress window of long work,
+''' More services of the base library: the TCP keep-alive, the progress window of long work,
 ''' the updater at exit, a repeated setup, and the hosts that can't be had (Google directions through a proxy on this
 ''' machine, the DNS SRV lookup off Windows).
 ''' </summary>

@@ -6,7 +6,7 @@ Imports SyteTra.TCP
 Imports SyteTra.Tests.ServicesTests
 
 ''' <summary>
-''' The jobs of the base library that run without a host, called as the program parts call them.
+''' The parts of the base library that run without a host, called as the program parts call them.
 ''' </summary>
 Public Class SyteTraTests
 

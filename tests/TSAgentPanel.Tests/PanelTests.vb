@@ -3,7 +3,7 @@ Imports System.Xml.Linq
 Imports TS_AgentPanel
 Imports TS_CC_ADM
 
-''' <summary>The jobs of the panel's start, run through its own classes against the server stand-in.</summary>
+''' <summary>The panel's start, run through its own classes against the server stand-in.</summary>
 <TestCaseOrderer("TSAgentPanel.Tests.ExitLast", "TSAgentPanel.Tests")>
 Public Class PanelTests
     Implements IClassFixture(Of PanelFixture)

@@ -2,7 +2,7 @@ Imports System.Runtime.InteropServices
 Imports TS_AgentPanel
 Imports TS_CC_ADM
 
-''' <summary>The jobs a call or a hotkey starts, on 011's TAPI line over the TAPI stand-in (stubs/TAPI).</summary>
+''' <summary>What a call or a hotkey starts, on 011's TAPI line over the TAPI stand-in (stubs/TAPI).</summary>
 Partial Public Class PanelTests
 
     ''' <summary>The stand-in's hook: a caller rings the agent's line.</summary>

@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports TS_AgentPanel
 Imports TS_CC_ADM
 
-''' <summary>The jobs the server starts, each pushed by the stand-in (its console) or asked of it by the panel.</summary>
+''' <summary>What the server starts, each pushed by the stand-in (its console) or asked of it by the panel.</summary>
 Partial Public Class PanelTests
 
     Private ReadOnly Property Main As FormMain
