@@ -96,11 +96,11 @@ Namespace TK.TAPI.ECSTA
 
         Public Structure DEVSPECIFIC20DTest
 
-            <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=204), VBFixedString(204)> Dim Buffer() As Char
+            <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=DEVSPECIFIC20DTest_MAXBUFFER), VBFixedString(DEVSPECIFIC20DTest_MAXBUFFER)> Dim Buffer() As Char
         End Structure
 
         ''' <summary>
-        ''' Must stay equal to the SizeConst of DEVSPECIFIC20DTest.Buffer.
+        ''' The length of DEVSPECIFIC20DTest.Buffer.
         ''' </summary>
         Public Const DEVSPECIFIC20DTest_MAXBUFFER As Short = 204
 
