@@ -40,7 +40,7 @@ Namespace TK.TAPI
                 ' Both the lowest and highest acceptable version are set to it, so negotiation
                 ' succeeds only if the device supports exactly 2.0. ApiVersion then holds 131072
                 ' and is passed on to lineGetAddressCaps.
-                Dim err As TAPI32.LINEERR = TAPI32.lineNegotiateAPIVersion(LineApp, DeviceID, 131072, 131072, ApiVersion, extensionID)
+                Dim err As TAPI32.LINEERR = TAPI32.lineNegotiateAPIVersion(LineApp, DeviceID, T_Line.TAPI_VERSION_LOW, T_Line.TAPI_VERSION_HIGH, ApiVersion, extensionID)
 
                 If err = TAPI32.LINEERR.OK Then
                     ' TAPI reads dwTotalSize to learn how many bytes of the structure it may fill.
@@ -955,7 +955,7 @@ Namespace TK.TAPI
             ' Me.DeviceID is the field set just above, so the assignments have to come before this
             ' call. Both bounds are 131072 (version 2.0), as in Line_AddressCaps.Refresh, so a
             ' device without 2.0 support makes Refresh return an exception.
-            Dim err As TAPI32.LINEERR = TAPI32.lineNegotiateAPIVersion(LineApp, Me.DeviceID, 131072, 131072, ApiVersion, extensionID)
+            Dim err As TAPI32.LINEERR = TAPI32.lineNegotiateAPIVersion(LineApp, Me.DeviceID, T_Line.TAPI_VERSION_LOW, T_Line.TAPI_VERSION_HIGH, ApiVersion, extensionID)
 
             If err = TAPI32.LINEERR.OK Then
 
