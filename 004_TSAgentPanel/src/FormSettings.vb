@@ -60,7 +60,7 @@ Public Class FormSettings
 	End Sub
 
 	Private Sub FormSettings_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
-		Dim xx As New TS_Help.Helper(Me)
+		Dim HelpHandler As New TS_Help.Helper(Me)
 		Dim s As New FormSettingSaver(Me, "AgentPanel_Settings")
 
 		Me.Wiz_Control = TabControl_WIZ
