@@ -593,14 +593,14 @@ Public Class cTeamView
                         Task1.MainClass = Me
                         Dim LL As New Windows.Forms.Label
                         Dim Position As Integer = Me.HourX(Task1.TaskBegin) * Day1.WidthFactor
-                        Dim TTT As DateTime = Task1.TaskEnde
+                        Dim ShownEnd As DateTime = Task1.TaskEnde
                         ' Tasks shorter than 15 minutes are widened to 15 minutes, and the label
                         ' is at least 4 pixels wide, so short tasks stay clickable.
-                        If TTT.Subtract(Task1.TaskBegin).TotalMinutes < 15 Then
-                            TTT = Task1.TaskBegin.AddMinutes(15)
+                        If ShownEnd.Subtract(Task1.TaskBegin).TotalMinutes < 15 Then
+                            ShownEnd = Task1.TaskBegin.AddMinutes(15)
                         End If
 
-                        LL.Width = (Me.HourX(TTT) * Day1.WidthFactor) - Position
+                        LL.Width = (Me.HourX(ShownEnd) * Day1.WidthFactor) - Position
                         If LL.Width < 4 Then LL.Width = 4
                         ' Tasks sharing a row are stacked by PosNb. For example, a row height of
                         ' 100 with MaxCount 2 puts PosNb 2 at offset + 48 + 2 and gives a height
@@ -641,12 +641,12 @@ Public Class cTeamView
                             Task1.MainClass = Me
                             Dim LL As New Windows.Forms.Label
                             Dim Position As Integer = Me.HourX(Task1.TaskBegin) * Day1.WidthFactor
-                            Dim TTT As DateTime = Task1.TaskEnde
-                            If TTT.Subtract(Task1.TaskBegin).TotalMinutes < 15 Then
-                                TTT = Task1.TaskBegin.AddMinutes(15)
+                            Dim ShownEnd As DateTime = Task1.TaskEnde
+                            If ShownEnd.Subtract(Task1.TaskBegin).TotalMinutes < 15 Then
+                                ShownEnd = Task1.TaskBegin.AddMinutes(15)
                             End If
 
-                            LL.Width = (Me.HourX(TTT) * Day1.WidthFactor) - Position
+                            LL.Width = (Me.HourX(ShownEnd) * Day1.WidthFactor) - Position
                             If LL.Width < 4 Then LL.Width = 4
                             LL.Top = HeaderOffsetCount + ((Task1.PosNb - 1) * ((T_Height - 4) / Task1.MaxCount)) + 2
 
