@@ -68,9 +68,9 @@ Public Class Form_Edit_Control
     End Property
     Public ReadOnly Property DesignerCode() As String
         Get
-            Dim sers As New Control_Serializer
+            Dim Serializer As New Control_Serializer
             ' Regenerated on every read. An open code viewer is updated as a side effect.
-            Dim Text As String = sers.Serialize(ParentControl, CollecionOfItems)
+            Dim Text As String = Serializer.Serialize(ParentControl, CollecionOfItems)
             If Me.Form_DesingerCodeEditor IsNot Nothing Then
                 Me.Form_DesingerCodeEditor.rtf.Text = Text
             End If
@@ -766,7 +766,7 @@ Public Class Form_Edit_Control
     End Sub
 
     Private Sub Test_ToolStripButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Test_ToolStripButton.Click
-        Dim serc As New Control_Serializer
+        Dim Serializer As New Control_Serializer
         Try
 
 
@@ -777,7 +777,7 @@ Public Class Form_Edit_Control
 
             ' The test screen is built into a fresh maximized form. If no assembly comes back, the
             ' form is disposed without being shown.
-            assy = serc.CreateControls(TestForm, DesignerCode, Code_User, CollecionOfItems, Me.e_Object, ListOfReference, "")
+            assy = Serializer.CreateControls(TestForm, DesignerCode, Code_User, CollecionOfItems, Me.e_Object, ListOfReference, "")
 
             If assy IsNot Nothing Then
                 TestForm.Show()

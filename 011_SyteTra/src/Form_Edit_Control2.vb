@@ -69,8 +69,8 @@ Public Class Form_Edit_Control2
     ''' </summary>
     Public ReadOnly Property DesignerCode() As String
         Get
-            Dim tem As New Control_Serializer
-            Dim Rem_String As String = tem.Serialize(Me.ParentControl, Me.CollecionOfItems)
+            Dim Serializer As New Control_Serializer
+            Dim Rem_String As String = Serializer.Serialize(Me.ParentControl, Me.CollecionOfItems)
             If Not Form_DesingerCodeEditor Is Nothing Then
                 Form_DesingerCodeEditor.rtf.Text = Rem_String
             End If
@@ -796,13 +796,13 @@ Public Class Form_Edit_Control2
     End Sub
 
     Private Sub Test_ToolStripButton_Click(sender As System.Object, e As System.EventArgs) Handles Test_ToolStripButton.Click
-        Dim cre As New Control_Serializer
+        Dim Serializer As New Control_Serializer
         Try
             ' This local form shadows the shared Form field. It is shown only if CreateControls
             ' returned an assembly, and otherwise disposed.
             Dim Form As New Form
             Form.WindowState = FormWindowState.Maximized
-            assy = cre.CreateControls(Form, Me.DesignerCode, Code_User, Me.CollecionOfItems, e_Object, Me.ListOfReference, "")
+            assy = Serializer.CreateControls(Form, Me.DesignerCode, Code_User, Me.CollecionOfItems, e_Object, Me.ListOfReference, "")
             If Not assy Is Nothing Then
                 Form.Show()
             Else
