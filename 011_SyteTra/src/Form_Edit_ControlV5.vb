@@ -470,9 +470,9 @@ Public Class Form_Edit_ControlV5
     ''' X=10 (2.5) gives 8 as well. Negative offsets snap the same way.
     ''' </summary>
     Public Function GetRastertLoaction(ByVal Location As Point) As Point
-        Dim t As Integer = CInt(Location.X / 4) * 4
-        Dim l As Integer = CInt(Location.Y / 4) * 4
-        Return New Point(t, l)
+        Dim newX As Integer = CInt(Location.X / 4) * 4
+        Dim newY As Integer = CInt(Location.Y / 4) * 4
+        Return New Point(newX, newY)
     End Function
 
     ''' <summary>
