@@ -518,16 +518,14 @@ Public Class Form_Edit_Control2
         ' 3, then 12; X=14 gives 3.5, then 4, then 16; X=10 gives 2.5, then 2, then 8.
         Dim tt_X As Integer = Location.X / 4
         Dim tt_Y As Integer = Location.Y / 4
-        Dim tt As New Point(tt_X * 4, tt_Y * 4)
-        Return tt
+        Return New Point(tt_X * 4, tt_Y * 4)
     End Function
     Function GetRastertSize(Width As Integer, Height As Integer) As Size
         ' Same 4-pixel rounding as GetRastertLoaction, applied to a drag extent. Width 9 becomes
         ' 8, and width 41 becomes 40.
         Dim tt_Y As Integer = Height / 4
         Dim tt_X As Integer = Width / 4
-        Dim tt As New Size(tt_X * 4, tt_Y * 4)
-        Return tt
+        Return New Size(tt_X * 4, tt_Y * 4)
     End Function
     ''' <summary>
     ''' The selector is rebuilt against the current ParentControl each time. Toolbox and tree

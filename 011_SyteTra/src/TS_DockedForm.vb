@@ -1501,8 +1501,7 @@ Public Class TS_DockedForm
 
     Private Function ControlAtPos(ByRef Pos As POINTS, ByVal AllowDisabled As Boolean) As Boolean
         On Error Resume Next
-        Dim Result As Boolean = False
-        Return Result
+        Return False
     End Function
 #End Region
 
