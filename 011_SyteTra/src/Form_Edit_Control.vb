@@ -327,7 +327,7 @@ Public Class Form_Edit_Control
     Private Sub _MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         If CreatingControl IsNot Nothing Then
             Dim ActualControl As Control = CType(sender, Control)
-            '#2279 (verschallerung von containern)
+            '(verschallerung von containern)
             If TypeOf (ActualControl) Is TabPage Or TypeOf (ActualControl) Is Panel Or TypeOf (ActualControl) Is Form Or TypeOf (ActualControl) Is GroupBox Then
                 If _DragFromDSTree = True Then
                     CreatingControl.Location = GetRastertLoaction(e.Location)
