@@ -63,20 +63,20 @@ Public Class TS_OlapCubeFilter
                         Next
                         ' Drops the trailing comma before closing the list, e.g. "F NOT IN
                         ' ('a','b',"  becomes "F NOT IN ('a','b') ".
-                        SQLFilter = Left(SQLFilter, SQLFilter.Length - 1) + ") "
+                        SQLFilter = CloseValueList(SQLFilter, "1=1 ")
                     Else
                         SQLFilter = FieldExpression + " IN ("
                         For Each ht In IncludedHash
                             SQLFilter = SQLFilter & "'" & Replace(ht.key.ToString(), "'", "''") + "',"
                         Next
-                        SQLFilter = Left(SQLFilter, SQLFilter.Length - 1) + ") "
+                        SQLFilter = CloseValueList(SQLFilter, "1=0 ")
                     End If
                 Case enTS_FilterByValType.Included
                     SQLFilter = FieldExpression + " IN ("
                     For Each ht In IncludedHash
                         SQLFilter = SQLFilter + "'" + Replace(ht.key.ToString(), "'", "''") + "',"
                     Next
-                    SQLFilter = Left(SQLFilter, SQLFilter.Length - 1) + ") "
+                    SQLFilter = CloseValueList(SQLFilter, "1=0 ")
                 ' Excluded, the default, and any other value build NOT IN over the excluded
                 ' values.
                 Case Else
@@ -84,7 +84,7 @@ Public Class TS_OlapCubeFilter
                     For Each ht In ExcludedHash
                         SQLFilter = SQLFilter + "'" + Replace(ht.key.ToString(), "'", "''") + "',"
                     Next
-                    SQLFilter = Left(SQLFilter, SQLFilter.Length - 1) + ") "
+                    SQLFilter = CloseValueList(SQLFilter, "1=1 ")
             End Select
         End If
         If FilterType = enTS_OlapCubeFilterType.ByCondition Then
@@ -92,6 +92,13 @@ Public Class TS_OlapCubeFilter
         End If
 
         Return SQLFilter
+    End Function
+    ''' <summary>
+    ''' Closes a value list that ends with a comma; a list with no values gives EmptyListFilter.
+    ''' </summary>
+    Private Shared Function CloseValueList(ByVal SQLFilter As String, ByVal EmptyListFilter As String) As String
+        If Not SQLFilter.EndsWith(",") Then Return EmptyListFilter
+        Return Left(SQLFilter, SQLFilter.Length - 1) + ") "
     End Function
     ''' <summary>
     ''' A filter is a leaf in the tree and offers no child lists.
