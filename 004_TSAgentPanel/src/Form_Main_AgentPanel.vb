@@ -202,7 +202,7 @@ Public Class Form_Main_AgentPanel
 
     Public Sub INVOKE_ShowMediaContact(ByVal MediaContact As Server.Media.MediaContact)
         ' Cleared first so the timer does not show the same contact again on its next tick.
-        _ShowMediaContact = Nothing
+        System.Threading.Interlocked.CompareExchange(_ShowMediaContact, Nothing, MediaContact)
         If DefaultFormMain IsNot Nothing Then
             ' FormMain gets the first chance; Form_MediaControl is used when it declines or does
             ' not exist.
@@ -317,8 +317,10 @@ Public Class Form_Main_AgentPanel
                                 NotifyIconMain.Icon = DefaultIcon
                             End If
                             ' NotifyIcon.Text accepts at most 63 characters on .NET Framework and
-                            ' throws when longer. Every caller of SetIcons catches and logs it.
-                            NotifyIconMain.Text = DefaultCaption & vbNewLine & My.Application._RTS_Client.PresenceInfo.ShowInfo(vbNewLine)
+                            ' throws when longer, so the text is cut to that length.
+                            Dim TipText As String = DefaultCaption & vbNewLine & My.Application._RTS_Client.PresenceInfo.ShowInfo(vbNewLine)
+                            If TipText.Length > 63 Then TipText = TipText.Substring(0, 63)
+                            NotifyIconMain.Text = TipText
                         Else
                             NotifyIconMain.Icon = DefaultIcon
                             NotifyIconMain.Text = DefaultCaption
