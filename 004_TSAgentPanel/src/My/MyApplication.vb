@@ -15,7 +15,7 @@ Imports System.Runtime.InteropServices
 
 Namespace My
 Partial Friend Class MyApplication
-    Private MaxWorkingSet64 As Integer = 240000000 '230MBt
+    Private MaxWorkingSet64 As Long = 240000000 '230MBt
 
     Private productId As Int32 = 28575
     Public WithEvents TCP_Handler As TCP_Handler
@@ -250,7 +250,7 @@ Partial Friend Class MyApplication
 
             RTS_Client.RTS_Client_Config.TK_Location.SetSetting()
 
-            Me.MaxWorkingSet64 = RTS_Client.RTS_Client_Config.MaxWorkSetMB * 1000000
+            Me.MaxWorkingSet64 = CLng(RTS_Client.RTS_Client_Config.MaxWorkSetMB) * 1000000
             Global_Settings._Setting.MaxOfferingDuration = RTS_Client.RTS_Client_Config.MaxOfferingDuration
 
             Dim changed As Boolean = False
@@ -278,7 +278,9 @@ Partial Friend Class MyApplication
                     If Form_Main_AgentPanel.DefaultFormMain IsNot Nothing Then
                         Form_Main_AgentPanel.DefaultFormMain.Close()
                     End If
-                    Form_Main_AgentPanel.SharedInstance.Close()
+                    If Form_Main_AgentPanel.SharedInstance IsNot Nothing Then
+                        Form_Main_AgentPanel.SharedInstance.Close()
+                    End If
 
                     Return
                 End If
@@ -329,9 +331,11 @@ Partial Friend Class MyApplication
         End If
 
 
-        RTS_Client.UserEventManager.Init(RTS_Client)
+        If RTS_Client.RTS_Client_Config IsNot Nothing Then
+            RTS_Client.UserEventManager.Init(RTS_Client)
 
-        RTS_Client.RTS_Client_Config.ExecuteInternalFunctionCode("CommonFunctions", "Initialize", RTS_Client, Nothing)
+            RTS_Client.RTS_Client_Config.ExecuteInternalFunctionCode("CommonFunctions", "Initialize", RTS_Client, Nothing)
+        End If
 
 
     End Sub
