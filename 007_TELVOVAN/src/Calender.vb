@@ -164,6 +164,7 @@ Public Class Calender
                     Exit Sub
                 End If
                 .BeginUpdate()
+                Try
                 running = True
                 Me.Cursor = Cursors.WaitCursor
 
@@ -186,7 +187,9 @@ Public Class Calender
 
 
                 ' The update is closed before GotoDay, so scrolling works on the finished layout.
+                Finally
                 .EndUpdate()
+                End Try
 
                 .GotoDay(DateOfDay)
             End With
@@ -238,7 +241,7 @@ Public Class Calender
         CreatePlaner(_SelectedDay)
 
         StartEndDiff = DayDifference
-        Planer_TableView1.GotoDay(SelectedDay)
+        Planer_TableView1.GotoDay(_SelectedDay)
         Tick("CreateWeekPlaner READY")
 
 
@@ -323,7 +326,7 @@ Public Class Calender
             RaiseEvent AppointmentSelected(sender, e)
 
         Catch ex As Exception
-
+            Logging.TraceError(ex)
         End Try
     End Sub
 
