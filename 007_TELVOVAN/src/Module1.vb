@@ -11,13 +11,13 @@ Module Module1
     Private runTick As Integer
     Public Sub Tick(Optional ByVal TickName As String = "")
         ' The first call sets both baselines, so its line logs 0 and 0.
-        Dim Aktuell As Integer = Math.Abs(Environment.TickCount)
+        Dim Aktuell As Integer = Environment.TickCount
 
         If startTick = 0 Then
             startTick = Aktuell
             runTick = Aktuell
         End If
-        SyteTra.Logging.WriteLine(Application.ProductName & ".TS_Planer-->" & Aktuell - startTick & ":!Timer:" & TickName & ": " & Aktuell - runTick)
+        SyteTra.Logging.WriteLine(Application.ProductName & ".TS_Planer-->" & ((CLng(Aktuell) - startTick) And &HFFFFFFFFL) & ":!Timer:" & TickName & ": " & ((CLng(Aktuell) - runTick) And &HFFFFFFFFL))
         runTick = Aktuell
     End Sub
 
