@@ -53,7 +53,8 @@ Public Class SelectionTree
             TreeView.EndUpdate()
             TreeView.CalcMixedCheckState()
         Catch ex As Exception
-
+            TreeView.EndUpdate()
+            Logging.TraceError(ex)
         End Try
     End Sub
 
