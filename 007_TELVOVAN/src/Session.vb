@@ -110,8 +110,10 @@ Public Class Session
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If Not Me.disposedValue Then
             If disposing Then
-                ' After Dispose, CurrentSession returns Nothing until another Session is created.
-                mySession = Nothing
+                ' After the current session is disposed, CurrentSession returns Nothing until another Session is created.
+                If mySession Is Me Then
+                    mySession = Nothing
+                End If
                 If Not RefreshTimer Is Nothing Then
                     RefreshTimer.Dispose()
                     RefreshTimer = Nothing
