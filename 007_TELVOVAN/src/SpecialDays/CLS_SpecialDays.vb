@@ -183,6 +183,7 @@ Namespace SpecialDays
         Private Sub SpecialDayControl_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
 
             _SpecialDay = Nothing
+            If ToolTip IsNot Nothing Then ToolTip.Dispose()
             ToolTip = Nothing
 
 
