@@ -105,8 +105,11 @@ Public Class cFrontPanel
             If fSize > 40 Then fSize = 40
 
             Dim font As New System.Drawing.Font("Arial", fSize, FontStyle.Bold)
+            font.Dispose()
 
         Next
+        fSB.Dispose()
+        sf.Dispose()
 
     End Sub
 
