@@ -44,6 +44,7 @@ Public Class cFrontPanel_TeamView
         If NOT Row Is Nothing Then
             If NOT Row Is Nothing Then
                 Dim Region As New Region
+                Region.Dispose()
                 Beep()
             End If
         End If
@@ -65,7 +66,8 @@ Public Class cFrontPanel_TeamView
                         If MainClass.ShowTaskList AndAlso Row.Auftrag Is Nothing Then Exit Sub
                         If Not Row Is Nothing Then
                             NewTaskLabel = New Label
-                            ToolTip = New System.Windows.Forms.ToolTip
+                            If Not ToolTip Is Nothing Then ToolTip.Dispose()
+                            ToolTip = Nothing
                             SetToolTip("Neuer Termin von:", "")
                             With NewTaskLabel
                                 .BorderStyle = BorderStyle.FixedSingle
@@ -99,12 +101,12 @@ Public Class cFrontPanel_TeamView
                                 ' a different day than the start.
                                 NewTaskEnd = CDate(MainClass.DayFrom(e.X).DayDate & " " & TimeRound(MainClass.TimeFrom(e.X), RoundFactor_Minute))
                                 If NewTaskEnd = NewTaskStart Then NewTaskEnd = NewTaskStart.AddMinutes(30)
-                                .Text = "Termin von: " & TimeRound(.Tag, RoundFactor_Minute).ToShortTimeString & vbNewLine & "bis: & " & TimeRound(MainClass.TimeFrom(e.X), RoundFactor_Minute).ToShortTimeString
+                                .Text = "Termin von: " & TimeRound(.Tag, RoundFactor_Minute).ToShortTimeString & vbNewLine & "bis: " & TimeRound(MainClass.TimeFrom(e.X), RoundFactor_Minute).ToShortTimeString
                                 .Refresh()
                                 If Not Row.Auftrag Is Nothing Then
-                                    ToolTip.Show("Neuer Termin für: " & vbNewLine & Row.Auftrag.AuftragName & vbNewLine & "von: " & vbNewLine & DateValue(NewTaskStart) & " " & TimeRound(.Tag, RoundFactor_Minute).ToShortTimeString() & vbNewLine & "bis: " & " " & vbNewLine + "bis: " + DateValue(NewTaskEnd) & " " & TimeRound(MainClass.TimeFrom(e.X), RoundFactor_Minute).ToShortTimeString(), FrontPanel, e.X + 20, e.Y + 20, 3000)
+                                    ToolTip.Show("Neuer Termin für: " & vbNewLine & Row.Auftrag.AuftragName & vbNewLine & "von: " & vbNewLine & DateValue(NewTaskStart) & " " & TimeRound(.Tag, RoundFactor_Minute).ToShortTimeString() & vbNewLine & "bis: " & vbNewLine & DateValue(NewTaskEnd) & " " & TimeRound(MainClass.TimeFrom(e.X), RoundFactor_Minute).ToShortTimeString(), FrontPanel, e.X + 20, e.Y + 20, 3000)
                                 Else
-                                    ToolTip.Show("Termin von: " & vbNewLine & DateValue(NewTaskStart) & " " & TimeRound(.Tag, RoundFactor_Minute).ToShortTimeString() & vbNewLine & "bis: " & " " & vbNewLine + "bis: " + DateValue(NewTaskEnd) & " " & TimeRound(MainClass.TimeFrom(e.X), RoundFactor_Minute).ToShortTimeString(), FrontPanel, e.X + 20, e.Y + 20, 3000)
+                                    ToolTip.Show("Termin von: " & vbNewLine & DateValue(NewTaskStart) & " " & TimeRound(.Tag, RoundFactor_Minute).ToShortTimeString() & vbNewLine & "bis: " & vbNewLine & DateValue(NewTaskEnd) & " " & TimeRound(MainClass.TimeFrom(e.X), RoundFactor_Minute).ToShortTimeString(), FrontPanel, e.X + 20, e.Y + 20, 3000)
                                 End If
                             Catch ex As Exception
 
