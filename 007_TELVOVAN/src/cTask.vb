@@ -224,6 +224,7 @@ Public Class cTask
                 If Not DBObject.Finished Then
                     ' Alpha 180 of 255 lets the base fill show through, so the hover colour change
                     ' stays visible. Finished tiles keep the base brush.
+                    aBrush.Dispose()
                     aBrush = New System.Drawing.SolidBrush(System.Drawing.Color.FromArgb(180, DBObject.BackColor))
                 End If
                 If DBObject.Private And Not DisplayPrivate Then
@@ -231,7 +232,9 @@ Public Class cTask
                 End If
                 e.Graphics.FillRectangle(aBrush, e.ClipRectangle)
                 If DBObject.Private And DisplayPrivate Then
-                    e.Graphics.FillRectangle(New Drawing2D.LinearGradientBrush(e.ClipRectangle, Drawing.Color.Transparent, Drawing.Color.DimGray, Drawing2D.LinearGradientMode.Horizontal), e.ClipRectangle)
+                    Dim vGradient As New Drawing2D.LinearGradientBrush(e.ClipRectangle, Drawing.Color.Transparent, Drawing.Color.DimGray, Drawing2D.LinearGradientMode.Horizontal)
+                    e.Graphics.FillRectangle(vGradient, e.ClipRectangle)
+                    vGradient.Dispose()
                 End If
 
                 If Not DBObject.Private Or DisplayPrivate Then
@@ -243,30 +246,38 @@ Public Class cTask
                 Dim vFont As New System.Drawing.Font("Arial", 7)
                 Dim vBounds As Object = New Rectangle(3, 0, .Width, .Height)
                 e.Graphics.DrawString(GetTaskText(), vFont, Brushes.Black, vBounds)
+                vFont.Dispose()
 
                 ' A value of 0 (fully transparent black) means no priority, so no bar is drawn.
                 If DBObject.PrioColor.ToArgb <> 0 Then
                     ' A 5 px bar along the left edge, drawn over the text.
-                    e.Graphics.DrawLine(New Pen(DBObject.PrioColor, 5), 0, 0, 0, .Height)
+                    Dim vPen As New Pen(DBObject.PrioColor, 5)
+                    e.Graphics.DrawLine(vPen, 0, 0, 0, .Height)
+                    vPen.Dispose()
                 End If
 
                 If DBObject.Finished Then
                     ' A semi-transparent gray over everything greys out finished appointments.
+                    aBrush.Dispose()
                     aBrush = New System.Drawing.SolidBrush(System.Drawing.Color.FromArgb(170, Drawing.Color.LightGray))
                     e.Graphics.FillRectangle(aBrush, e.ClipRectangle)
                 End If
+                aBrush.Dispose()
             Else
 
                 e.Graphics.DrawImage(DBObject.Image1, New Point(3, 0))
 
                 If DBObject.PrioColor.ToArgb <> 0 Then
-                    e.Graphics.DrawLine(New Pen(DBObject.PrioColor, 5), 0, 0, 0, .Height)
+                    Dim vPen As New Pen(DBObject.PrioColor, 5)
+                    e.Graphics.DrawLine(vPen, 0, 0, 0, .Height)
+                    vPen.Dispose()
                 End If
 
                 Dim vFont As New System.Drawing.Font("Arial", 7)
                 ' Text starts at 22 px so it clears the icon drawn at x 3.
                 Dim vBounds As Object = New Rectangle(22, 0, .Width - 22, .Height)
                 e.Graphics.DrawString(GetTaskText(), vFont, Brushes.Black, vBounds)
+                vFont.Dispose()
             End If
         End With
     End Sub
