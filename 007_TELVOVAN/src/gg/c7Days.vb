@@ -195,11 +195,15 @@ Partial Public Class c7Days
             End If
             Try
                 If grafx IsNot Nothing Then grafx.Dispose()
+                If grafxHeader IsNot Nothing Then grafxHeader.Dispose()
+                If grafxRow IsNot Nothing Then grafxRow.Dispose()
                 ' The buffers are sized to the maximum, not the current size, so later refreshes
                 ' up to that size reuse them.
-                Me.grafx = context.Allocate(Me.MainPanel.CreateGraphics, New Rectangle(0, 0, Me.MaxWidth, Me.MaxHeight))
-                Me.grafxHeader = context.Allocate(Me.HeaderPanel.CreateGraphics, New Rectangle(0, 0, Me.MaxWidth, Me.HeaderPanel.Height))
-                Me.grafxRow = context.Allocate(Me.RowPanel.CreateGraphics, New Rectangle(0, 0, Me.RowPanel.Width, Me.MaxHeight))
+                Using gMain As Graphics = Me.MainPanel.CreateGraphics, gHeader As Graphics = Me.HeaderPanel.CreateGraphics, gRow As Graphics = Me.RowPanel.CreateGraphics
+                    Me.grafx = context.Allocate(gMain, New Rectangle(0, 0, Me.MaxWidth, Me.MaxHeight))
+                    Me.grafxHeader = context.Allocate(gHeader, New Rectangle(0, 0, Me.MaxWidth, Me.HeaderPanel.Height))
+                    Me.grafxRow = context.Allocate(gRow, New Rectangle(0, 0, Me.RowPanel.Width, Me.MaxHeight))
+                End Using
             Catch ex As Exception
                 Logging.TraceError(ex)
                 ' Zeroing the maximum makes the size test above true again, so the next Refresh
@@ -555,7 +559,7 @@ Partial Public Class c7Days
                         ' An appointment spanning days is added to each day's column. Example:
                         ' Monday 9:00 to Wednesday 10:00 is 2 days, giving Monday, Tuesday and
                         ' Wednesday.
-                        Dim DaysCount As TimeSpan = _Appointment.EndDate.Subtract(_Appointment.StartDate)
+                        Dim DaysCount As TimeSpan = _Appointment.EndDate.Date.Subtract(_Appointment.StartDate.Date)
                         'Wenn Task mehrere Tage umspannt dann an einzelne Kolonnen hinzufügen
                         For Idx As Integer = 0 To DaysCount.Days
                             ' A failure for one day is logged and the remaining days still get the
@@ -738,9 +742,13 @@ Partial Public Class c7Days
                 If sngFontSize < 7 Then
                     sngFontSize = sngFontSize * 3
                     If sngFontSize < 7 Then sngFontSize = 7
+                    hBrush.Dispose()
                     hBrush = New SolidBrush(Color.FromArgb(40, 40, 40))
                 End If
-                g.DrawString(HourNb.ToString & ":00", New Font("Arial", sngFontSize), hBrush, 0, Hour.Top)
+                Using hFont As New Font("Arial", sngFontSize)
+                    g.DrawString(HourNb.ToString & ":00", hFont, hBrush, 0, Hour.Top)
+                End Using
+                hBrush.Dispose()
             End If
         Next
     End Sub
@@ -925,9 +933,13 @@ Partial Public Class c7Days
                             If sngFontSize < 7 Then
                                 sngFontSize = sngFontSize * 3
                                 If sngFontSize < 6 Then sngFontSize = 6
+                                hBrush.Dispose()
                                 hBrush = New SolidBrush(Color.FromArgb(40, 40, 40))
                             End If
-                            g.DrawString(HourNb.ToString & ":00", New Font("Arial", sngFontSize), hBrush, day.Left + 2, Hour.Top)
+                            Using hFont As New Font("Arial", sngFontSize)
+                                g.DrawString(HourNb.ToString & ":00", hFont, hBrush, day.Left + 2, Hour.Top)
+                            End Using
+                            hBrush.Dispose()
                         End If
                     End If
                 Next
@@ -1190,6 +1202,9 @@ Partial Public Class c7Days
                 Me.Days = Nothing
                 Me.Hours = Nothing
                 If Not ToolTip Is Nothing Then ToolTip.Dispose() : ToolTip = Nothing
+                If Me.grafx IsNot Nothing Then Me.grafx.Dispose()
+                If Me.grafxHeader IsNot Nothing Then Me.grafxHeader.Dispose()
+                If Me.grafxRow IsNot Nothing Then Me.grafxRow.Dispose()
                 Me.grafx = Nothing
                 Me.grafxHeader = Nothing
                 Me.grafxRow = Nothing
