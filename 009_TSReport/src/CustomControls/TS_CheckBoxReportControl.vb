@@ -105,7 +105,7 @@ Public Class TS_CheckBoxReportControl
         End Get
         Set(ByVal Value As String)
             'Wir  versuchen den mitgegeben ist wert auszuwerten
-            _Value = Value.Trim
+            _Value = If(Value Is Nothing, "", Value.Trim)
             'Wann setzten wir Checked auf wahr und Wann auf Falsh?
             If _Value <> "" Then
                 ' Reached only when the trimmed Value is not empty; a blank Value leaves Checked
@@ -131,7 +131,7 @@ Public Class TS_CheckBoxReportControl
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    <XSerializable(), CategoryAttribute("Appearance"), DefaultValue(GetType(System.Drawing.Color), "Red")> _
+    <XSerializable(), CategoryAttribute("Appearance"), DefaultValue(GetType(System.Drawing.Color), "Black")> _
     Public Property CheckedColor() As System.Drawing.Color
         Get
             Return _CheckedColor
@@ -141,7 +141,7 @@ Public Class TS_CheckBoxReportControl
         End Set
     End Property
 
-    <XSerializable(), CategoryAttribute("Appearance"), DefaultValue(GetType(enStyle), "Black")> _
+    <XSerializable(), CategoryAttribute("Appearance"), DefaultValue(GetType(enStyle), "Cross")> _
     Public Property CheckedStyle() As enStyle
         Get
             Return _CheckedStyle
@@ -157,7 +157,7 @@ Public Class TS_CheckBoxReportControl
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    <XSerializable(), CategoryAttribute("Appearance"), DefaultValue(GetType(System.Drawing.Color), "Green")> _
+    <XSerializable(), CategoryAttribute("Appearance"), DefaultValue(GetType(System.Drawing.Color), "LightGray")> _
     Public Property UnCheckedColor() As System.Drawing.Color
         Get
             Return _UnCheckedColor
@@ -288,12 +288,15 @@ Public Class TS_CheckBoxReportControl
                 ' drawn, so it has the same size as Ellipse.
                 Dim ColorBrush As New SolidBrush(PenColor)
                 g.FillEllipse(ColorBrush, contentRectangle.X + PenRadius, contentRectangle.Y + PenRadius, contentRectangle.Width - 2 * PenRadius, contentRectangle.Height - 2 * PenRadius)
+                ColorBrush.Dispose()
             Case enStyle.SmallFilledEllipse
                 Dim ColorBrush As New SolidBrush(PenColor)
                 Dim RelSize As Single
                 RelSize = 0.15
                 g.FillEllipse(ColorBrush, contentRectangle.X + contentRectangle.Width * RelSize / 2 + PenRadius, contentRectangle.Y + contentRectangle.Height * RelSize / 2 + PenRadius, contentRectangle.Width * (1 - RelSize) - 2 * PenRadius, contentRectangle.Height * (1 - RelSize) - 2 * PenRadius)
+                ColorBrush.Dispose()
         End Select
+        MyPen.Dispose()
     End Sub
 
 #End Region
