@@ -12,6 +12,7 @@ Namespace My
                 Dim strParam = ""
                 If eventArgs.CommandLine.Count = 2 AndAlso eventArgs.CommandLine(0).ToUpper = "RESTARTPROCESS" Then
                     RestartProcess(CInt(eventArgs.CommandLine(1)))
+                    Exit Try
                 End If
                 For Each item In eventArgs.CommandLine
                     If i = 0 Then
@@ -79,7 +80,7 @@ Namespace My
                 End If
 
             Catch ex As Exception
-
+                Trace.TraceError(ex.Message)
             End Try
         End Sub
     End Class
