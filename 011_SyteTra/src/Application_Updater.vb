@@ -121,6 +121,7 @@ Public Class Application_Updater
         If UpdateDir.Exists Then
 
           Dim source_dir As New DirectoryInfo(DestinationPath)
+          If Not source_dir.Exists Then source_dir.Create()
 
           'Alte Dateien löschen
           For Each fi As FileInfo In source_dir.GetFiles("*.*_tmp")
