@@ -110,7 +110,8 @@ Public Class TS_CodeDom
                 If ErrorText <> "" Then Logging.TraceError("Fehler in Code", ErrorText, Nothing, Log.TraceMessage.DisplayTypes.Log_Only)
                 If WarningText <> "" Then Logging.TraceWarning(WarningText, Nothing, Log.TraceMessage.DisplayTypes.Log_Only)
             End If
-            Return Nothing
+            If result.Errors.HasErrors Then Return Nothing
+            Return result.CompiledAssembly
         Else
             Return result.CompiledAssembly
         End If
