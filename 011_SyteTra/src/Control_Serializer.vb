@@ -266,13 +266,13 @@ Public Class Control_Serializer
                 Continue For
             End If
 
-            ' A fresh TextBox serves as the reference for default values. If the values match by
-            ' ToString, the property is skipped. If they differ, or TextBox lacks the property,
+            ' For a TextBox, a fresh TextBox serves as the reference for default values. If the values match by
+            ' ToString, the property is skipped. If they differ, or the control is of another type,
             ' the DefaultValue attribute decides.
             Dim x As PropertyInfo = DefaultControl.GetType.GetProperty(P.Name)
 
 
-            If x IsNot Nothing Then
+            If x IsNot Nothing AndAlso O.GetType Is DefaultControl.GetType Then
                 Try
                     Dim v1 = P.GetValue(O, Nothing)
                     Dim v2 = x.GetValue(DefaultControl, Nothing)
@@ -429,9 +429,12 @@ Public Class Control_Serializer
                         If Obj.GetType.Equals(GetType(BindingSource)) Then
                             Dim BindingSource As BindingSource = P.GetValue(c, Nothing)
                             ' A BindingSource value is replaced by a lookup in CollectionOfItmes
-                            ' keyed by its DataMember. ColumnCount and RowCount are then kept out,
+                            ' keyed by its DataMember, or by the DataTable's TableName when that is
+                            ' empty. ColumnCount and RowCount are then kept out,
                             ' and a DataGridView builds its columns from the source.
-                            l = vbTab & c.Name & "." & P.Name & " = CollectionOfItmes(""" & BindingSource.DataMember & """)" & vbCrLf
+                            Dim SourceKey As String = BindingSource.DataMember
+                            If SourceKey = "" AndAlso TypeOf BindingSource.DataSource Is DataTable Then SourceKey = CType(BindingSource.DataSource, DataTable).TableName
+                            l = vbTab & c.Name & "." & P.Name & " = CollectionOfItmes(""" & SourceKey & """)" & vbCrLf
                             IgnoreList.Add("ColumnCount", "ColumnCount")
                             IgnoreList.Add("RowCount", "RowCount")
                             If TypeOf c Is DataGridView Then
