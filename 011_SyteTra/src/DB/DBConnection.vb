@@ -156,6 +156,10 @@ Public Class DBConnection
         ' dropped.
         If Connections.Contains(Name) Then
             Dim ActiveConnection As DBConnection = Connections(Name)
+            If ActiveConnection.Timer_Reconnect Is Nothing = False Then
+                ActiveConnection.Timer_Reconnect.Dispose()
+                ActiveConnection.Timer_Reconnect = Nothing
+            End If
             ActiveConnection.Connection.Dispose()
             Connections.Remove(Name)
         End If
@@ -296,6 +300,7 @@ Public Class DBConnection
             End Try
 
         End If
+        Return Connection.State = ConnectionState.Open
     End Function
 
     ''' <summary>
@@ -362,14 +367,15 @@ Public Class DBConnection
         Try
 
 
-            Dim Reader As DbDataReader = CMD.ExecuteReader
-            Do While Reader.Read
-                ' Only the first row is read, and the loop exits after it.
-                ResultObject = Reader.Item(0)
-                Exit Do
-            Loop
+            Using Reader As DbDataReader = CMD.ExecuteReader
+                Do While Reader.Read
+                    ' Only the first row is read, and the loop exits after it.
+                    ResultObject = Reader.Item(0)
+                    Exit Do
+                Loop
 
-            Reader.Close()
+                Reader.Close()
+            End Using
 
         Catch ex As Exception
             ResultObject = ex
@@ -482,12 +488,12 @@ Public Class DBConnection
             If Timer_Reconnect Is Nothing = False Then
                 Timer_Reconnect.Dispose()
             End If
-            Timer_Reconnect = New System.Threading.Timer(AddressOf Timer_Reconnect_Tick, Nothing, StartIn, RetryIn)
             Me.Connection.Close()
             ' For FIRE a new connection object is requested after closing.
             If Me.ConnectionTyp = ConnectionTyps.FIRE Then
                 Me.CreateConnection()
             End If
+            Timer_Reconnect = New System.Threading.Timer(AddressOf Timer_Reconnect_Tick, Nothing, StartIn, RetryIn)
         Catch ex As Exception
             Logging.TraceError(ex)
         End Try
@@ -781,7 +787,7 @@ Public Class DBConnection
         On Error Resume Next
 
         Dim TInfo As List(Of TableInfo) = Me.GetTableInfo(Table.TableName)
-        If TInfo.Count = 0 Then
+        If TInfo Is Nothing = False AndAlso TInfo.Count = 0 Then
             CreateTable(Table)
         Else
             CheckFields(Table)
@@ -1029,7 +1035,7 @@ Public Class DBConnection
                     Rep.Add(7, New DataTypes(7, "real", "", True))
                     Rep.Add(-11, New DataTypes(-11, "smalldatetime", "", True))
                     Rep.Add(5, New DataTypes(5, "smallint", "", True))
-                    Rep.Add(-3, New DataTypes(-3, "smallmoney", "", True))
+                    Rep.Add(-3, New DataTypes(-3, "varbinary", "", False))
                     Rep.Add(-150, New DataTypes(-150, "sql_variant", "", True))
                     Rep.Add(-1, New DataTypes(-1, "text", "", True))
                     Rep.Add(12, New DataTypes(12, "varchar", "", False))
@@ -1102,8 +1108,8 @@ Public Class DBConnection
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If Not Me.disposedValue Then
             If disposing Then
-                ' Removes the entry under this instance's name from the shared list.
-                Connections.Remove(Name)
+                ' Removes this instance's entry from the shared list, if it still holds the name.
+                If Connections.Contains(Name) AndAlso Connections(Name) Is Me Then Connections.Remove(Name)
                 If Timer_Reconnect Is Nothing = False Then
                     Timer_Reconnect.Dispose()
                     Timer_Reconnect = Nothing
@@ -1198,8 +1204,8 @@ Public Class DBConnection
         Dim sqlCmd As DbCommand = Nothing
         If DBCon Is Nothing = False Then sqlCmd = DBCon.GetCommand(SQL)
         If sqlCmd Is Nothing Then Throw New Exception("Cannot execute DML because DBCommand Is Nothing.")
+        Dim sqlReader As DbDataReader = Nothing
         Try
-            Dim sqlReader As DbDataReader = Nothing
             sqlReader = sqlCmd.ExecuteReader()
             resTable = New DataTable(TableName)
             resTable.Load(sqlReader, LoadOption.PreserveChanges)
@@ -1207,6 +1213,9 @@ Public Class DBConnection
         Catch ex As Exception
             resTable = Nothing
             Throw New Exception("Error executing DML.", ex)
+        Finally
+            If sqlReader Is Nothing = False Then sqlReader.Close()
+            sqlCmd.Dispose()
         End Try
         Return resTable
     End Function
