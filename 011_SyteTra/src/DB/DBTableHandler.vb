@@ -216,6 +216,7 @@ Public Class DBTableHandler
 			End Try
 
 			Logging.TraceError("Fehler beim füllen einer Tabelle", TableName & vbNewLine & DataAdapter.SelectCommand.CommandText, ex)
+			Exception = ex
 		End Try
 		DBConnection.Executing = False
 
@@ -369,10 +370,10 @@ Public Class DBTableHandler
 			DBObject.Row_Key = Row_Key
 
 			Me.mTable.Rows.Add(DBObject.Row)
+			SetCreateInfo(DBObject.Row)
 			Update(DBObject.Row)
 
 			DBObjects.Add(DBObject, Row_Key)
-			SetCreateInfo(DBObject.Row)
 		Catch ex As Exception
 
 			Logging.TraceError("Beim Speichern von " & DBObject.ToString & " ist ein Fehler aufgetreten!",
@@ -390,17 +391,15 @@ Public Class DBTableHandler
 			If IgnoreExistingRows = True Then
 				If Me.mTable.Rows.Contains(Me.GetRowKeySelectArray(DBObject.Row)) = False Then
 					Me.mTable.Rows.Add(DBObject.Row)
+					SetCreateInfo(DBObject.Row)
 					Update(DBObject.Row)
 					DBObjects.Add(DBObject, Row_Key)
-
-					SetCreateInfo(DBObject.Row)
 				End If
 			Else
 				Me.mTable.Rows.Add(DBObject.Row)
+				SetCreateInfo(DBObject.Row)
 				Update(DBObject.Row)
 				DBObjects.Add(DBObject, Row_Key)
-
-				SetCreateInfo(DBObject.Row)
 			End If
 
 		Catch ex As Exception
@@ -863,7 +862,7 @@ Public Class DBTableHandler
 
 	ReadOnly Property ContainsListCollection As Boolean Implements IListSource.ContainsListCollection
 		Get
-			Return True
+			Return False
 		End Get
 	End Property
 
