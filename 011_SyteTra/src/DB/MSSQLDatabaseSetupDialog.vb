@@ -1,4 +1,5 @@
 Imports System.Data.SqlClient
+Imports System.Text.RegularExpressions
 Imports System.Threading
 Imports System.Windows.Forms
 
@@ -89,9 +90,9 @@ Public Class MSSQLDatabaseSetupDialog
         Try
             Con = New SqlConnection(sqlConnectionStringBuilder.ConnectionString)
             Con.Open()
-            ' SqlCommand cannot run batch separators. Every uppercase "GO" is removed, so the
-            ' statement must not contain those letters anywhere else.
-            sql = sql.Replace("GO", "")
+            ' SqlCommand cannot run batch separators. Every line holding only an uppercase "GO"
+            ' is removed.
+            sql = Regex.Replace(sql, "^[ \t]*GO[ \t]*\r?$", "", RegexOptions.Multiline)
             cmd = New SqlCommand(sql, Con)
             cmd.ExecuteNonQuery()
         Catch ex As Exception
@@ -326,8 +327,8 @@ Public Class MSSQLDatabaseSetupDialog
         Me.buttonCreateDatabase.Enabled = enabled
 
         Me.DatabaseServer.Enabled = enabled
-        Me.DatabaseUser.Enabled = enabled
-        Me.DatabasePassword.Enabled = enabled
+        Me.DatabaseUser.Enabled = enabled AndAlso Not Me.RadioButtonIntegratedSecurity.Checked
+        Me.DatabasePassword.Enabled = enabled AndAlso Not Me.RadioButtonIntegratedSecurity.Checked
         Me.ComboBoxLanguage.Enabled = enabled
         Me.Databasename.Enabled = enabled
         Me.RadioButtonIntegratedSecurity.Enabled = enabled
