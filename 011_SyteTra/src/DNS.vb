@@ -43,7 +43,7 @@ Public Class Dns
         Finally
             ' The native list is freed on every path. Host strings were copied into managed
             ' strings, so the returned records stay valid afterwards.
-            SyteTra.WinAPI.DnsApi.DnsRecordListFree(p, 0)
+            If Not p.Equals(IntPtr.Zero) Then SyteTra.WinAPI.DnsApi.DnsRecordListFree(p, 1)
         End Try
         Return res
     End Function
