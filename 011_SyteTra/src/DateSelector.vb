@@ -52,7 +52,7 @@ Public Class DateSelector
             Return _ShowDifference
         End Get
         Set(ByVal value As Boolean)
-            _ShowDifference = False
+            _ShowDifference = value
         End Set
     End Property
 
