@@ -39,8 +39,8 @@ Public Class DateTime_Functions
         If _Date = "00:00:00" Then
             Return 0
         End If
-        Dim Min As Integer = CInt(_Date.Subtract(CDate("01.01.1970")).TotalSeconds - DateTime_Functions.TZ)
-        Dim UnixDate As Integer = CInt(_Date.ToUniversalTime.Subtract(UnixBase).TotalSeconds)
+        Dim Min As Long = CLng(_Date.Subtract(CDate("01.01.1970")).TotalSeconds - DateTime_Functions.TZ)
+        Dim UnixDate As Long = CLng(_Date.ToUniversalTime.Subtract(UnixBase).TotalSeconds)
         Return UnixDate
     End Function
 
@@ -106,6 +106,10 @@ Public Class DateTime_Functions
     ''' <remarks></remarks>
     Public Shared Function GetKW(ByVal Datum As Date) As Short
         Dim objCalendar As Globalization.Calendar = System.Globalization.CultureInfo.CurrentCulture.Calendar
+        Dim Tag As DayOfWeek = objCalendar.GetDayOfWeek(Datum)
+        If Tag >= DayOfWeek.Monday AndAlso Tag <= DayOfWeek.Wednesday Then
+            Datum = Datum.AddDays(3)
+        End If
         Return objCalendar.GetWeekOfYear(Datum, System.Globalization.CalendarWeekRule.FirstFourDayWeek, DayOfWeek.Monday)
     End Function
 
@@ -119,8 +123,11 @@ Public Class DateTime_Functions
     Public Shared Function GetKWDatum(ByVal KW As Short, ByVal Jahr As Short) As Date
         Dim Datum As Date = CDate("01.01." & CInt(Jahr))
         Dim Tag1Nummer As Short = Weekday(Datum, FirstDayOfWeek.Monday) - 1
+        If Tag1Nummer > 3 Then
+            Tag1Nummer = CShort(Tag1Nummer - 7)
+        End If
         If KW = 1 Then
-            Return Datum
+            Return DateAdd("d", -Tag1Nummer, Datum)
         Else
             Return DateAdd("d", (KW - 1) * 7 - Tag1Nummer, Datum)
         End If
