@@ -24,19 +24,27 @@ Public Class HelpControl
 
     Private Sub HelpControl_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         Dim r As Rectangle = Me.ClientRectangle
-        e.Graphics.FillRectangle(New SolidBrush(Me.BackColor), r)
+        Using b As New SolidBrush(Me.BackColor)
+            e.Graphics.FillRectangle(b, r)
+        End Using
         ' Shrinking by one keeps DrawRectangle's right and bottom lines inside the client area.
         r.Width -= 1
         r.Height -= 1
 
         Select Case BorderStyle
             Case BorderStyles.Single2D
-                e.Graphics.DrawRectangle(New Pen(_BorderColor), r)
+                Using p As New Pen(_BorderColor)
+                    e.Graphics.DrawRectangle(p, r)
+                End Using
             Case BorderStyles.Pointed
-                e.Graphics.DrawRectangle(New Pen(New System.Drawing.Drawing2D.HatchBrush(Drawing2D.HatchStyle.DiagonalCross, Me.BorderColor)), r)
+                Using hb As New System.Drawing.Drawing2D.HatchBrush(Drawing2D.HatchStyle.DiagonalCross, Me.BorderColor), p As New Pen(hb)
+                    e.Graphics.DrawRectangle(p, r)
+                End Using
                 ' The image is drawn after the border, so it covers the top-left part of the
                 ' hatched frame.
-                e.Graphics.DrawImage(My.Resources.mover, 0, 0)
+                Using img As Image = My.Resources.mover
+                    e.Graphics.DrawImage(img, 0, 0)
+                End Using
         End Select
     End Sub
 End Class
