@@ -73,10 +73,11 @@ Public Class DiagramBar
             Case Windows.Forms.Orientation.Horizontal
                 ' Remote desktop sessions get flat fills instead of gradients.
                 If SystemInformation.TerminalServerSession Then
-                    Graphics.FillRectangle(New SolidBrush(Color.White), DrawBounds)
+                    Graphics.FillRectangle(Brushes.White, DrawBounds)
                 Else
                     Dim BackGroundBrush As New Drawing2D.LinearGradientBrush(DrawBounds, Color.Transparent, Color.LightGray, Drawing2D.LinearGradientMode.Vertical)
                     Graphics.FillRectangle(BackGroundBrush, DrawBounds)
+                    BackGroundBrush.Dispose()
                 End If
                 If MaxValue > 0 Then
                     Dim PosX As Single = DrawBounds.Left
@@ -102,6 +103,7 @@ Public Class DiagramBar
                             End If
                             Dim FillBrush As New Drawing2D.LinearGradientBrush(FillBounds, ColorL, ColorR, Drawing2D.LinearGradientMode.Vertical)
                             Graphics.FillRectangle(FillBrush, FillBounds)
+                            FillBrush.Dispose()
                             PosX += BarWidth
                         End If
                     Next
@@ -109,22 +111,26 @@ Public Class DiagramBar
             Case Windows.Forms.Orientation.Vertical
                 Dim BackGroundBrush As New Drawing2D.LinearGradientBrush(DrawBounds, Color.Transparent, Color.LightGray, Drawing2D.LinearGradientMode.Horizontal)
                 Graphics.FillRectangle(BackGroundBrush, DrawBounds)
-                Dim PosY As Single = DrawBounds.Height
+                BackGroundBrush.Dispose()
+                Dim PosY As Single = DrawBounds.Bottom
                 For Each BarElement As KeyValuePair(Of String, DiagramBar.BarElement) In _BarElements
                     Dim BarValue As Double = Value(BarElement.Key)
-                    ' Segments stack upward, each one's top at PosY minus its height. For example,
-                    ' a 50 px area with MaxValue 100 and value 40 gives 20 px.
-                    Dim BarHeight As Single = (CDbl(DrawBounds.Height) / MaxValue) * BarValue
-                    Dim FillBounds As New Rectangle(DrawBounds.Left, CInt(PosY - BarHeight), DrawBounds.Width, CInt(BarHeight))
-                    Dim ColorT As Color = Color.White
-                    Dim ColorB As Color = BarElement.Value.Color
-                    'Change LinearGradientBrush
-                    If ColorT = Color.White Then
-                        ColorT = Color.FromArgb(80, ColorB)
+                    If BarValue > 0 Then
+                        ' Segments stack upward, each one's top at PosY minus its height. For example,
+                        ' a 50 px area with MaxValue 100 and value 40 gives 20 px.
+                        Dim BarHeight As Single = (CDbl(DrawBounds.Height) / MaxValue) * BarValue
+                        Dim FillBounds As New Rectangle(DrawBounds.Left, CInt(PosY - BarHeight), DrawBounds.Width, CInt(BarHeight))
+                        Dim ColorT As Color = Color.White
+                        Dim ColorB As Color = BarElement.Value.Color
+                        'Change LinearGradientBrush
+                        If ColorT = Color.White Then
+                            ColorT = Color.FromArgb(80, ColorB)
+                        End If
+                        Dim FillBrush As New Drawing2D.LinearGradientBrush(FillBounds, ColorT, ColorB, Drawing2D.LinearGradientMode.Horizontal)
+                        Graphics.FillRectangle(FillBrush, FillBounds)
+                        FillBrush.Dispose()
+                        PosY -= BarHeight
                     End If
-                    Dim FillBrush As New Drawing2D.LinearGradientBrush(FillBounds, ColorT, ColorB, Drawing2D.LinearGradientMode.Horizontal)
-                    Graphics.FillRectangle(FillBrush, FillBounds)
-                    PosY -= BarHeight
                 Next
         End Select
 
