@@ -46,6 +46,6 @@ Public Class ESOffice
         If cd.ShowDialog = Windows.Forms.DialogResult.OK Then
             Row.Item(Member) = ColorToES(cd.Color)
         End If
-
+        Return cd.Color
     End Function
 End Class
