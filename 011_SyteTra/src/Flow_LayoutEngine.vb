@@ -122,12 +122,14 @@ Friend Class Flow_LayoutEngine
 
             Select Case ControlParent.FlowDirection
                 Case FlowDirection.RightToLeft
+                    If ctrl.Height > tmpHeight Then tmpHeight = ctrl.Height
                     x += 1
                     If x >= NumberOfColumns Then
                         x = 0
                         y += 1
                         loc.X = disp.X
-                        loc.Y = disp.Y + y * ControlWidth
+                        loc.Y += tmpHeight + 2
+                        tmpHeight = 0
 
                     Else
                         loc.X += ctrl.Width + ctrl.Margin.Right
