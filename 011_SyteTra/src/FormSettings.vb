@@ -61,7 +61,7 @@ Public Class FormSettings
                 _Location = .Location
                 _Size = .Size
             End If
-            _WindowsState = .WindowState
+            If .WindowState <> FormWindowState.Minimized Then _WindowsState = .WindowState
             _TopMost = If(.TopMost, TriState.True, TriState.False)
         End With
     End Sub
