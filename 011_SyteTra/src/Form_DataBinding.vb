@@ -27,14 +27,14 @@ Public Class Form_DataBinding
                 Dim i As Integer
                 For i = Me.BS_ComboBox.Items.Count - 1 To 0 Step -1
                     Try
-
-                    Catch ex As Exception
                         Dim Info As System.Reflection.PropertyInfo
 
                         Info = _Control.GetType.GetProperty(Me.BS_ComboBox.Items(i))
                         If Info Is Nothing Then
                             Me.BS_ComboBox.Items.RemoveAt(i)
                         End If
+                    Catch ex As Exception
+                        Logging.TraceError(ex)
                     End Try
                 Next
                 Me.BS_ComboBox.SelectedIndex = 0
@@ -84,7 +84,10 @@ Public Class Form_DataBinding
         BS_Frm.CollecionOfItems = CollecionOfItems
         BS_Frm.Control = Control
 
-        If BS_Frm.ShowDialog(Owner) = Windows.Forms.DialogResult.OK Then
+        Dim Result As System.Windows.Forms.DialogResult = BS_Frm.ShowDialog(Owner)
+        If Result <> Windows.Forms.DialogResult.OK Then
+            BS_Frm.Dispose()
+            Return Result
 
         End If
 
@@ -106,10 +109,13 @@ Public Class Form_DataBinding
             End If
 
         Catch ex As Exception
+            Logging.TraceError(ex)
 
         End Try
 
 
+        BS_Frm.Dispose()
+        Return Result
     End Function
 
     ''' <summary>
@@ -136,7 +142,7 @@ Public Class Form_DataBinding
                         Else
                             DT = DS.Tables(0)
                         End If
-                    ElseIf TypeOf (BS_Source) Is BindingSource Then
+                    ElseIf TypeOf (BS_Source.DataSource) Is DataTable Then
                         Dim Source As Object = BS_Source.DataSource
                         If TypeOf (BS_Source.DataSource) Is DataTable Then
                             DT = BS_Source.DataSource
