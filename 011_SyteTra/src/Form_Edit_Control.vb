@@ -240,7 +240,7 @@ Public Class Form_Edit_Control
                     If TypeOf (ActualControl) Is TabPage Or TypeOf (ActualControl) Is Panel Or TypeOf (ActualControl) Is Form Or TypeOf (ActualControl) Is GroupBox Then
                         ParentControl.FindForm.Cursor = Cursors.Default
                     Else
-                        ParentControl.FindForm.Cursor = Cursors.SizeNS
+                        ParentControl.FindForm.Cursor = Cursors.SizeWE
                     End If
                     If Me.SizeLabel IsNot Nothing Then
                         Me.SizeLabel.Dispose()
