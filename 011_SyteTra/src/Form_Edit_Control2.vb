@@ -224,7 +224,7 @@ Public Class Form_Edit_Control2
     ''' <summary>
     ''' With nothing pending, a left drag moves the selected control by the offset from the press
     ''' point, snapped to the grid. ParentControl itself is never moved. Hovering without a button
-    ''' only sets the cursor hint: containers get Default, other controls get SizeNS within 5 px of
+    ''' only sets the cursor hint: containers get Default, other controls get SizeWE within 5 px of
     ''' the right edge and SizeAll elsewhere.
     ''' </summary>
     Private Sub _MouseMove(sender As Object, e As System.Windows.Forms.MouseEventArgs)
@@ -246,7 +246,7 @@ Public Class Form_Edit_Control2
                     If TypeOf obj Is TabPage Or TypeOf obj Is Panel Or TypeOf obj Is Form Or TypeOf obj Is GroupBox Then
                         ParentControl.FindForm.Cursor = Cursors.Default
                     Else
-                        ParentControl.FindForm().Cursor = Cursors.SizeNS
+                        ParentControl.FindForm().Cursor = Cursors.SizeWE
                     End If
                     If SizeLabel IsNot Nothing Then
                         SizeLabel.Dispose()
@@ -606,8 +606,12 @@ Public Class Form_Edit_Control2
                     Me.CreatingControl = New DateTimePicker
                     CreatingControl.Name = FindFreeName(Me.CreatingControl.GetType.ToString)
                 Case "FieldControl"
-                    Me.CreatingControl = New Splitter
-                    CreatingControl.Name = FindFreeName(Me.CreatingControl.GetType.ToString)
+                    Dim NewObject As Object = Nothing
+                    RaiseEvent CreateNewControl(Me, "FIELDCONTROL", NewObject)
+                    Me.CreatingControl = NewObject
+                    If CreatingControl IsNot Nothing Then
+                        CreatingControl.Name = FindFreeName(Me.CreatingControl.GetType.ToString)
+                    End If
                 Case Else
                     Dim NewObject As Object = Nothing
                     RaiseEvent CreateNewControl(Me, sel.Text, NewObject)
