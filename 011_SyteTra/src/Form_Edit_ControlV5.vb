@@ -561,7 +561,12 @@ Public Class Form_Edit_ControlV5
     ''' the simple tab is removed. Pages are re-added Simple first so that it becomes the first tab.
     ''' </summary>
     Private Sub SetSimplePropertyControl(ByVal c As Control)
+        Dim OldControls(tp_Simple.Controls.Count - 1) As Control
+        tp_Simple.Controls.CopyTo(OldControls, 0)
         tp_Simple.Controls.Clear()
+        For Each OldControl As Control In OldControls
+            If TypeOf OldControl Is GroupBox_PropertyControl OrElse TypeOf OldControl Is Button_PropertyControl Then OldControl.Dispose()
+        Next
 
         Dim PropertyControl As Control
         Select Case True
@@ -726,12 +731,12 @@ Public Class Form_Edit_ControlV5
             If sender2 Is Nothing Then Exit Sub
             If sender2 Is ParentControl Then Exit Sub
 
+            ParentControl.SelectNextControl(sender2, True, True, False, True) ' Control mit dem foccus ggf Löschen vorher!!
             If ControlSelector IsNot Nothing Then
                 For Each ctrl As Control In PropertyGrid1.SelectedObjects
                     ctrl.Dispose()
                 Next
             End If
-            ParentControl.SelectNextControl(sender2, True, True, False, True) ' Control mit dem foccus ggf Löschen vorher!!
             sender2.Dispose()
 
             '' Control Entfernen
