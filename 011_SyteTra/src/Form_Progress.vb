@@ -36,6 +36,7 @@ Public Class Form_Progress
         lgbr = New Drawing2D.LinearGradientBrush(rect, Color.White, Color.Gray, Drawing2D.LinearGradientMode.Vertical)
         lgbr.Blend = blend
         e.Graphics.FillRectangle(lgbr, Me.ClientRectangle)
+        lgbr.Dispose()
 
     End Sub
 
