@@ -10,7 +10,7 @@ Public Class Form_SearchForTreeObject
             Return TS_TreeView1.CheckBoxes
         End Get
         Set(ByVal value)
-            TS_TreeView1.CheckBoxes = True
+            TS_TreeView1.CheckBoxes = value
             If TS_TreeView1.ManageMixCheckState = True Then TS_TreeView1.CalcMixedCheckState()
         End Set
     End Property
