@@ -59,7 +59,7 @@ Namespace Geo
         Private urlCoorinatesWaypointFormat As String = _
            "http://maps.google.com/maps/api/directions/xml?origin={0},{1}&destination={2},{3}&waypoints={4},{5}&sensor=false"
         ''' <summary>
-        ''' Address text is inserted into the query string as given.
+        ''' Address text is URL-encoded before it is inserted into the query string.
         ''' </summary>
         Private urlAddressFormat As String = _
            "http://maps.google.com/maps/api/directions/xml?origin={0}&destination={1}&sensor=false"
@@ -219,7 +219,7 @@ Namespace Geo
             Dim url As String = String.Empty
             Try
                 'Figure out the url to request
-                url = String.Format(urlAddressFormat, origin, destination)
+                url = String.Format(urlAddressFormat, WebUtility.UrlEncode(origin), WebUtility.UrlEncode(destination))
             Catch ex As Exception
                 Return Nothing
             End Try
@@ -233,9 +233,9 @@ Namespace Geo
             Try
                 'Figure out the url to request
                 url = String.Format(urlAddressWaypointFormat, _
-                  origin, _
-                  destination, _
-                  waypoint)
+                  WebUtility.UrlEncode(origin), _
+                  WebUtility.UrlEncode(destination), _
+                  WebUtility.UrlEncode(waypoint))
             Catch ex As Exception
                 Return Nothing
             End Try
