@@ -60,7 +60,6 @@ Public Class ImageHelper
         Try
 
             destImage.SetResolution(Image.HorizontalResolution, Image.VerticalResolution)
-            Dim destGraphics As Graphics = Graphics.FromImage(destImage)
 
 
             Using g As Graphics = Graphics.FromImage(destImage)
@@ -98,8 +97,11 @@ Public Class ImageHelper
     ''' </summary>
     Public Shared Function GetImageWithRectangle(ByVal bmp As Bitmap, ByVal FillColor As Color) As Bitmap
         If FillColor = Nothing Then FillColor = Color.FromArgb(160, Color.White)
-        Dim g As Graphics = Graphics.FromImage(bmp)
-        g.FillRectangle(New SolidBrush(FillColor), 0, 0, bmp.Width, bmp.Height)
+        Using g As Graphics = Graphics.FromImage(bmp)
+            Using brush As New SolidBrush(FillColor)
+                g.FillRectangle(brush, 0, 0, bmp.Width, bmp.Height)
+            End Using
+        End Using
         Return bmp
     End Function
 
