@@ -161,8 +161,11 @@ Public Class TS_LogWriter : Inherits TraceListener
         ' When this instance is Logging.LogWriter and LogLevel is Verbose, this note lands in the
         ' old file before it is closed.
         Logging.WriteLine("Continue log at: " & GetFullName())
-        If TextWriter IsNot Nothing Then TextWriter.Close()
-        TextWriter = GetNewTextWriter()
+        SyncLock WritLock
+            If TextWriter IsNot Nothing Then TextWriter.Close()
+            TextWriter = GetNewTextWriter()
+            Lenght = 0
+        End SyncLock
         ' Resets the delta, so the first line in the new file does not show the time spent
         ' switching.
         Lastdebugtime = Now()
@@ -186,6 +189,7 @@ Public Class TS_LogWriter : Inherits TraceListener
                 If LoggedDay <> Today Or TextWriter Is Nothing Then
                     If TextWriter IsNot Nothing Then TextWriter.Close()
                     TextWriter = Me.GetNewTextWriter()
+                    Lenght = 0
                 End If
 
                 ' A message starting with "0:" restarts the timer, so its delta is 0.
@@ -495,9 +499,12 @@ Public Module Logging
             Return _LogWriter
         End Get
         Set(ByVal value As SyteTra.Log.TS_LogWriter)
-            ' Replacing the writer disposes the old one, but not when the same instance is
-            ' assigned again.
+            ' Replacing the writer unregisters, closes and disposes the old one, but not when the
+            ' same instance is assigned again.
             If _LogWriter IsNot Nothing AndAlso _LogWriter IsNot value Then
+                Debug.Listeners.Remove(_LogWriter)
+                Dim oldWriter As SyteTra.Log.TS_LogWriter = TryCast(_LogWriter, SyteTra.Log.TS_LogWriter)
+                If oldWriter IsNot Nothing AndAlso oldWriter.TextWriter IsNot Nothing Then oldWriter.TextWriter.Close()
                 _LogWriter.Dispose()
             End If
             _LogWriter = value
@@ -731,8 +738,18 @@ End Module
 Public Class mTraceSource : Inherits TraceSource
 
     Public Sub New(ByVal Name As String, ByVal Level As TraceLevel)
-        MyBase.New(Name, Level)
+        MyBase.New(Name, ToSourceLevels(Level))
     End Sub
+
+    Private Shared Function ToSourceLevels(ByVal Level As TraceLevel) As SourceLevels
+        Select Case Level
+            Case TraceLevel.Error : Return SourceLevels.Error
+            Case TraceLevel.Warning : Return SourceLevels.Warning
+            Case TraceLevel.Info : Return SourceLevels.Information
+            Case TraceLevel.Verbose : Return SourceLevels.Verbose
+            Case Else : Return SourceLevels.Off
+        End Select
+    End Function
 
     Public Sub New(ByVal Name As String)
         MyBase.New(Name)
