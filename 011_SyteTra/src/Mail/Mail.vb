@@ -38,10 +38,10 @@ Namespace Mail
         End Enum
         <FlagsAttribute()> _
         Enum Directions
-            Inbound
-            Outbound
-            Replied
-            Forwared
+            Inbound = 1
+            Outbound = 2
+            Replied = 4
+            Forwared = 8
         End Enum
 
         Property From() As String
