@@ -52,6 +52,10 @@ Public Class Management
 
         Catch ex As Exception
             Trace.TraceError("{0},{1}", TracePrefix, ex.Message)
+        Finally
+            If objectSearch IsNot Nothing Then
+                objectSearch.Dispose()
+            End If
         End Try
 
         Return queryCollection
