@@ -25,12 +25,13 @@ Public Class Registry
     ''' <remarks></remarks>
     Public Shared Function GetKey(ByVal AddFolderName As String, ByVal Name As String, ByVal DefaultValue As Object, Optional ByVal BaseKeyName As String = "") As Object
         If BaseKeyName = "" Then BaseKeyName = Base_KeyName
-        Dim rk As RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(BaseKeyName & AddFolderName)
-        If Not rk Is Nothing Then
-            Return rk.GetValue(Name, DefaultValue)
-        Else
-            Return DefaultValue
-        End If
+        Using rk As RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(BaseKeyName & AddFolderName)
+            If Not rk Is Nothing Then
+                Return rk.GetValue(Name, DefaultValue)
+            Else
+                Return DefaultValue
+            End If
+        End Using
     End Function
     ''' <summary>
     ''' Sets a Registry Key to the specified value
@@ -40,19 +41,21 @@ Public Class Registry
     ''' <param name="Value">Value of key</param>
     ''' <remarks></remarks>
     Public Shared Sub SetKey(ByVal AddFolderName As String, ByVal Name As String, ByVal Value As Object, Optional ByVal BaseKeyName As String = "")
-        Dim rk As RegistryKey
+        Dim rk As RegistryKey = Nothing
         If BaseKeyName = "" Then BaseKeyName = Base_KeyName
         Try
             rk = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(BaseKeyName & AddFolderName, True)
             If Not rk Is Nothing Then
                 rk.SetValue(Name, Value)
             Else
-                Microsoft.Win32.Registry.CurrentUser.CreateSubKey(BaseKeyName & AddFolderName, RegistryKeyPermissionCheck.ReadWriteSubTree)
+                Microsoft.Win32.Registry.CurrentUser.CreateSubKey(BaseKeyName & AddFolderName, RegistryKeyPermissionCheck.ReadWriteSubTree).Close()
                 rk = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(BaseKeyName & AddFolderName, True)
                 rk.SetValue(Name, Value)
             End If
         Catch ex As Exception
             Logging.TraceError("Error in Reg Key-Setting", AddFolderName & " " & Name, ex)
+        Finally
+            If Not rk Is Nothing Then rk.Close()
         End Try
     End Sub
     ''' <summary>
@@ -107,10 +110,10 @@ Public Class Registry
                 'Der HKEY_CLASSES_ROOT ist ummer die Summe aus HKEY_LOCAL_MACHINE & HKEY_CURRENT_USER
                 'Da wir keine Admin-Rechte für HKEY_LOCAL_MACHINE habe,
                 'probieren wirs doch so einfach :-)
-                Call SetClassesRootKey(ClassName, "EditFlags", New Byte() {2, 0, 0, 0}, RegistryValueKind.Binary)
-                Call SetClassesRootKey(ClassName, "URL Protocol", "", RegistryValueKind.String)
-                Call SetClassesRootKey(ClassName & "\shell\open", "EditFlags", New Byte() {2, 0, 0, 0}, RegistryValueKind.Binary)
-                Call SetClassesRootKey(ClassName & "\shell\open\command", "", Command, RegistryValueKind.String)
+                Call SetUserClassesKey(ClassName, "EditFlags", New Byte() {2, 0, 0, 0}, RegistryValueKind.Binary)
+                Call SetUserClassesKey(ClassName, "URL Protocol", "", RegistryValueKind.String)
+                Call SetUserClassesKey(ClassName & "\shell\open", "EditFlags", New Byte() {2, 0, 0, 0}, RegistryValueKind.Binary)
+                Call SetUserClassesKey(ClassName & "\shell\open\command", "", Command, RegistryValueKind.String)
             End If
         Catch ex As Exception
             Logging.TraceError(ex)
@@ -118,6 +121,11 @@ Public Class Registry
         End Try
         Return Nothing
     End Function
+    Private Shared Sub SetUserClassesKey(ByVal FolderName As String, ByVal Name As String, ByVal Value As Object, ByVal ValueKind As RegistryValueKind)
+        Using rk As RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\Classes\" & FolderName, RegistryKeyPermissionCheck.ReadWriteSubTree)
+            rk.SetValue(Name, Value, ValueKind)
+        End Using
+    End Sub
     ''' <summary>
     ''' Sets a Registry Key to the specified value under classesroot
     ''' </summary>
@@ -182,7 +190,7 @@ Public Class Registry
             Dim lpType As UInt32 = 0
             Dim lpData As New Text.StringBuilder(1024)
             Dim lpcbData As UInt32 = 1024
-            WinAPI.Advapi32.RegQueryValueEx(phKey, inPropertyName, 0, lpType, lpData, lpcbData)
+            If WinAPI.Advapi32.RegQueryValueEx(phKey, inPropertyName, 0, lpType, lpData, lpcbData) <> 0 Then Return Nothing
 
             Return lpData.ToString
         Finally
@@ -398,8 +406,11 @@ Public Class xml_Serializer
             Else
                 objSW = New IO.StreamWriter(Filename, False, Encoding)
             End If
-            xmlSer.Serialize(objSW, obj)
-            objSW.Close()
+            Try
+                xmlSer.Serialize(objSW, obj)
+            Finally
+                objSW.Close()
+            End Try
         Catch ex As Exception
             Logging.TraceError("Fehler bei der Erstellung von " + Filename + vbCrLf, ex)
         End Try
@@ -469,11 +480,14 @@ Public Class xml_Serializer
                 xmlSer = New System.Xml.Serialization.XmlSerializer(TYPE, TYPE.FullName)
             End If
 
-            If xmlSer.CanDeserialize(x) Then
-                obj = xmlSer.Deserialize(x)
-            End If
-            reader.Close()
-            x.Close()
+            Try
+                If xmlSer.CanDeserialize(x) Then
+                    obj = xmlSer.Deserialize(x)
+                End If
+            Finally
+                reader.Close()
+                x.Close()
+            End Try
             Return obj
         Catch ex As Exception
             Logging.TraceError("Fehler bei der Einlesen von " & Filename, ex)
@@ -514,17 +528,17 @@ Public Class xml_Serializer
     ''' <remarks></remarks>
     Public Shared Function DeserializeSoapFromText(ByVal ASCIIText As String) As Object
         Try
-            Dim fi As New IO.FileInfo("C:\Temp\tt.txt")
+            Dim fi As New IO.FileInfo(My.Computer.FileSystem.GetTempFileName)
             Dim fs As IO.FileStream = fi.Open(IO.FileMode.Create)
             Dim h() As Char = ASCIIText.ToCharArray
             Dim s() As Byte
             Dim rSource As System.Text.Encoding = System.Text.Encoding.UTF8
-            Dim rTarget As System.Text.Encoding = System.Text.Encoding.Default
-            s = rTarget.GetBytes(h, 0, h.Length)
-            Dim rBuff As Byte() = System.Text.Encoding.Convert(rSource, rTarget, s)
-            fs.Write(rBuff, 0, s.Length)
+            s = rSource.GetBytes(h, 0, h.Length)
+            fs.Write(s, 0, s.Length)
             fs.Close()
-            Return DeserializeSoap(fi.FullName)
+            Dim obj As Object = DeserializeSoap(fi.FullName)
+            fi.Delete()
+            Return obj
         Catch ex As Exception
             Logging.TraceWarning(ex)
             Return Nothing
