@@ -203,10 +203,14 @@ Public Class PopUpForm
         ' Darker border and stronger text while the mouse is over the pop-up or over one of its
         ' children.
         If Me.IsEnterted Then
-            e.Graphics.FillRectangle(New Drawing2D.LinearGradientBrush(FormRectangle, Color.White, Color.FromArgb(230, 230, 230), Drawing2D.LinearGradientMode.Vertical), FormRectangle)
+            Using BackBrush As New Drawing2D.LinearGradientBrush(FormRectangle, Color.White, Color.FromArgb(230, 230, 230), Drawing2D.LinearGradientMode.Vertical)
+                e.Graphics.FillRectangle(BackBrush, FormRectangle)
+            End Using
             e.Graphics.DrawRectangle(Pens.Black, FormRectangle)
         Else
-            e.Graphics.FillRectangle(New Drawing2D.LinearGradientBrush(FormRectangle, Color.White, Color.LightGray, Drawing2D.LinearGradientMode.Vertical), FormRectangle)
+            Using BackBrush As New Drawing2D.LinearGradientBrush(FormRectangle, Color.White, Color.LightGray, Drawing2D.LinearGradientMode.Vertical)
+                e.Graphics.FillRectangle(BackBrush, FormRectangle)
+            End Using
             e.Graphics.DrawRectangle(Pens.Gray, FormRectangle)
         End If
     End Sub
@@ -223,13 +227,17 @@ Public Class PopUpForm
             End If
 
             If Not String.IsNullOrEmpty(PopupInfo.Titel) Then
-                e.Graphics.DrawString(PopupInfo.Titel, New Font(Me.Font, FontStyle.Bold), BrushColor, x, y)
-                y += TextRenderer.MeasureText(PopupInfo.Titel, New Font(Me.Font, FontStyle.Bold)).Height + 4
+                Using TitleFont As New Font(Me.Font, FontStyle.Bold)
+                    e.Graphics.DrawString(PopupInfo.Titel, TitleFont, BrushColor, x, y)
+                    y += TextRenderer.MeasureText(PopupInfo.Titel, TitleFont).Height + 4
+                End Using
             End If
 
 
             If Not String.IsNullOrEmpty(PopupInfo.BodyText) Then
-                e.Graphics.DrawString(PopupInfo.BodyText, New Font(Me.Font, FontStyle.Regular), BrushColor, x, y)
+                Using BodyFont As New Font(Me.Font, FontStyle.Regular)
+                    e.Graphics.DrawString(PopupInfo.BodyText, BodyFont, BrushColor, New RectangleF(x, y, 400, 800))
+                End Using
             End If
         End If
         MyBase.OnPaint(e)
@@ -247,9 +255,11 @@ Public Class PopUpForm
 
         If PopupInfo IsNot Nothing AndAlso Not IsDisposed Then
             Dim szBody As SizeF
-            Dim gr = Me.CreateGraphics
+            Using gr = Me.CreateGraphics
             If Not String.IsNullOrEmpty(PopupInfo.Titel) Then
-                szText = gr.MeasureString(PopupInfo.Titel, New Font(Me.Font, FontStyle.Bold))
+                Using TitleFont As New Font(Me.Font, FontStyle.Bold)
+                    szText = gr.MeasureString(PopupInfo.Titel, TitleFont)
+                End Using
                 sz.Height += szText.Height + 4
                 sz.Width += szText.Width + 4
             End If
@@ -265,6 +275,7 @@ Public Class PopUpForm
                     sz.Width += 16
                 End If
             End If
+            End Using
 
         End If
         Return sz
