@@ -81,6 +81,7 @@ Public Class PopUpManager
             ' If another thread holds the lock on the list, this request is dropped instead of
             ' waited for. The same object is locked by EffectTimer_Tick.
             If Monitor.TryEnter(ListOfPopupForms) Then
+                Try
                 If True Then
                     For Each LPopupForm In ListOfPopupForms
                         If LPopupForm.Created And Not LPopupForm.IsDisposed Then
@@ -149,6 +150,9 @@ Public Class PopUpManager
                     ListOfPopupForms.Add(LPopupForm2)
                     StartEffectTimer() 'Perhaps this need to be start befor the MonitorEnterance FOR both = same as PopupFormVISIBLE
                 End If
+                Finally
+                    Monitor.Exit(ListOfPopupForms)
+                End Try
 
 
             End If
