@@ -42,6 +42,7 @@ Public Class SelectPrinterDialog
 	''' OK.
 	''' </summary>
 	Public Function ShowDialog(Optional ByVal owner As IWin32Window = Nothing) As DialogResult
+		m_result = DialogResult.Cancel
 		If owner IsNot Nothing Then
 			MyBase.ShowDialog(owner)
 		Else
