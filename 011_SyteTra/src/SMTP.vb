@@ -39,6 +39,7 @@ Public Class SMTP
                                     Optional ByVal EnableSsl As Boolean = False) As Boolean
 
         Dim Mail As MailMessage = Nothing
+        Dim SMTP As SmtpClient = Nothing
 
         Try
             ' In VB, Nothing equals "", so a missing server, sender or recipient also returns
@@ -104,7 +105,7 @@ Public Class SMTP
                 Next
             End If
 
-            Dim SMTP As SmtpClient = New SmtpClient(ServerName, ServerPort)
+            SMTP = New SmtpClient(ServerName, ServerPort)
             SMTP.EnableSsl = EnableSsl
             SMTP.DeliveryMethod = SmtpDeliveryMethod.Network
 
@@ -140,10 +141,14 @@ Public Class SMTP
             If Not Mail Is Nothing Then
                 Mail.Dispose()
             End If
+            SMTP.Dispose()
             Return True
 
         Catch ex As Exception
             Logging.TraceWarning("Fehler beim Mailversand ", ex)
+            If Not SMTP Is Nothing Then
+                SMTP.Dispose()
+            End If
             If Not Mail Is Nothing Then
                 Mail.Dispose()
             End If
