@@ -145,6 +145,7 @@ Public Class Cryptography
 
         Catch ex As Exception
             Logging.TraceError(ex)
+            Throw
         Finally
             'Cleanup: Close all our streams 
             If Not cryptStream Is Nothing Then
@@ -201,6 +202,11 @@ Public Class Cryptography
 
         Catch ex As Exception
             Logging.TraceError(ex)
+            If Not decryptedStream Is Nothing Then
+                decryptedStream.Close()
+                File.Delete(outputFilename)
+            End If
+            Throw
         Finally
             'Cleanup: Close all our streams
             If Not decryptedStream Is Nothing Then
