@@ -201,7 +201,7 @@ Namespace Setup
             If savedState.Contains(Keys.CID) Then _cid = CStr(savedState(Keys.CID))
             If savedState.Contains(Keys.PID) Then _pid = CStr(savedState(Keys.PID))
             If savedState.Contains(Keys.SUBKEY) Then _subkey = CStr(savedState(Keys.SUBKEY))
-            If savedState.Contains(Keys.CONNECTIONSTRING) Then _connectionString = CStr(savedState(Keys.CONNECTIONSTRING).Trim())
+            If savedState.Contains(Keys.CONNECTIONSTRING) Then _connectionString = CStr(savedState(Keys.CONNECTIONSTRING))?.Trim()
             ' Same order as in the install constructor: PORT first, then SERVER, so a port inside
             ' the saved server text wins.
             If savedState.Contains(Keys.PORT) Then Int32.TryParse(CStr(savedState(Keys.PORT)), _port)
