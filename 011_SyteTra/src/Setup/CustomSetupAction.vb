@@ -271,7 +271,7 @@ Namespace Setup
                 CheckConfigFile(myConfig.AppPath, myConfig.AppName)
 
                 'Manage CID
-                If String.IsNullOrEmpty(setupParameters.CID) Then
+                If String.IsNullOrEmpty(setupParameters.CID.Trim()) Then
                     setupParameters.CID = myConfig.GetAppSetting("CID")
                 End If
                 myConfig.SaveAppSetting("CID", setupParameters.CID.Trim)
