@@ -96,6 +96,10 @@ Public Class UacHelper
     Public Shared Function GetTokenInformation(ByVal TokenHandle As IntPtr, ByVal TokenInformationClass As TOKEN_INFORMATION_CLASS, ByVal TokenInformation As IntPtr, ByVal TokenInformationLength As UInt32, ByRef ReturnLength As UInt32) As Boolean
     End Function
 
+    <DllImport("kernel32.dll", SetLastError:=True)> _
+    Private Shared Function CloseHandle(ByVal hObject As IntPtr) As Boolean
+    End Function
+
 #End Region
 
 #End Region
@@ -121,10 +125,11 @@ Public Class UacHelper
     ''' <remarks></remarks>
     Public Shared ReadOnly Property IsUacEnabled() As Boolean
         Get
-            Dim uacKey As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(uacRegistryKey, False)
+            Using uacKey As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(uacRegistryKey, False)
             ' EnableLUA is read back as a boxed Integer, so Equals(1) is True only for exactly 1.
             ' A missing key or value throws here, and IsProcessElevated turns that into False.
             Return uacKey.GetValue(uacRegistryValue).Equals(1)
+            End Using
         End Get
     End Property
 
@@ -170,6 +175,7 @@ Public Class UacHelper
 
                     ' Allocate a new elevation type object on the heap.
                     Dim pElevationType As IntPtr = Marshal.AllocHGlobal(elevationTypeSize)
+                    Try
 
                     ' Call GetTokenInformation using TokenElevationType information class
                     Dim fSuccess As Boolean = GetTokenInformation( _
@@ -203,6 +209,9 @@ Public Class UacHelper
                         ' Thrown into the Catch below, which turns it into False.
                         Throw New ApplicationException("Unable to determine the current elevation.")
                     End If
+                    Finally
+                        Marshal.FreeHGlobal(pElevationType)
+                    End Try
                 Else
                     ' UAC is not enabled. Check if user is Builtin administrator
                     Dim identity As WindowsIdentity = WindowsIdentity.GetCurrent()
@@ -214,6 +223,10 @@ Public Class UacHelper
                 ' standard user.
                 Trace.TraceError("UacHelper::IsProcessElevated | {0}", ex.Message)
                 fIsElevated = False
+            Finally
+                If hToken <> IntPtr.Zero Then
+                    CloseHandle(hToken)
+                End If
             End Try
 
             If fIsElevated Then
@@ -236,7 +249,7 @@ Public Class UacHelper
     ''' <param name="arguments">Optional parameter. Command line arguments passed to the application</param>
     ''' <remarks></remarks>
     Public Shared Sub StartElevatedProcess(ByVal executeable As String, ByVal arguments As String)
-        Dim proc As Process = New Process
+        Using proc As Process = New Process
         proc.StartInfo.FileName = executeable
         ' The runas verb needs shell execution, which is the .NET Framework default for
         ' UseShellExecute.
@@ -257,6 +270,7 @@ Public Class UacHelper
 
         ' Blocks the caller until the elevated program exits.
         proc.WaitForExit()
+        End Using
     End Sub
 
     ''' <summary>
