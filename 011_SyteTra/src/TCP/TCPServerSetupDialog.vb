@@ -80,7 +80,7 @@ Public Class TCPServerSetupDialog
     Private Sub buttonApply_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonApply.Click
         If ValidateForm() = False Then Return
         _server = TextBoxServer.Text
-        ' Validation guarantees four digits here, so the parse cannot fail.
+        ' Validation guarantees a numeric port here, so the parse cannot fail.
         Integer.TryParse(TextBoxPort.Text, _port)
         result = DialogResult.OK
         Me.Close()
@@ -98,15 +98,15 @@ Public Class TCPServerSetupDialog
         If TextBoxServer.Text = String.Empty Then msg = "Bitte tragen Sie einen Server ein."
         If TextBoxPort.Text = String.Empty Then msg = "Bitte tragen Sie einen Port ein."
 
-        ' The port must be exactly four digits: "8999" passes, "80" and "65535" fail.
-        Dim pattern As New Regex("^[0-9][0-9][0-9][0-9]$")
-        If pattern.IsMatch(TextBoxPort.Text) = False Then msg = "Der angegebene Port ist ungültig."
+        ' The port must be one to five digits in the range 1 to 65535: "80", "8999" and "65535" pass.
+        Dim pattern As New Regex("^[0-9]{1,5}$")
+        If pattern.IsMatch(TextBoxPort.Text) = False OrElse CInt(TextBoxPort.Text) < 1 OrElse CInt(TextBoxPort.Text) > 65535 Then msg = "Der angegebene Port ist ungültig."
 
         ' Only input of digits and dots is checked as an IPv4 address; names containing letters
         ' skip this check.
         pattern = New Regex("^[0-9\.]+$")
         If pattern.IsMatch(TextBoxServer.Text) = True Then
-            pattern = New Regex("\b(25[0-5]|2[0-4][0-9]|[01]?[0-9][0-9]?)\.(25[0-5]|2[0-4][0-9]|[01]?[0-9][0-9]?)\.(25[0-5]|2[0-4][0-9]|[01]?[0-9][0-9]?)\.(25[0-5]|2[0-4][0-9]|[01]?[0-9][0-9]?)\b")
+            pattern = New Regex("^(25[0-5]|2[0-4][0-9]|[01]?[0-9][0-9]?)\.(25[0-5]|2[0-4][0-9]|[01]?[0-9][0-9]?)\.(25[0-5]|2[0-4][0-9]|[01]?[0-9][0-9]?)\.(25[0-5]|2[0-4][0-9]|[01]?[0-9][0-9]?)$")
             If pattern.IsMatch(TextBoxServer.Text) = False Then msg = "Die Server IP Adresse ist ungültig."
         End If
 
