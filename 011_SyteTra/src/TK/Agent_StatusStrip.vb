@@ -313,7 +313,11 @@ Public Class Agent_StatusStrip
             ' after the event, provided the property is writable.
             RaiseEvent ActivatingWithdraw(Cause, TK_Status.WithdrawText, Cancel)
             If Cancel = False Then
-                Call TK_Status.Activate_Withdraw(1, Cause)
+                ' 1 is used unless a NeedWithdrawInfo handler sets another value.
+                Dim MaxWithdrawTime_In_ms As Integer = 1
+                Dim WithdrawCauses = TK_Status.WithdrawCauses
+                RaiseEvent NeedWithdrawInfo(MaxWithdrawTime_In_ms, WithdrawCauses)
+                Call TK_Status.Activate_Withdraw(MaxWithdrawTime_In_ms, Cause)
             End If
         End If
     End Sub
