@@ -86,9 +86,10 @@ Public Class CCO_StatusStrip : Implements IDisposable
     ''' created or after it is closed are dropped.
     ''' </summary>
     Public Sub TK_CCO_ContactStateChanged(ByVal Sender As Object) Handles TK_CCO.ContactStateChanged
-        If _Form IsNot Nothing Then
-            If Form.Created Then
-                _Form.BeginInvoke(New DELEGATE_ContactStateChanged(AddressOf Invoke_ContactStateChanged), Sender)
+        Dim CurrentForm As Form = _Form
+        If CurrentForm IsNot Nothing Then
+            If CurrentForm.Created Then
+                CurrentForm.BeginInvoke(New DELEGATE_ContactStateChanged(AddressOf Invoke_ContactStateChanged), Sender)
             End If
         End If
     End Sub
@@ -160,9 +161,10 @@ Public Class CCO_StatusStrip : Implements IDisposable
     ''' TK_AgentStatus when it runs on the UI thread.
     ''' </summary>
     Private Sub TK_AgentStatus_InWithdraw(ByVal TimeOrOFF As Integer, ByVal WithdrawCause As I_WithdrawCause) Handles TK_AgentStatus.InWithdraw
-        If Form IsNot Nothing Then
-            If Form.Created Then
-                Form.BeginInvoke(New DELEGATE_InWithdraw(AddressOf INVOKE_InWithdraw), TimeOrOFF, WithdrawCause)
+        Dim CurrentForm As Form = Form
+        If CurrentForm IsNot Nothing Then
+            If CurrentForm.Created Then
+                CurrentForm.BeginInvoke(New DELEGATE_InWithdraw(AddressOf INVOKE_InWithdraw), TimeOrOFF, WithdrawCause)
             End If
         End If
     End Sub
