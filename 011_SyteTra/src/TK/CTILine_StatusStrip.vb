@@ -42,7 +42,7 @@ Public Class CTILine_StatusStrip
             TK_CTILine = value
 
             If MakeCallButton IsNot Nothing Then
-                If ShowTapiContextMenu Then
+                If ShowTapiContextMenu AndAlso TK_CTILine IsNot Nothing Then
                     If MakeCallButton.Owner IsNot Nothing Then MakeCallButton.Owner.ContextMenuStrip = TK_CTILine.CTI_ContextMenu
                 Else
                     If MakeCallButton.Owner IsNot Nothing Then MakeCallButton.Owner.ContextMenuStrip = Nothing
@@ -101,13 +101,13 @@ Public Class CTILine_StatusStrip
         Me.MakeCallPhoneNumberTextBox = MakeCallPhoneNumberTextBox
         Me.TK_CTILine = TK_CTILine
         If TK_CTILine IsNot Nothing And ShowTapiContextMenu Then
-            MakeCallButton.Owner.ContextMenuStrip = TK_CTILine.CTI_ContextMenu
+            If MakeCallButton IsNot Nothing Then MakeCallButton.Owner.ContextMenuStrip = TK_CTILine.CTI_ContextMenu
         Else
-            MakeCallButton.Owner.ContextMenuStrip = Nothing
+            If MakeCallButton IsNot Nothing Then MakeCallButton.Owner.ContextMenuStrip = Nothing
         End If
 
-        ' Queues the same refresh that a line state change would, with no sender.
-        TK_CTILine_LineStateChanged(Nothing)
+        ' Queues the same refresh that a line state change would, with the bound line as sender.
+        TK_CTILine_LineStateChanged(TK_CTILine)
     End Sub
 
     Public Event NeedMakeCallInformations(ByRef PhoneNumber As String, ByRef ProjectCode As String, ByRef CallingNumber As String, ByRef CallingAs As String, ByRef StartVoiceRecording As Boolean, ByRef RecordingSuffix As String)
@@ -293,7 +293,7 @@ Public Class CTILine_StatusStrip
                 If HoldButton IsNot Nothing Then HoldButton.Visible = False
                 If UnHoldButton IsNot Nothing Then UnHoldButton.Visible = False
                 If SwapHoldButton IsNot Nothing Then SwapHoldButton.Visible = False
-                If MakeCallPhoneNumber IsNot Nothing Then MakeCallButton.Text = ""
+                If MakeCallPhoneNumber IsNot Nothing Then MakeCallPhoneNumber.Text = ""
                 If DialPadButton IsNot Nothing Then DialPadButton.Visible = False
 
             End If
@@ -408,10 +408,11 @@ Public Class CTILine_StatusStrip
                         MakeCallButton.Image = TK_CTILine.MakeCallImageSmall
                     End If
 
-                    ' Already on the UI thread here, so the refresh is called directly instead of
-                    ' through BeginInvoke.
-                    Invoke_CallStateChanged(Sender, Nothing)
                 End If
+
+                ' Already on the UI thread here, so the refresh is called directly instead of
+                ' through BeginInvoke.
+                Invoke_CallStateChanged(Sender, Nothing)
             Else
                 ' Without a line, dialing and hang-up are disabled.
                 If MakeCallButton IsNot Nothing Then MakeCallButton.Enabled = False
