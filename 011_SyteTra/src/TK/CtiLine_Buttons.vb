@@ -70,6 +70,7 @@ Namespace TK
 
                 End If
             Catch ex As Exception
+                Logging.TraceError(ex)
             End Try
         End Sub
 
@@ -87,6 +88,7 @@ Namespace TK
             Try
                 TK_CTILine.TransferCall("", "")
             Catch ex As Exception
+                Logging.TraceError(ex)
             End Try
         End Sub
 
