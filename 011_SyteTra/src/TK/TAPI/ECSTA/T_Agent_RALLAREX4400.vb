@@ -445,7 +445,7 @@ Namespace TK.TAPI.ECSTA
             ' An agent still logged on is logged out first, so the log-in request starts from the
             ' no-agent state.
             If IsLoggoffPossible Then
-                LoggOut(AgentNumber, Password)
+                LoggOut("-1", "-1")
             End If
             Logging.TraceInformation(
                     String.Format("T_Agent_RALLAREX4400::LogIn - AgentNumber: {0}; ProcessingGroup: {1}; Password: {2}; ProACDDeviceNumber: {3}; Headset: {4}",
@@ -453,13 +453,13 @@ Namespace TK.TAPI.ECSTA
 
 
             ' The headset flag is sent as the state detail: 1 with a headset, 0 without.
-            SetAgentState(ECSTA.AGENTSTATE_REQUEST.LogIn, AgentNumber, GroupNumber, Password, ProACDDeviceNumber, HS)
+            Dim Result As Exception = SetAgentState(ECSTA.AGENTSTATE_REQUEST.LogIn, AgentNumber, GroupNumber, Password, ProACDDeviceNumber, HS)
 
             ' Queries the switch after the request and waits up to 500 ms, so the new state can be
             ' in place before returning.
             RefreshStatus()
             WaitForGetAgentStatusIsConfirmed()
-            Return Nothing
+            Return Result
         End Function
 
         Public Function LoggOut(ByVal AgentNumber As String, ByVal Password As String) As System.Exception Implements I_AgentStatus.LoggOut
@@ -472,10 +472,10 @@ Namespace TK.TAPI.ECSTA
             End If
             Logging.TraceInformation(String.Format("T_Agent_RALLAREX4400::LoggOut - AgentNumber: {0}; Password: {1}", AgentNumber, "****"))
 
-            SetAgentState(ECSTA.AGENTSTATE_REQUEST.LogOut, AgentNumber, "", Password, "", -1)
+            Dim Result As Exception = SetAgentState(ECSTA.AGENTSTATE_REQUEST.LogOut, AgentNumber, "", Password, "", -1)
             RefreshStatus()
             WaitForGetAgentStatusIsConfirmed()
-            Return Nothing
+            Return Result
         End Function
 #End Region
 
