@@ -531,8 +531,8 @@ Module HelpFunctions
     ''' Writes Text into Buffer starting at index PrefOffset + 1 and sets Offset and Size so that
     ''' ExractString can find it again. For example, with PrefOffset 10 and header 180, Offset
     ''' becomes 191, ExractString starts at Mid position 12, and that is Buffer(11). When Buffer is
-    ''' Nothing, a 2048-character buffer is created first. Size is the text length with no
-    ''' terminator counted. The return value is the same length.
+    ''' Nothing, a 2048-character buffer is created first. Size is the text length plus one for the
+    ''' null terminator written after it. The return value is the text length.
     ''' </summary>
     Public Function InsertString(ByVal PrefOffset As Integer, ByVal Text As String, ByRef Offset As Integer, ByRef Size As Integer, ByRef Buffer As Char(), ByVal HEADERLENGTH As Integer) As Integer
         If Buffer Is Nothing Then
@@ -542,7 +542,8 @@ Module HelpFunctions
         For iLetter = 0 To Text.Length - 1
             Buffer(PrefOffset + iLetter + 1) = Text.Chars(iLetter)
         Next
-        Size = Text.Length
+        Buffer(PrefOffset + Text.Length + 1) = ChrW(0)
+        Size = Text.Length + 1
         Return Text.Length
 
     End Function
