@@ -1020,8 +1020,8 @@ Namespace TK.TAPI
         ''' LINEANSWERMODE_HOLD.	</value>
         Public ReadOnly Property AddressMode() As Integer
             Get
-                ' Reads dwAnswerMode. AddressCaps compares this value with zero before it
-                ' enumerates addresses.
+                ' Reads dwAnswerMode. AddressCaps compares NumAddresses, not this value, with
+                ' zero before it enumerates addresses.
                 Return Me.LineDevCaps.dwAnswerMode
 
             End Get
@@ -1445,9 +1445,9 @@ Namespace TK.TAPI
                 ' have run first.
                 If Me._AddressCaps Is Nothing Then
                     Me._AddressCaps = New List(Of Line_AddressCaps)
-                    ' This branch tests AddressMode, which reads dwAnswerMode. When that value is
-                    ' zero the list stays empty, whatever NumAddresses reports.
-                    If Me.AddressMode = 0 Then
+                    ' This branch tests NumAddresses. When that value is zero the list stays
+                    ' empty.
+                    If Me.NumAddresses = 0 Then
 
                     Else
                         ' Address IDs run from 0 to NumAddresses - 1. For example, NumAddresses 3
@@ -1458,8 +1458,9 @@ Namespace TK.TAPI
                             ' Each entry negotiates the API version for itself with the same
                             ' LineApp and DeviceID, then reads address i. This means one TAPI
                             ' negotiation and one caps call per address on the first read.
-                            LineAddr.Refresh(Me.LineApp, Me.DeviceID, i)
-                            Me._AddressCaps.Add(LineAddr)
+                            If LineAddr.Refresh(Me.LineApp, Me.DeviceID, i) Is Nothing Then
+                                Me._AddressCaps.Add(LineAddr)
+                            End If
                         Next
                     End If
                 End If
