@@ -85,7 +85,7 @@ Namespace TK.TAPI
             MONITORDIGITS = &H1000
             MONITORMEDIA = &H2000
             MONITORTONES = &H4000
-            PARK = &HFFFF8000
+            PARK = &H8000
             PREPAREADDCONF = &H10000
             REDIRECT = &H20000
             REMOVEFROMCONF = &H40000
@@ -118,7 +118,7 @@ Namespace TK.TAPI
             NUMOWNERDECR = &H1000
             NUMMONITORS = &H2000
             TRUNK = &H4000
-            CALLERID = &HFFFF8000
+            CALLERID = &H8000
             CALLEDID = &H10000
             CONNECTEDID = &H20000
             REDIRECTIONID = &H40000
@@ -210,7 +210,7 @@ Namespace TK.TAPI
             ONHOLDPENDCONF = &H1000
             ONHOLDPENDTRANSFER = &H2000
             DISCONNECTED = &H4000
-            UNKNOWN = &HFFFF8000
+            UNKNOWN = &H8000
         End Enum
 
         ''' <summary>
@@ -323,7 +323,7 @@ Namespace TK.TAPI
 
             BUSYNAINTERNAL = &H2000
             BUSYNAEXTERNAL = &H4000
-            BUSYNASPECIFIC = &HFFFF8000
+            BUSYNASPECIFIC = &H8000
             UNKNOWN = &H10000
             UNAVAIL = &H20000
         End Enum
