@@ -30,8 +30,9 @@ Public Class WithdrawCause
     ''' </summary>
     Public Property ProjektID As Integer Implements I_WithdrawCause.ProjektID
         Get
-            ' The project ID is stored as text. Assign ProjektID before reading it, because the
-            ' text starts empty and CInt accepts only numeric text.
+            ' The project ID is stored as text. The text starts empty, so an unassigned
+            ' project ID reads as 0.
+            If _ProjektID = "" Then Return 0
             Return CInt(_ProjektID)
         End Get
         Set(ByVal Value As Integer)
