@@ -466,7 +466,7 @@ Public Class TS_Browser
         End If
     End Sub
     Private Sub btnFileOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFileOpen.Click
-        Dim dlgFile As New OpenFileDialog
+        Using dlgFile As New OpenFileDialog
         With dlgFile
             .Title = "Öffnen"
             .Filter = "Alle (*.*)|*.*"
@@ -476,6 +476,7 @@ Public Class TS_Browser
             If Len(.FileName) = 0 Then Exit Sub
             URI = .FileName
         End With
+        End Using
     End Sub
 #End Region
 
@@ -524,7 +525,11 @@ Public Class TS_Browser
         Dim scheme As String = WebBrowser1.Url.Scheme
         cboURI.Text = WebBrowser1.Url.OriginalString
         Dim tmp As String = cboZoom.Text
-        Me.Zoom = tmp.Substring(0, tmp.Length - 1)
+        Try
+            Me.Zoom = tmp.Substring(0, tmp.Length - 1)
+        Catch ex As Exception
+            Me.Zoom = _Zoom
+        End Try
         ' The view style is only applied to local file addresses, using the checked drop-down
         ' item.
         If scheme = "file" Then
