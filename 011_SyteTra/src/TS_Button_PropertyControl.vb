@@ -5,6 +5,7 @@ Imports SyteTra.Code
 Public Class TS_Button_PropertyControl
 
     Private _Button As TS_Button
+    Private _Loading As Boolean
 
     Public Property SelectetObject As TS_Button
         Get
@@ -12,6 +13,7 @@ Public Class TS_Button_PropertyControl
         End Get
         Set(ByVal value As TS_Button)
             ' value must not be Nothing, because the font and colour reads below dereference it.
+            _Loading = True
             _Button = value
             pic_ForeColor.BackColor = _Button.ForeColor
             TextBox1.Text = _Button.Font.Name
@@ -24,6 +26,7 @@ Public Class TS_Button_PropertyControl
             Next
             TS_ButtonBindingSource.DataSource = value
             TS_ButtonBindingSource.ResetBindings(False)
+            _Loading = False
         End Set
     End Property
 
@@ -80,7 +83,7 @@ Public Class TS_Button_PropertyControl
     Private Sub icbo_Action_SelectedValueChanged(sender As Object, e As EventArgs) Handles icbo_Action.SelectedValueChanged
         _Button.Functionname = icbo_Action.Text
         ' Picking an action overwrites any typed caption with the action's name.
-        _Button.Text = _Button.Functionname
+        If Not _Loading Then _Button.Text = _Button.Functionname
     End Sub
 
 End Class
