@@ -196,10 +196,11 @@ Public Class TS_ComboBox
                       bounds.Width - imageSize.Width - 3,
                       bounds.Height)
 
-                Dim DrawString As New StringFormat()
-                DrawString.LineAlignment = StringAlignment.Center
+                Using DrawString As New StringFormat(), textBrush As New SolidBrush(e.ForeColor)
+                    DrawString.LineAlignment = StringAlignment.Center
 
-                e.Graphics.DrawString(Wert, e.Font, New SolidBrush(e.ForeColor), text_rectangle, DrawString)
+                    e.Graphics.DrawString(Wert, e.Font, textBrush, text_rectangle, DrawString)
+                End Using
 
             End If
         Else
