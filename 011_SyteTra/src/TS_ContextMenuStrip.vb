@@ -37,12 +37,12 @@ Public Class TS_ContextMenuStrip
                         If (Not (.Dock = TS_DockedForm.DockStyle.FLOAT)) Then
 
                             ' Flips to the other side of the point when it would run past the
-                            ' primary screen: screen width 1920, x 1800, width 200 gives x 1600.
-                            If (x + width > My.Computer.Screen.Bounds.Width) Then
+                            ' screen holding it: screen width 1920, x 1800, width 200 gives x 1600.
+                            If (x + width > System.Windows.Forms.Screen.FromPoint(New System.Drawing.Point(x, y)).Bounds.Right) Then
                                 x = x - width
                             End If
 
-                            If (y + height > My.Computer.Screen.Bounds.Height) Then
+                            If (y + height > System.Windows.Forms.Screen.FromPoint(New System.Drawing.Point(x, y)).Bounds.Bottom) Then
                                 y = y - height
                             End If
 
@@ -89,6 +89,7 @@ Public Class TS_ContextMenuStrip
     End Sub
 
     Sub New(container As System.ComponentModel.IContainer)
+        MyBase.New(container)
 
     End Sub
 
