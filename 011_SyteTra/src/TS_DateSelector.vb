@@ -50,7 +50,7 @@ Public Class TS_DateSelector
 
             Me.Time_DateTimePicker.Value = CDate(CStr(DateAndTime.Today) & " 23:59:59")
         End If
-        Me.Type_ComboBox.DataSource = Types
+        Me.Type_ComboBox.DataSource = New List(Of DateSelector)(Types)
         Me.Type_ComboBox.DisplayMember = "Name"
         Me.Type_ComboBox.ValueMember = "Value"
 
