@@ -126,8 +126,8 @@ Partial Public Class TS_DateTimePicker
                                     If RowView IsNot Nothing Then
                                         Dim Val As Object = RowView.Row(b.BindingMemberInfo.BindingField)
                                         If IsDBNull(Val) And Checked = True Then
-                                            If RowView.Row.rowstate <> DataRowState.Detached Then
-                                                ' A detached row has no Original version, so reading
+                                            If RowView.Row.HasVersion(DataRowVersion.Original) Then
+                                                ' A detached or added row has no Original version, so reading
                                                 ' it would throw. That case takes the default in the
                                                 ' Else branch instead.
                                                 If Not IsDBNull(RowView.Row(b.BindingMemberInfo.BindingField, DataRowVersion.Original)) Then
