@@ -443,7 +443,7 @@ Public Class TS_Dialog_Form
             Dim nextpage As TabPage = WIZ_GetNextPage(Wiz_Control.SelectedTab, (Wiz_Control.TabPages(tabind + 1)), Forward)
             ' Hidden pages are skipped in tab order, starting from the page WIZ_GetNextPage
             ' returned. The default WIZ_HidePage returns False.
-            While WIZ_HidePage(nextpage) = True
+            While WIZ_HidePage(nextpage) = True AndAlso Wiz_Control.TabPages.IndexOf(nextpage) < Wiz_Control.TabPages.Count - 1
                 nextpage = Wiz_Control.TabPages(Wiz_Control.TabPages.IndexOf(nextpage) + 1)
             End While
             ' Forward is ByRef in WIZ_GetNextPage; an override that sets it False keeps the next
@@ -462,8 +462,8 @@ Public Class TS_Dialog_Form
         If Wiz_Handled_Pages(lastTabindex).Equals(Wiz_Control.SelectedTab) Then
             ' The current page is removed first, so the entry before it becomes the target;
             ' GoToPage will not add it again because it is now last.
-            Wiz_Handled_Pages.RemoveAt(lastTabindex)
-            If lastTabindex >= 0 Then
+            If lastTabindex > 0 Then
+                Wiz_Handled_Pages.RemoveAt(lastTabindex)
                 GoToPage(Wiz_Handled_Pages(lastTabindex - 1), True)
             End If
         Else
