@@ -293,9 +293,9 @@ Public Class TS_DockedForm
 
     Private Declare Function GetAsyncKeyState Lib "user32" Alias "GetAsyncKeyState" (ByVal vKey As Integer) As Short
 
-    Private Declare Function ScreenToClient Lib "user32" Alias "ScreenToClient" (ByVal hwnd As Integer, ByRef lpPoint As POINTS) As Integer
+    Private Declare Function ScreenToClient Lib "user32" Alias "ScreenToClient" (ByVal hwnd As Integer, ByRef lpPoint As Point) As Integer
 
-    Private Declare Function ClientToScreen Lib "user32" Alias "ClientToScreen" (ByVal hwnd As Integer, ByRef lpPoint As POINTS) As Integer
+    Private Declare Function ClientToScreen Lib "user32" Alias "ClientToScreen" (ByVal hwnd As Integer, ByRef lpPoint As Point) As Integer
 
     Private Declare Function GetClientRect Lib "user32" Alias "GetClientRect" (ByVal hwnd As Integer, ByRef lpRect As RECT) As Integer
 #End Region
@@ -475,7 +475,7 @@ Public Class TS_DockedForm
                 Case Else
                     ' lParam -1 claims the auto-hide slot on this edge. A result of 0 means the
                     ' shell refused, so auto-hide is switched off and the user is told.
-                    If (Me.AutoHide And Me.AppBarMessage3(TAppBarMessage.abmSetAutoHideBar, Me.Edge, -1) = 0) Then
+                    If (Me.AutoHide AndAlso Me.AppBarMessage3(TAppBarMessage.abmSetAutoHideBar, Me.Edge, -1) = 0) Then
                         Me.FABS.bAutoHide = False
                         Me.OnAppBarForcedToDocked()
                     End If
@@ -863,7 +863,9 @@ Public Class TS_DockedForm
                 Me.ShowHiddenAppBar(True)
                 ' Shown and made topmost without activation, so focus is not taken.
                 WinAPI.User32.ShowWindow(Me.Handle, WinAPI.User32.ShowWindowCommands.ShowNA)
-                SetWindowPos(Me.Handle, HWND_TOPMOST, 0, 0, 0, 0, SetPosFlags.SWP_NOSIZE Or SetPosFlags.SWP_NOMOVE Or SWP_NOACTIVATE)
+                If Me.AutoHide OrElse Me.AlwaysOnTop Then
+                    SetWindowPos(Me.Handle, HWND_TOPMOST, 0, 0, 0, 0, SetPosFlags.SWP_NOSIZE Or SetPosFlags.SWP_NOMOVE Or SWP_NOACTIVATE)
+                End If
             End If
         Else
             If _AutoHideIsVisible Then
@@ -916,8 +918,8 @@ Public Class TS_DockedForm
         Dim pt As POINTS
         Dim nVirtKey As Integer = VK_LBUTTON
         ' lParam packs the screen X in the low word and Y in the high word.
-        Dim xPos As Short = CType(lParam And &H7FFF, Short)
-        Dim yPos As Short = CType((lParam And &H7FFF0000) \ &H10000, Short)
+        Dim xPos As Short = CShort((lParam << 16) >> 16)
+        Dim yPos As Short = CShort(lParam >> 16)
 
         ' With swapped mouse buttons, the physical primary button is VK_RBUTTON. The high bit of
         ' GetAsyncKeyState means the key is down now.
@@ -927,9 +929,10 @@ Public Class TS_DockedForm
 
         bMouseIsDown = (GetAsyncKeyState(nVirtKey) And &H8000) <> 0
 
-        pt.X = xPos
-        pt.Y = yPos
-        ScreenToClient(Me.Handle, pt)
+        Dim ptWin As New Point(xPos, yPos)
+        ScreenToClient(Me.Handle, ptWin)
+        pt.X = CShort(ptWin.X)
+        pt.Y = CShort(ptWin.Y)
 
         ' A press on the client area where ControlAtPos reports no control becomes HTCAPTION, so
         ' the bar can be dragged from anywhere.
@@ -1006,16 +1009,14 @@ Public Class TS_DockedForm
                 ' The client rectangle is converted to screen coordinates to compare it with the
                 ' cursor position.
                 GetClientRect(Me.Handle, rcClient)
-                pt.X = CShort(rcClient.Left)
-                pt.Y = CShort(rcClient.Top)
-                ClientToScreen(Me.Handle, pt)
-                rcClient.Left = pt.X
-                rcClient.Top = pt.Y
-                pt.X = CShort(rcClient.Right)
-                pt.Y = CShort(rcClient.Bottom)
-                ClientToScreen(Me.Handle, pt)
-                rcClient.Right = pt.X
-                rcClient.Bottom = pt.Y
+                ptWin = New Point(rcClient.Left, rcClient.Top)
+                ClientToScreen(Me.Handle, ptWin)
+                rcClient.Left = ptWin.X
+                rcClient.Top = ptWin.Y
+                ptWin = New Point(rcClient.Right, rcClient.Bottom)
+                ClientToScreen(Me.Handle, ptWin)
+                rcClient.Right = ptWin.X
+                rcClient.Bottom = ptWin.Y
 
                 htResult = HITTEST.HTBORDER
                 Select Case Edge
@@ -1314,6 +1315,12 @@ Public Class TS_DockedForm
     Private Function OnSizing(ByVal wParam As Integer, ByVal lParam As IntPtr) As Object
         Dim rc As RECT
         On Error Resume Next
+        Dim lppoint(3) As Integer
+        Runtime.InteropServices.Marshal.Copy(lParam, lppoint, 0, 4)
+        rc.Left = lppoint(0)
+        rc.Top = lppoint(1)
+        rc.Right = lppoint(2)
+        rc.Bottom = lppoint(3)
         Dim rcMin As RECT
         rcMin.Left = 0
         rcMin.Top = 0
@@ -1364,6 +1371,12 @@ Public Class TS_DockedForm
                 rc.Top = rc.Bottom - dwMinDockedHeight
                 rc.Right = rc.Left + dwMinDockedWidth
         End Select
+
+        lppoint(0) = rc.Left
+        lppoint(1) = rc.Top
+        lppoint(2) = rc.Right
+        lppoint(3) = rc.Bottom
+        Runtime.InteropServices.Marshal.Copy(lppoint, 0, lParam, 4)
 
         Return 0
     End Function
