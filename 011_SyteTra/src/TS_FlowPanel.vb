@@ -55,8 +55,8 @@ Public Class TS_FlowPanel
         ' Handlers are removed before the children are disposed, so the registered list no longer
         ' refers to them.
         RemoveHandlers()
-        For Each ctr As Control In Me.Controls
-            ctr.Dispose()
+        For i As Integer = Me.Controls.Count - 1 To 0 Step -1
+            Me.Controls(i).Dispose()
         Next
         Me.Controls.Clear()
     End Sub
@@ -112,6 +112,7 @@ Public Class TS_FlowPanel
         MyBase.OnDragDrop(drgevent)
         Dim g As Graphics = Me.CreateGraphics
         g.Clear(Color.White)
+        g.Dispose()
         Dim SourceItem As Control
         If drgevent.Data.GetDataPresent(GetType(DragItemData).ToString()) Then
             Dim databack As DragItemData = CType(drgevent.Data.GetData(GetType(DragItemData)), DragItemData)
@@ -130,6 +131,7 @@ Public Class TS_FlowPanel
         ' Nothing is highlighted unless the effect allows Move or Copy.
         If (drgevent.Effect And (DragDropEffects.Move Or DragDropEffects.Copy)) = 0 Then Return
         g = Me.CreateGraphics
+        Try
         g.Clear(Color.White)
         If AllowReorder Then
             Dim nearestItem As Control = FindDragedControl(drgevent)
@@ -138,10 +140,15 @@ Public Class TS_FlowPanel
             ' OnPaint, so the next paint erases it.
             g.FillRectangle(Brushes.Red, nearestItem.Left - 2, nearestItem.Top - 10, nearestItem.Width + 4, 20)
         End If
+        Finally
+            g.Dispose()
+        End Try
     End Sub
     Protected Overrides Sub OnDragLeave(ByVal e As EventArgs)
+        MyBase.OnDragLeave(e)
         Dim g As Graphics = Me.CreateGraphics()
         g.Clear(Color.White)
+        g.Dispose()
     End Sub
     Private Function FindDragedControl(ByVal drgevent As DragEventArgs) As Object
         ' Drag event coordinates are in screen space. Subtracting the client origin's screen
