@@ -154,8 +154,8 @@ Public Class TS_GroupPanel
                     Size_Button.Left = Width - (Size_Button.Width + Me.Padding.Right)
                     Size_Button.Top = Me.Padding.Left
                     Me.Controls.Add(Size_Button)
-                    ' Reassigning applies the icon for the current state.
-                    Me.Collapsed = Collapsed
+                    ' Applies the icon for the current state.
+                    Size_Button.Image = If(_Collapsed, My.Resources.Icon_16x16_Expand, My.Resources.Icon_16x16_Reduce)
                 End If
                 Size_Button.Visible = True
             Else
@@ -214,7 +214,9 @@ Public Class TS_GroupPanel
             Dim topRect As Rectangle = New Rectangle(Me.DisplayRectangle.X - Me.Padding.Left + BorderWidth, Me.DisplayRectangle.Y - Me.Padding.Top + BorderWidth, Me.DisplayRectangle.Width + Me.Padding.Left + Me.Padding.Right - 2 * Me.BorderWidth, Me.Padding.Top)
             ' The content area is white whatever BackColor is.
             e.Graphics.FillRectangle(Brushes.White, Me.DisplayRectangle)
-            e.Graphics.FillRectangle(New Drawing2D.LinearGradientBrush(topRect, _HeaderColorLeft, _HeaderColorRight, Drawing2D.LinearGradientMode.ForwardDiagonal), topRect)
+            Using headerBrush As New Drawing2D.LinearGradientBrush(topRect, _HeaderColorLeft, _HeaderColorRight, Drawing2D.LinearGradientMode.ForwardDiagonal)
+                e.Graphics.FillRectangle(headerBrush, topRect)
+            End Using
 
             Dim textrect As Rectangle
             Dim textoffsetX As Integer
@@ -223,20 +225,25 @@ Public Class TS_GroupPanel
                 ' the image.
                 e.Graphics.DrawImage(_Image, (Me.Padding.Left + 2), CInt((Me.Padding.Top - Me.Padding.Left - _Image.Height) / 2) + Me.Padding.Left)
                 textoffsetX = Me.BorderWidth + _Image.Width + 2
-                textrect = New Rectangle(textoffsetX, Me.DisplayRectangle.Y + Me.Padding.Left, Me.Width - (Me.Padding.Left + Me.Padding.Right + 2), Me.Padding.Top - Me.Padding.Left)
+                textrect = New Rectangle(textoffsetX, Me.Padding.Left, Me.Width - (Me.Padding.Left + Me.Padding.Right + 2), Me.Padding.Top - Me.Padding.Left)
             Else
                 textrect = New Rectangle(topRect.X, topRect.Y, topRect.Width, topRect.Height)
             End If
 
-            Dim stringformat As New StringFormat(StringFormatFlags.NoWrap)
-            stringformat.LineAlignment = StringAlignment.Center
-            e.Graphics.DrawString(_Text, _HeadFont, New SolidBrush(_HeadForeColor), textrect, stringformat)
+            Using stringformat As New StringFormat(StringFormatFlags.NoWrap)
+                stringformat.LineAlignment = StringAlignment.Center
+                Using textBrush As New SolidBrush(_HeadForeColor)
+                    e.Graphics.DrawString(_Text, _HeadFont, textBrush, textrect, stringformat)
+                End Using
+            End Using
             If BorderStyle = BorderStyles.Single Then
-                Dim rect As Rectangle = New Rectangle(Me.DisplayRectangle.X - Me.Padding.Left + 2 * BorderWidth, Me.DisplayRectangle.Y - Me.Padding.Top + 2 * BorderWidth, Me.DisplayRectangle.Width + Me.Padding.Left + Me.Padding.Right - 4 * BorderWidth, Me.DisplayRectangle.Height + Me.Padding.Top - BorderWidth)
+                Dim rect As Rectangle = New Rectangle(Me.DisplayRectangle.X - Me.Padding.Left + 2 * BorderWidth, Me.DisplayRectangle.Y - Me.Padding.Top + 2 * BorderWidth, Me.DisplayRectangle.Width + Me.Padding.Left + Me.Padding.Right - 4 * BorderWidth, Me.DisplayRectangle.Height + Me.Padding.Top + Me.Padding.Bottom - 4 * BorderWidth)
                 ' The pen is centred on the rectangle, so half of BorderWidth lies outside it.
                 rect.Inflate(BorderWidth, BorderWidth)
 
-                e.Graphics.DrawRectangle(New Pen(SystemColors.ActiveCaption, BorderWidth), rect)
+                Using borderPen As New Pen(SystemColors.ActiveCaption, BorderWidth)
+                    e.Graphics.DrawRectangle(borderPen, rect)
+                End Using
             End If
         Catch ex As Exception
         End Try
