@@ -99,7 +99,9 @@ Public Class TS_HeaderPanel
             End If
             Try
                 If grafx IsNot Nothing Then grafx.Dispose()
-                grafx = context.Allocate(Me.CreateGraphics(), New Rectangle(0, 0, MaxWidth, MaxHeight))
+                Using g As Graphics = Me.CreateGraphics()
+                    grafx = context.Allocate(g, New Rectangle(0, 0, MaxWidth, MaxHeight))
+                End Using
             Catch ex As Exception
                 Logging.TraceError(ex)
                 ' Zero sizes make the next call try again.
