@@ -97,7 +97,9 @@ Public Class TS_HeaderPanel2 : Inherits Panel
 
                 If grafx IsNot Nothing Then grafx.Dispose()
 
-                grafx = context.Allocate(MyBase.CreateGraphics, New Rectangle(0, 0, MaxWidth, MaxHeight))
+                Using g As Graphics = MyBase.CreateGraphics
+                    grafx = context.Allocate(g, New Rectangle(0, 0, MaxWidth, MaxHeight))
+                End Using
 
             Catch ex As Exception
                 Logging.TraceError(ex)
@@ -141,7 +143,8 @@ Public Class TS_HeaderPanel2 : Inherits Panel
         Dim p33 As New Point(NearBottomLine, 0)
 
 
-        Dim bounds As Rectangle = Me.Bounds
+        Dim area As New Rectangle(0, 0, Me.Width, Me.Height)
+        Dim bounds As Rectangle = area
         bounds.Inflate(-2, -2)
 
         Dim gp As New GraphicsPath
@@ -159,34 +162,36 @@ Public Class TS_HeaderPanel2 : Inherits Panel
             Graphics.DrawImage(_LogoImage, New Rectangle(MyBase.Width - _LogoRightOffset, CInt((MyBase.Height - 64) / 2), 64, 64))
         End If
 
-        Graphics.FillRectangle( _
-                 New LinearGradientBrush( _
-                     Me.Bounds, _
+        Dim brush1 As New LinearGradientBrush( _
+                     area, _
                      Color.FromArgb(200, 64, 64, 64), _
-                     Color.FromArgb(150, 65, 65, 65), LinearGradientMode.Vertical), _
-                     bounds)
+                     Color.FromArgb(150, 65, 65, 65), LinearGradientMode.Vertical)
+        Graphics.FillRectangle(brush1, bounds)
+        brush1.Dispose()
 
 
-        Graphics.FillRectangle( _
-                 New LinearGradientBrush( _
-                     Me.Bounds, _
+        Dim brush2 As New LinearGradientBrush( _
+                     area, _
                      Color.FromArgb(0, 0, 0, 0), _
-                     Color.FromArgb(80, 0, 0, 0), LinearGradientMode.Horizontal), _
-                     bounds)
+                     Color.FromArgb(80, 0, 0, 0), LinearGradientMode.Horizontal)
+        Graphics.FillRectangle(brush2, bounds)
+        brush2.Dispose()
 
-        Graphics.FillPolygon( _
-                 New LinearGradientBrush( _
-                     Me.Bounds, _
+        Dim brush3 As New LinearGradientBrush( _
+                     area, _
                      Color.FromArgb(250, 50, 50, 50), _
-                     Color.FromArgb(0, 0, 0, 0), LinearGradientMode.ForwardDiagonal), _
-                                New Point() {p20, p21, p22, p31, p32, p33})
+                     Color.FromArgb(0, 0, 0, 0), LinearGradientMode.ForwardDiagonal)
+        Graphics.FillPolygon(brush3, New Point() {p20, p21, p22, p31, p32, p33})
+        brush3.Dispose()
 
-        Graphics.FillPolygon( _
-         New LinearGradientBrush( _
-             Me.Bounds, _
+        Dim brush4 As New LinearGradientBrush( _
+             area, _
              Color.FromArgb(240, 0, 0, 0), _
-             Color.FromArgb(60, 120, 120, 120), LinearGradientMode.Vertical), _
-                                New Point() {p10, p11, p12, p13, p14, p15})
+             Color.FromArgb(60, 120, 120, 120), LinearGradientMode.Vertical)
+        Graphics.FillPolygon(brush4, New Point() {p10, p11, p12, p13, p14, p15})
+        brush4.Dispose()
+
+        gp.Dispose()
 
     End Sub
 
