@@ -59,6 +59,7 @@ Public Class Mapping
                 For Each h As MapItem In m_list
                     h.Parent = Me
                 Next
+                RaiseEvent ListChanged(Me, New System.ComponentModel.ListChangedEventArgs(System.ComponentModel.ListChangedType.Reset, -1))
             End If
         Catch ex As Exception
 
@@ -123,12 +124,13 @@ Public Class Mapping
         e.Parent = Me
         m_list.Add(e)
         RaiseEvent ListChanged(Me, New System.ComponentModel.ListChangedEventArgs(System.ComponentModel.ListChangedType.ItemAdded, m_list.Count - 1))
+        Return m_list.Count - 1
     End Function
 
     Public Sub Clear() Implements System.Collections.IList.Clear
         m_list.Clear()
-        ' Passes -1 because no single index describes a cleared list.
-        RaiseEvent ListChanged(Me, New System.ComponentModel.ListChangedEventArgs(System.ComponentModel.ListChangedType.ItemDeleted, -1))
+        ' Raises Reset because no single index describes a cleared list.
+        RaiseEvent ListChanged(Me, New System.ComponentModel.ListChangedEventArgs(System.ComponentModel.ListChangedType.Reset, -1))
     End Sub
 
     Public Function Contains(ByVal value As Object) As Boolean Implements System.Collections.IList.Contains
@@ -140,6 +142,7 @@ Public Class Mapping
     End Function
 
     Public Sub Insert(ByVal index As Integer, ByVal value As Object) Implements System.Collections.IList.Insert
+        CType(value, MapItem).Parent = Me
         m_list.Insert(index, value)
         RaiseEvent ListChanged(Me, New System.ComponentModel.ListChangedEventArgs(System.ComponentModel.ListChangedType.ItemAdded, index))
     End Sub
@@ -161,15 +164,16 @@ Public Class Mapping
             Return m_list.Item(index)
         End Get
         Set(ByVal value As Object)
+            CType(value, MapItem).Parent = Me
             m_list.Item(index) = value
             RaiseEvent ListChanged(Me, New System.ComponentModel.ListChangedEventArgs(System.ComponentModel.ListChangedType.ItemChanged, index))
         End Set
     End Property
 
     Public Sub Remove(ByVal value As Object) Implements System.Collections.IList.Remove
-        m_list.Remove(value)
-        ' The position of the removed item is not determined, so -1 is passed.
-        RaiseEvent ListChanged(Me, New System.ComponentModel.ListChangedEventArgs(System.ComponentModel.ListChangedType.ItemDeleted, -1))
+        ' The position of the item is looked up so the ItemDeleted event carries its index.
+        Dim index As Integer = m_list.IndexOf(value)
+        If index >= 0 Then RemoveAt(index)
     End Sub
 
     Public Sub RemoveAt(ByVal index As Integer) Implements System.Collections.IList.RemoveAt
