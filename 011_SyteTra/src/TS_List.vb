@@ -59,9 +59,9 @@ Public Class TS_List(Of T)
 
     Public Shadows Sub Add(ByVal item As T)
         If Me.EnableListLimit = True Then
-            ' Blocks when Count equals the limit. With a limit of 3 and 3 items, a fourth is
+            ' Blocks when Count reaches or exceeds the limit. With a limit of 3 and 3 items, a fourth is
             ' refused.
-            If Me.Count = _ListLimit Then
+            If Me.Count >= _ListLimit Then
                 RaiseEvent ListLimit_Exceeded(Me, New AnzahlEventArgs(Me.Count))
                 Exit Sub
             End If
@@ -97,7 +97,7 @@ Public Class TS_List(Of T)
 
     Public Shadows Sub AddRange(collection As IEnumerable(Of T))
         If Me.EnableListLimit = True Then
-            If Me.Count + DirectCast(collection, ICollection(Of T)).Count >= _ListLimit Then
+            If Me.Count + DirectCast(collection, ICollection(Of T)).Count > _ListLimit Then
                 RaiseEvent ListLimit_Exceeded(Me, New AnzahlEventArgs(Me.Count))
                 Exit Sub
             End If
