@@ -446,7 +446,9 @@ Public Class TS_ListSelector
                 If e.Item.Selected = False Then
                     e.Graphics.FillRectangle(Brushes.White, e.Bounds)
                 Else
-                    e.Graphics.FillRectangle(New SolidBrush(Color.LightGray), Rectangle.FromLTRB(e.Bounds.Left + 16, e.Bounds.Top, e.Bounds.Right, e.Bounds.Bottom))
+                    Using B As New SolidBrush(Color.LightGray)
+                        e.Graphics.FillRectangle(B, Rectangle.FromLTRB(e.Bounds.Left + 16, e.Bounds.Top, e.Bounds.Right, e.Bounds.Bottom))
+                    End Using
                 End If
             End If
         Catch ex As Exception
@@ -466,7 +468,7 @@ Public Class TS_ListSelector
                     ForeColor = e.Item.ForeColor
                 End If
                 Dim fnt As Font = e.Item.Font
-                Dim StrFormat = New StringFormat(StringFormatFlags.NoWrap)
+                Using StrFormat As New StringFormat(StringFormatFlags.NoWrap)
                 Dim TxtFlags As TextFormatFlags = TextFormatFlags.EndEllipsis
                 Dim O As Tree.I_TreeNodeBindable = CType(e.Item.Tag, Tree.I_TreeNodeBindable)
                 If e.ColumnIndex = 0 Then
@@ -478,14 +480,16 @@ Public Class TS_ListSelector
                         Else
                             If O.Image1 IsNot Nothing Then
                                 e.Graphics.DrawImage(O.Image1, e.Bounds.Location.X, e.Bounds.Location.Y, 16, 16)
-                            Else
+                            ElseIf ImageList.Images(e.Item.ImageKey) IsNot Nothing Then
                                 e.Graphics.DrawImage(ImageList.Images(e.Item.ImageKey), e.Bounds.Location)
                             End If
                             If O.Image2 IsNot Nothing Then
                                 e.Graphics.DrawImage(O.Image2, e.Bounds.Location)
                             End If
                         End If
-                        e.Graphics.DrawString(e.Item.Text, e.Item.Font, New SolidBrush(ForeColor), Rectangle.FromLTRB(e.Bounds.Left + 16, e.Bounds.Top, e.Bounds.Right, e.Bounds.Bottom), StrFormat)
+                        Using B As New SolidBrush(ForeColor)
+                            e.Graphics.DrawString(e.Item.Text, e.Item.Font, B, Rectangle.FromLTRB(e.Bounds.Left + 16, e.Bounds.Top, e.Bounds.Right, e.Bounds.Bottom), StrFormat)
+                        End Using
                     Catch ex As Exception
                     End Try
                 Else
@@ -512,11 +516,12 @@ Public Class TS_ListSelector
                         End If
                     End If
                     Try
-                        e.Graphics.DrawString(strText, e.Item.Font, New SolidBrush(Color.Black), CType(e.Bounds, RectangleF), StrFormat)
+                        e.Graphics.DrawString(strText, e.Item.Font, Brushes.Black, CType(e.Bounds, RectangleF), StrFormat)
                     Catch ex As Exception
                     End Try
                 End If
                 O = Nothing
+                End Using
             Else
                 e.DrawDefault = True
             End If
@@ -581,10 +586,10 @@ Public Class TS_ListSelector
     Private Sub ListView_AB_DragDrop(sender As Object, e As System.Windows.Forms.DragEventArgs) Handles ListView_A.DragDrop, ListView_B.DragDrop
         ' The selection is rebuilt from the rows now in ListView_B, in their current order. Reload
         ' then adds B's rows in _SelectedList order, so B keeps that order. Rows whose Tag is
-        ' Nothing (placeholders) fail the key read and leave the selection.
+        ' Nothing (placeholders) are skipped and leave the selection.
         Dim C As New Collection
         For Each LVI As ListViewItem In ListView_B.Items
-            C.Add(LVI.Tag)
+            If LVI.Tag IsNot Nothing Then C.Add(LVI.Tag)
         Next
         FillSelectedObjectList(C)
         _SelectedList.Clear()
