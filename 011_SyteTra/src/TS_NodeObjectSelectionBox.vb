@@ -93,8 +93,8 @@ Public Class TS_NodeObjectSelectionBox
             Else
                 SelectedValue = ""
             End If
-            ' The change is announced under the name DB_Key, after SelectedValue has been updated.
-            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("DB_Key"))
+            ' The change is announced under the name SelectedValue, after SelectedValue has been updated.
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("SelectedValue"))
         End Set
     End Property
 
@@ -121,7 +121,7 @@ Public Class TS_NodeObjectSelectionBox
                                         ' skipped by the inner Catch, and the search goes on.
                                         If tmp_PropVal.ToUpper = _SelectedValue.ToUpper Then
                                             _SelectedItem = tmp_Node
-                                            TextBox1.Text = tmp_Node.NodeText
+                                            TextBox1.Text = SuffixText & tmp_Node.NodeText
                                             PictureBox1.Image = tmp_Node.Image1
                                             TextBox1.ForeColor = Color.Black
                                             Exit Sub
