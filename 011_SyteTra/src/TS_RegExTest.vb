@@ -79,10 +79,14 @@ Public Class TS_RegExTest
         End With
         ' Closing the window any way other than the OK button returns the original pattern
         ' unchanged.
+        Try
         If _Result = Windows.Forms.DialogResult.OK Then
             Return _RegExTest.RegEx
         Else
             Return RegEx
         End If
+        Finally
+            _Form.Dispose()
+        End Try
     End Function
 End Class
