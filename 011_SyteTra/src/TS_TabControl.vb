@@ -52,14 +52,16 @@ Public Class TS_TabControl
 
         If tb1 IsNot Nothing Then
             ' The selected tab gets a white-to-orange gradient, inset 2 pixels top and bottom.
-            If e.State = DrawItemState.Selected Then
+            If (e.State And DrawItemState.Selected) = DrawItemState.Selected Then
                 brushBackColor = Color.White
                 brushBorderColor = Color.Orange
 
                 i1Bounds.Inflate(0, -2)
             End If
 
-            e.Graphics.FillRectangle(New LinearGradientBrush(i1Bounds, brushBackColor, brushBorderColor, LinearGradientMode.Vertical), i1Bounds)
+            Using brush1 As New LinearGradientBrush(i1Bounds, brushBackColor, brushBorderColor, LinearGradientMode.Vertical)
+                e.Graphics.FillRectangle(brush1, i1Bounds)
+            End Using
 
             If img1 IsNot Nothing Then
                 Dim imgLocation As System.Drawing.Point = e.Bounds.Location
@@ -83,7 +85,7 @@ Public Class TS_TabControl
 
 
     Private DragDate As Date
-    Private DragTabIndex As Integer
+    Private DragTabIndex As Integer = -1
 
     Protected Overrides Sub OnDragOver(ByVal drgevent As System.Windows.Forms.DragEventArgs)
         MyBase.OnDragOver(drgevent)
