@@ -160,7 +160,8 @@ Public Class TS_TextBox
         If Me.DataBindings.Count > 0 Then
             For Each dataBinding As Binding In Me.DataBindings
                 If dataBinding.PropertyName = "Text" Then
-                    Dim BSrc As BindingSource = CType(dataBinding.DataSource, BindingSource)
+                    Dim BSrc As BindingSource = TryCast(dataBinding.DataSource, BindingSource)
+                    If BSrc Is Nothing Then Continue For
 
                     Dim Ds As Object = BSrc.DataSource
                     Dim BsCurrent As Object = BSrc.Current
