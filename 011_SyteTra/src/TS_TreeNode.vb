@@ -72,6 +72,7 @@ Public Class TS_TreeNode
         _Image = Image
         _Key = Key
         Me.Name = Key
+        If HideCheckBox Then CheckBoxOverPaintState = CheckBoxOverPaintStates.Hide
     End Sub
     Public Sub New(ByVal BindableObject As I_TreeNodeBindable)
         MyBase.New
@@ -207,7 +208,7 @@ Public Class TS_TreeNode
                 Else
                     If O_LC.ObjectList IsNot Nothing Then
                         If O_LC.ObjectList.GetType.IsGenericType Then
-                            If O_LC.ObjectList.Count > 0 Then
+                            If O_LC.ObjectList.Count > 0 AndAlso O_LC.ObjectList.Item(0) IsNot Nothing Then
                                 ' Only the first item's type decides for a whole list; empty and
                                 ' non-generic lists are dropped.
                                 Dim O_OL As I_TreeNodeBindable = O_LC.ObjectList.Item(0)
@@ -245,6 +246,7 @@ Public Class TS_TreeNode
 
             ' Children are rebuilt from scratch, so existing child nodes and their state are
             ' discarded.
+            DetachSubNodes()
             Nodes.Clear
 
             Dim TheList As List(Of NodeBindable_ObjectList) = GetVisibleList(BoundedObject.GetSubNodeClasses())
@@ -290,6 +292,16 @@ Public Class TS_TreeNode
 
     Private Sub _BoundedObject_MustPaint() Handles _BoundedObject.MustPaint
         Refresh(True)
+    End Sub
+
+    Private Sub DetachSubNodes()
+        For Each N As Windows.Forms.TreeNode In Nodes
+            Dim TN As TS_TreeNode = TryCast(N, TS_TreeNode)
+            If TN IsNot Nothing Then
+                TN.DetachSubNodes()
+                TN._BoundedObject = Nothing
+            End If
+        Next
     End Sub
 
 End Class
