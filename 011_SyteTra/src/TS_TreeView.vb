@@ -73,7 +73,11 @@ Public Class TS_TreeView
         BeginUpdate()
         _Checking = True
         For Each SubNode As TS_TreeNode In Nodes
-            Me.CalcMixedCheckState(SubNode)
+            If SubNode.Nodes.Count > 0 Then
+                Me.CalcMixedCheckState(SubNode)
+            Else
+                SubNode.CheckBoxOverPaintState = TS_TreeNode.CheckBoxOverPaintStates.ShowLikeChecked
+            End If
         Next
         _Checking = False
         EndUpdate()
@@ -162,14 +166,16 @@ Public Class TS_TreeView
                 e.DrawDefault = False
                 If Not Me.SelectedNode Is Nothing AndAlso e.Node Is Me.SelectedNode Then
                     If Me.Focused Then
-                        e.Graphics.FillRectangle(New SolidBrush(SystemColors.Highlight), bnd)
+                        e.Graphics.FillRectangle(SystemBrushes.Highlight, bnd)
                         TextRenderer.DrawText(e.Graphics, s, Me.Font, bnd, SystemColors.HighlightText, SystemColors.Highlight, tf)
                     Else
-                        e.Graphics.FillRectangle(New SolidBrush(Color.LightGray), bnd)
+                        e.Graphics.FillRectangle(Brushes.LightGray, bnd)
                         TextRenderer.DrawText(e.Graphics, s, Me.Font, bnd, Me.ForeColor, Color.LightGray, tf)
                     End If
                 Else
-                    e.Graphics.FillRectangle(New SolidBrush(Me.BackColor), bnd)
+                    Using br As New SolidBrush(Me.BackColor)
+                        e.Graphics.FillRectangle(br, bnd)
+                    End Using
                     TextRenderer.DrawText(e.Graphics, s, Me.Font, bnd, Me.ForeColor, Me.BackColor, tf)
                 End If
 
