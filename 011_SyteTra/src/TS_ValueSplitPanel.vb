@@ -279,7 +279,9 @@ Public Class TS_ValueSplitPanel
             If _IconPath.Trim() <> "" Then
                 If System.IO.File.Exists(_IconPath) Then
                     ' Bitmap.FromFile keeps the file open while the image is in use.
+                    Dim oldImage As Image = Panel1.BackgroundImage
                     Panel1.BackgroundImage = Bitmap.FromFile(_IconPath)
+                    If oldImage IsNot Nothing AndAlso oldImage IsNot Panel1.BackgroundImage Then oldImage.Dispose()
                     _IconLoaded = True
                     Return
                 Else
@@ -298,7 +300,9 @@ Public Class TS_ValueSplitPanel
             If _IconBase64 IsNot Nothing Then
                 If _IconBase64.Trim() <> "" Then
 
+                    Dim oldImage As Image = Panel1.BackgroundImage
                     Panel1.BackgroundImage = GetImageFromBase64String(_IconBase64)
+                    If oldImage IsNot Nothing AndAlso oldImage IsNot Panel1.BackgroundImage Then oldImage.Dispose()
 
                     _IconLoaded = True
                 End If
