@@ -118,9 +118,10 @@ Public Class TS_ValueSplitPanel_PropertyControl
     Private Sub btnLoadIcon_Click(sender As Object, e As EventArgs) Handles btnLoadIcon.Click
         Dim od As New OpenFileDialog()
         If od.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            Dim img = Image.FromFile(od.FileName)
+            Using img = Image.FromFile(od.FileName)
 
-            _VC.IconBase64 = ImageHelper.GetBase64StringFromImage(img)
+                _VC.IconBase64 = ImageHelper.GetBase64StringFromImage(img)
+            End Using
         End If
     End Sub
 
