@@ -10,7 +10,7 @@ Public Class ThreadTracker
     ''' Info über ThreadNamen holen
     ''' </summary>
     ''' <remarks> EldeTia-Assembly:  7.00.310 </remarks>
-    Private Shared _ThreadInfoList As Dictionary(Of Integer, ThreadTrackingInfo)
+    Private Shared _ThreadInfoList As New Dictionary(Of Integer, ThreadTrackingInfo)
     ''' <summary>
     ''' Inof über ThreadNamen holen
     ''' </summary>
@@ -62,15 +62,15 @@ Public Class ThreadTracker
                 Dim Info As ThreadTrackingInfo = Nothing
                 'Vorhanden?
 
+                SyncLock ThreadInfoList
                 If ThreadInfoList.ContainsKey(thread.Id) Then
                     ThreadInfoList(thread.Id).ProcessorTime = thread.TotalProcessorTime
                 Else
-                    SyncLock ThreadInfoList
 
                         Info = New ThreadTrackingInfo(thread.ID, "<" & thread.ID & ">")
                         ThreadInfoList.Add(thread.ID, Info)
-                    End SyncLock
                 End If
+                End SyncLock
 
 
             Next
