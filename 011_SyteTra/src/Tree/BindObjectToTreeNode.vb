@@ -575,7 +575,7 @@ Namespace Tree
             If Not RessourceAccountList Is Nothing Then
                 For Each ObjList As NodeBindable_ObjectList In RessourceAccountList
 
-                    If Not ObjList.ObjectList Is Nothing Then
+                    If ObjList IsNot Nothing AndAlso Not ObjList.ObjectList Is Nothing Then
                         If ObjList.ObjectList.GetType.IsGenericType AndAlso ObjList.ObjectList.GetType.GetGenericArguments()(0).FullName = ClassType.FullName Then
 
                             Dim a As I_TreeNodeBindable = Activator.CreateInstance(ClassType)
@@ -611,7 +611,7 @@ Namespace Tree
             Dim RessourceAccountList As List(Of NodeBindable_ObjectList) = Me.GetSubNodeClasses
             If Not RessourceAccountList Is Nothing Then
                 For Each ObjList As NodeBindable_ObjectList In RessourceAccountList
-                    If Not ObjList.ObjectList Is Nothing Then
+                    If ObjList IsNot Nothing AndAlso Not ObjList.ObjectList Is Nothing Then
                         If ObjList.ObjectList.GetType.IsGenericType AndAlso ObjList.ClassType.FullName.ToUpper = TypeName.ToUpper Then
 
                             Dim a As I_TreeNodeBindable = Deserializer(SerialationText, ObjList.ClassType, True)
@@ -806,7 +806,7 @@ Namespace Tree
                 fd.FileName = _FileName
             End If
             fd.Filter = "TS-Files |*.xml|All Dateien |*.*"
-            If fd.InitialDirectory Is Nothing Then
+            If String.IsNullOrEmpty(fd.InitialDirectory) Then
                 fd.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
             End If
 
