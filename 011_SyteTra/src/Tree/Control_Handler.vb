@@ -211,7 +211,7 @@ Public Class ListViewItemComparer
                 If (IsNumeric(aComp) And IsNumeric(bComp)) Then
                     ' Numeric texts compare by value: "9" against "10" gives -1, so 9 comes first,
                     ' whereas as text "10" would sort before "9".
-                    Result = (aComp - bComp)
+                    Result = CDbl(aComp).CompareTo(CDbl(bComp))
                 Else
                     Result = String.Compare(aComp, bComp)
                 End If
@@ -223,7 +223,7 @@ Public Class ListViewItemComparer
                 Result = (Date.Compare(bComp, aComp))
             Else
                 If (IsNumeric(aComp) And IsNumeric(bComp)) Then
-                    Result = (bComp - aComp)
+                    Result = CDbl(bComp).CompareTo(CDbl(aComp))
                 Else
                     Result = String.Compare(bComp, aComp)
                 End If
