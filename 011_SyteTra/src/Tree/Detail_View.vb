@@ -156,8 +156,11 @@ Public Class Detail_View
     Public Sub Clear()
         Try
             Panel_View.Controls.Clear()
-            ' Panel_View.Controls.Clear does not dispose the editors. Emptying the cache makes the
-            ' next selection build new ones.
+            ' Panel_View.Controls.Clear does not dispose the editors, so the cached ones are disposed
+            ' here. Emptying the cache makes the next selection build new ones.
+            For Each cachedCtr As Control In _Custom_DetailyControls.Values
+                cachedCtr.Dispose()
+            Next
             _Custom_DetailyControls.Clear()
         Catch ex As Exception
             TraceError(ex)
@@ -243,12 +246,16 @@ Public Class Detail_View
     End Sub
 
     Private Sub Panel_Head_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Panel_Head.Paint
-        e.Graphics.FillRectangle(New Drawing2D.LinearGradientBrush(Panel_Head.Bounds, Color.White, SystemColors.InactiveCaption, Drawing2D.LinearGradientMode.ForwardDiagonal), Panel_Head.Bounds)
+        Using br As New Drawing2D.LinearGradientBrush(Panel_Head.Bounds, Color.White, SystemColors.InactiveCaption, Drawing2D.LinearGradientMode.ForwardDiagonal)
+            e.Graphics.FillRectangle(br, Panel_Head.Bounds)
+        End Using
 
     End Sub
 
     Private Sub ToolStrip_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles ToolStrip1.Paint
-        e.Graphics.FillRectangle(New Drawing2D.LinearGradientBrush(New Rectangle(0, 0, ToolStrip1.Width, ToolStrip1.Height), Color.FromArgb(100, SystemColors.InactiveCaption), Color.White, Drawing2D.LinearGradientMode.ForwardDiagonal), 0, 0, ToolStrip1.Width, ToolStrip1.Height)
+        Using br As New Drawing2D.LinearGradientBrush(New Rectangle(0, 0, ToolStrip1.Width, ToolStrip1.Height), Color.FromArgb(100, SystemColors.InactiveCaption), Color.White, Drawing2D.LinearGradientMode.ForwardDiagonal)
+            e.Graphics.FillRectangle(br, 0, 0, ToolStrip1.Width, ToolStrip1.Height)
+        End Using
     End Sub
 
 
