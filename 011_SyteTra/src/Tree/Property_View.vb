@@ -190,7 +190,7 @@ Public Class Property_View
 
             End If
 
-            If PropertyControl IsNot Nothing Then CreateToolStrip(PropertyControl.SelectetObject)
+            If PropertyControl IsNot Nothing Then CreateToolStrip(PropertyControl.SelectetObject) Else CreateToolStrip(Nothing)
 
           Else
             PropertyGrid_Default.SelectedObject = _SelectetNode.Tag
@@ -226,6 +226,8 @@ Public Class Property_View
 
     Else
       ActivePropertyControl = Nothing
+      PropertyGrid_Default.SelectedObject = Nothing
+      NoPropertyControl_Label.BringToFront()
     End If
 
   End Sub
@@ -256,6 +258,7 @@ Public Class Property_View
     Dim b As System.Drawing.Drawing2D.LinearGradientBrush
     b = New System.Drawing.Drawing2D.LinearGradientBrush(grad1, System.Drawing.Color.White, SystemColors.InactiveCaption, System.Drawing.Drawing2D.LinearGradientMode.ForwardDiagonal)
     e.Graphics.FillRectangle(b, grad1)
+    b.Dispose()
   End Sub
 
   Private Sub ToolStrip_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles ToolStrip1.Paint
@@ -263,6 +266,7 @@ Public Class Property_View
     Dim b As System.Drawing.Drawing2D.LinearGradientBrush
     b = New System.Drawing.Drawing2D.LinearGradientBrush(grad1, Color.FromArgb(100, SystemColors.InactiveCaption), Color.White, System.Drawing.Drawing2D.LinearGradientMode.ForwardDiagonal)
     e.Graphics.FillRectangle(b, 0, 0, ToolStrip1.Width, ToolStrip1.Height)
+    b.Dispose()
   End Sub
 
 #End Region
