@@ -106,7 +106,7 @@ Public Class TS_Filter_Item
         Get
             ' FieldName "Name", ComparChar "=", FieldQuots "'" and Value "Smith" give
             ' Name='Smith'.
-            Return FieldName & ComparChar & FieldQuots & Value & FieldQuots
+            Return FieldName & ComparChar & FieldQuots & Replace(Value, FieldQuots, FieldQuots & FieldQuots) & FieldQuots
         End Get
     End Property
 End Class
