@@ -200,7 +200,7 @@ Public MustInherit Class TS_Node
                 ' A Tag without a Key member throws here; the error is logged and the walk
                 ' continues with the parent.
                 Try
-                    RetKey = "\" & Key & ExpressNode.Tag.Key
+                    RetKey = "\" & ExpressNode.Tag.Key & RetKey
                 Catch ex As Exception
                     'Die Instanz kann sich selber nicht auflösen (Vermutlich aus einem fremden Projekt übergebene Node
                     Logging.TraceWarning(ex)
@@ -357,11 +357,12 @@ Public MustInherit Class TS_Node
         End If
 
         TreeHandler.Tree.SelectedNode = NewSelectedNode
-        Dim opTS_Node As TS_Node = NewSelectedNode.Tag
+        Dim opTS_Node As TS_Node = Nothing
+        If NewSelectedNode IsNot Nothing Then opTS_Node = NewSelectedNode.Tag
         'Then the selected node will be removed
         TreeNode.Remove()
         'at last, the new selected node will be activated again.
-        opTS_Node.Node_Activate()
+        If opTS_Node IsNot Nothing Then opTS_Node.Node_Activate()
 
     End Sub
 
@@ -464,7 +465,7 @@ Public MustInherit Class TS_Node
     Public Overridable Sub Node_Activate()
         If TreeHandler.IsWorking Then Exit Sub
 
-        If TreeHandler.mPanel.Controls.Count > 0 Then
+        If TreeHandler.mPanel IsNot Nothing AndAlso TreeHandler.mPanel.Controls.Count > 0 Then
             Dim ctrl As Object = Nothing
             Try
                 ctrl = TreeHandler.mPanel.Controls(0)
@@ -746,7 +747,9 @@ Public MustInherit Class TS_Node
                 If Me.Inactive Then
                     ' An alpha of 160 of 255 lays a white wash of about 63 percent over the 16 by
                     ' 16 image to mark the node inactive.
-                    e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(160, Color.White)), e.Bounds.X - 16, e.Bounds.Y, 16, 16)
+                    Using WashBrush As New SolidBrush(Color.FromArgb(160, Color.White))
+                        e.Graphics.FillRectangle(WashBrush, e.Bounds.X - 16, e.Bounds.Y, 16, 16)
+                    End Using
                 End If
             End If
         End If
