@@ -148,6 +148,7 @@ Public Class TS_TreeHandler2
                 If mNode.IsExpanded = False Then
                     Timer_AutoExpand.Interval = 50
                     Timer_AutoExpand.Tag = mNode
+                    Timer_AutoExpand.Start()
                 End If
                 Tree.SelectedNode = mNode
             End If
