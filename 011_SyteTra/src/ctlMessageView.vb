@@ -14,10 +14,10 @@ Public Class ctlMessageView
             Try
                 Dim s2 As String = ""
                 With value.Message
-                    ' Milliseconds are appended without zero padding, so 5 ms shows as ".5".
-                    Me.Label1.Text = .CreateDate & "." & CInt(.CreateDate.Millisecond) & " " & .Titel
+                    ' Milliseconds are appended padded to three digits, so 5 ms shows as ".005".
+                    Me.Label1.Text = .CreateDate & "." & .CreateDate.Millisecond.ToString("000") & " " & .Titel
                     Me.Label1.Image = Node.Image
-                    s2 &= .CreateDate.ToString & "." & CInt(.CreateDate.Millisecond) & " " & ControlChars.CrLf & .Titel & ControlChars.CrLf & ControlChars.CrLf
+                    s2 &= .CreateDate.ToString & "." & .CreateDate.Millisecond.ToString("000") & " " & ControlChars.CrLf & .Titel & ControlChars.CrLf & ControlChars.CrLf
                     s2 &= .MessageText & ControlChars.CrLf & ControlChars.CrLf
 
                     If .Exception IsNot Nothing Then
@@ -133,7 +133,7 @@ Public Class c_MessageNode
             End Select
 
             ' The tree text keeps only the first 200 characters of NodeText.
-            Me.Text = .CreateDate.ToLongTimeString & "." & CInt(.CreateDate.Millisecond) & " " & Left(.NodeText, 200)
+            Me.Text = .CreateDate.ToLongTimeString & "." & .CreateDate.Millisecond.ToString("000") & " " & Left(.NodeText, 200)
 
         End With
     End Sub
