@@ -75,6 +75,9 @@ Public Class Card
 
                         bytes = ms.ToArray()
                     End Using
+                    If originalImg IsNot value Then
+                        originalImg.Dispose()
+                    End If
 
                     ' InsertLineBreaks wraps every 76 characters. BuildCard relies on these breaks
                     ' to fold the photo over several lines.
@@ -153,7 +156,7 @@ Public Class Card
             Dim components As String()
 
             ' N is Surname;GivenName, which is the reverse of the order people read.
-            If Regex.IsMatch(name, "^N[:;]*", RegexOptions.IgnoreCase) Then
+            If Regex.IsMatch(name, "^N([:;]|$)", RegexOptions.IgnoreCase) Then
                 components = value.Split(";"c)
 
                 If components.Length > 0 Then
@@ -248,7 +251,7 @@ Public Class Card
         End If
 
         Try
-            Dim lines As String() = content.Split(Environment.NewLine)
+            Dim lines As String() = content.Split(New String() {vbCrLf, vbLf, vbCr}, StringSplitOptions.None)
 
             For idx As Integer = 0 To lines.Length - 1
                 ' Any CR or LF left after splitting is removed, so each entry holds only the line text.
@@ -269,9 +272,13 @@ Public Class Card
                     Continue For
                 Else
                     If line.StartsWith(" ") OrElse line.StartsWith(vbTab) Then
-                        ' Continuation chunks are joined with a newline, which is harmless inside
-                        ' base64.
-                        currentValue &= line.Trim() + Environment.NewLine
+                        ' Base64 chunks are joined with a newline, so BuildCard folds the photo
+                        ' again as it was read. Text chunks keep their folding whitespace.
+                        If currentName.ToUpper().Contains("ENCODING=B") Then
+                            currentValue &= line.Trim() + Environment.NewLine
+                        Else
+                            currentValue &= line
+                        End If
 
                         If idx + 1 < lines.Length Then
                             If lines(idx + 1).StartsWith(" ") OrElse lines(idx + 1).StartsWith(vbTab) Then
@@ -280,11 +287,10 @@ Public Class Card
                         End If
                     End If
 
-                    ' A continuation line without a colon keeps the current name and the value
-                    ' built so far.
+                    ' A continuation line keeps the current name and the value built so far.
                     Dim p As Integer = line.IndexOf(":"c)
 
-                    If p <> -1 Then
+                    If p <> -1 AndAlso Not (line.StartsWith(" ") OrElse line.StartsWith(vbTab)) Then
                         currentName = line.Substring(0, p)
                         currentValue = line.Substring(p + 1)
                     End If
