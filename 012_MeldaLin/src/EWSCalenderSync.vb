@@ -199,6 +199,7 @@ Public Class EWSCalenderSync
   Protected Sub RunAsync()
     service = EWS.ExchangeServiceInstance
     _running = True
+    activeDisconnect = False
 
     ' An initial sync runs before any subscription, and it also runs on servers that do not
     ' support streaming.
@@ -229,6 +230,11 @@ Public Class EWSCalenderSync
       connection.Open()
     Catch ex As Exception
       Logging.TraceError(ex)
+      If connection IsNot Nothing Then
+        connection.Dispose()
+        connection = Nothing
+      End If
+      _running = False
       Return
     End Try
 
@@ -288,7 +294,11 @@ Public Class EWSCalenderSync
     If Not activeDisconnect Then
       ' Reopens after every disconnect that Stop did not cause, including the regular lifetime
       ' expiry.
-      connection.Open()
+      Try
+        connection.Open()
+      Catch ex As Exception
+        Logging.TraceError(ex)
+      End Try
     End If
   End Sub
 
