@@ -110,7 +110,7 @@ Public Class EWSContactSearch
                 Next
                 mmore = i.MoreAvailable
                 If mmore Then
-                    offset += mycount
+                    offset += i.Items.Count
                 End If
             End While
             ContactList = temp
@@ -191,7 +191,7 @@ Public Class EWSContactSearch
         o.SearchPhone = String.Join("|", o.Telephone, o.TelephoneCompany, o.Homephone, o.Mobile).ToLower()
 
         o.SearchText = String.Join(" ", " ", o.FullName, o.City, o.Company,
-                             o, " ").ToLower
+                             " ").ToLower
 
         If Not String.IsNullOrEmpty(contact.CompanyName) Then
             o.Company = contact.CompanyName
