@@ -33,6 +33,7 @@ Public Class MediaPlayer
             If AxWindowsMediaPlayer1.URL = SilenceWav Then
                 ' The timer moves the URL change out of the event handler.
                 TimerSetFileName.Interval = 1
+                TimerSetFileName.SynchronizingObject = Me
                 TimerSetFileName.Start()
             End If
         End If
