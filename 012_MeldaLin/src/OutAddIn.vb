@@ -26,6 +26,7 @@ Public Class OutAddIn
             If RegSuccessKey IsNot Nothing Then
                 ' Val turns text into a leading number, so "15s" gives 15 and "abc" gives 0.
                 StartDelay = CInt(Val(RegSuccessKey.GetValue("StartDelay", 10)))
+                RegSuccessKey.Close()
             Else
                 StartDelay = 10
             End If
@@ -226,6 +227,7 @@ Public Class OutAddIn
                     ' With no key, FuPath stays empty and the path becomes "\TS_EasySuccess.exe"
                     ' on the current drive's root.
                     FuPath = RegSuccessKey.GetValue("Path", My.Application.Info.DirectoryPath).ToString
+                    RegSuccessKey.Close()
                 End If
                 Dim ep_Parameter As String = "AddIn " & Command
                 ' Parameter2 is appended only when Parameter1 is non-empty.
@@ -236,6 +238,7 @@ Public Class OutAddIn
                     End If
                 End If
                 ' A start failure, such as a missing exe, is swallowed.
+                If ep IsNot Nothing Then ep.Dispose()
                 ep = Process.Start(FuPath & "\TS_EasySuccess.exe", ep_Parameter)
             Catch ex As Exception
 
