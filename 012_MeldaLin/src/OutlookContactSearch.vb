@@ -22,6 +22,8 @@ Public Class OutlookContactSearch : Implements IDisposable
     ''' </summary>
     Private cache As SortedDictionary(Of String, String())
 
+    Private ReadOnly cacheLock As New Object()
+
     Private folders As SortedDictionary(Of String, String)
 
     ''' <summary>
@@ -209,9 +211,8 @@ Public Class OutlookContactSearch : Implements IDisposable
 
         result.AddRange(Me.SearchCachedPhonenumber(number))
 
-        ' This compares against maxSearchResults even for prefix searches. One cached prefix hit
-        ' therefore also skips the live scan.
-        If result.Count >= Me.maxSearchResults Then
+        ' Prefix searches compare against 50, exact searches against maxSearchResults.
+        If result.Count >= If(number.EndsWith("*"), 50, Me.maxSearchResults) Then
             Return result.ToArray()
         End If
 
@@ -395,7 +396,7 @@ Public Class OutlookContactSearch : Implements IDisposable
             End If
             ' The "@SQL=" prefix is added once, after all clauses are joined, so the clauses above
             ' must not carry it.
-            filter = "@SQL=" + filter
+            If filter <> "" Then filter = "@SQL=" + filter
 
 
         End If
@@ -417,10 +418,9 @@ Public Class OutlookContactSearch : Implements IDisposable
                     Dim Items As Outlook.Items
 
                     Items = eineordner.Items.Restrict(filter)
-                    ' Each restricted item is cast to ContactItem. A non-contact item throws, and
-                    ' the catch below drops the rest of that registered folder.
-                    For Each item As Outlook.ContactItem In Items
-                        result.Add(Me.MapContact(item, eineordner.FolderPath))
+                    ' Items that are not contacts, such as distribution lists, are skipped.
+                    For Each item In Items
+                        If TypeOf item Is Outlook.ContactItem Then result.Add(Me.MapContact(DirectCast(item, Outlook.ContactItem), eineordner.FolderPath))
                     Next
 
                 Next
@@ -760,7 +760,9 @@ Public Class OutlookContactSearch : Implements IDisposable
 
                 If IO.File.Exists(tempFilename) Then
                     Using ms As New IO.MemoryStream(IO.File.ReadAllBytes(tempFilename))
-                        retval.Photo = Image.FromStream(ms)
+                        Using img As Image = Image.FromStream(ms)
+                            retval.Photo = New Bitmap(img)
+                        End Using
                     End Using
                     IO.File.Delete(tempFilename)
                 End If
@@ -777,7 +779,10 @@ Public Class OutlookContactSearch : Implements IDisposable
     ''' Uninitialize to join.
     ''' </summary>
     Public Sub BuildCache()
-        If _BulidingCache Then Exit Sub
+        SyncLock cacheLock
+            If _BulidingCache Then Exit Sub
+            _BulidingCache = True
+        End SyncLock
         buildCacheThread = New Threading.Thread(AddressOf RunBuildCache)
         buildCacheThread.Start()
     End Sub
@@ -786,9 +791,10 @@ Public Class OutlookContactSearch : Implements IDisposable
     ''' re-added.
     ''' </summary>
     Private Sub RunBuildCache()
-        If _BulidingCache Then Exit Sub
         _BulidingCache = True
-        If Not cache Is Nothing Then cache.Clear()
+        SyncLock cacheLock
+            If Not cache Is Nothing Then cache.Clear()
+        End SyncLock
         Try
             If Me.outlookFolders Is Nothing Then
                 Exit Sub
@@ -808,8 +814,9 @@ Public Class OutlookContactSearch : Implements IDisposable
             End If
         Catch ex As Exception
 
+        Finally
+            _BulidingCache = False
         End Try
-        _BulidingCache = False
     End Sub
     Private Sub BuildCacheRecurive(Optional folder As Outlook.MAPIFolder = Nothing, Optional recursive As Boolean = False)
         Dim contactFolder As Outlook.MAPIFolder
@@ -855,6 +862,7 @@ Public Class OutlookContactSearch : Implements IDisposable
                         ' key.
                         number = (New PhoneNumberConverter(TKSettings)).GetCanonicalPhoneNumber(number, False)
                         If Not String.IsNullOrEmpty(number) Then
+                            SyncLock cacheLock
                             If Not cache.ContainsKey(number) Then
                                 ' Key not contained in dictionary
                                 cache.Add(number, New String() {CType(link, Outlook.ContactItem).EntryID})
@@ -870,6 +878,7 @@ Public Class OutlookContactSearch : Implements IDisposable
                                     ' Contact is already stored -> must not add it to the cache again
                                 End If
                             End If
+                            End SyncLock
                         End If
                     Next
 
@@ -914,6 +923,7 @@ Public Class OutlookContactSearch : Implements IDisposable
             If Not Me.initialized Then
                 Throw New Exception("Outlook connection is not initialized")
             End If
+            SyncLock cacheLock
             If cache IsNot Nothing AndAlso cache.ContainsKey(number) And Not number.Contains("*") Then
                 For Each entryID In cache.Item(number)
                     Logging.TraceInformation(String.Format("ContactSearch::SearchCachedPhonenumber | FOUND {0}", entryID))
@@ -946,6 +956,7 @@ Public Class OutlookContactSearch : Implements IDisposable
                     End If
                 Next
             End If
+            End SyncLock
         Catch ex As Exception
             Logging.TraceError(ex)
             If Not Me.cache Is Nothing Then Me.BuildCache()
