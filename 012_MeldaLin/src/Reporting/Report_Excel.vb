@@ -87,6 +87,7 @@ Public Class Report_Excel
                 ' overwriting an existing file.
                 ExcelApplication.DisplayAlerts = DesktopInteraction
                 PrintWorkSheet.SaveAs(Filename)
+                Return True
             Catch ex As Exception
                 Logging.TraceError(ex)
             End Try
@@ -370,6 +371,7 @@ Public Class Report_Excel
                         ' CancelAsync only sets CancellationPending. The loop in Worker_DoWork
                         ' stops after its current record.
                         Worker.CancelAsync()
+                        WaitForCompleted()
                     End If
                     Worker.Dispose()
                     Worker = Nothing
