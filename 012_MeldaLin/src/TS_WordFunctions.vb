@@ -44,7 +44,7 @@ Public Class TS_WordFunctions
             ' The document just opened is taken to be the active one.
             doc = _WordApplication.ActiveDocument
             doc.MailMerge.OpenDataSource(DataSourceName)
-            ' Errors from Execute onward are caught here and not logged. The outer handler only
+            ' Errors from Execute onward are caught and logged here. The outer handler only
             ' sees errors from startup, Open and OpenDataSource.
             Try
                 doc.MailMerge.Execute()
@@ -56,6 +56,7 @@ Public Class TS_WordFunctions
                     _WordApplication.ActiveDocument.SaveAs(Destination_FileName)
                 End If
             Catch ex As Exception
+                Logging.TraceError(ex)
             End Try
         Catch ex As Exception
             Logging.TraceError(ex)
@@ -91,6 +92,7 @@ Public Class TS_WordFunctions
                     ' Path and FileName are joined with a backslash, so "C:\Out" and "a.doc"
                     ' become "C:\Out\a.doc". The file is saved in Word document format.
                     _WordApplication.ActiveDocument.SaveAs(Path & "\" & FileName, Microsoft.Office.Interop.Word.WdSaveFormat.wdFormatDocument)
+                    Return True
                 End If
             End If
         Catch ex As Exception
