@@ -374,9 +374,13 @@ Public Class cTeamView
                 End If
                 Try
                     If grafx IsNot Nothing Then grafx.Dispose()
-                    grafx = context.Allocate(Me.MainPanel.CreateGraphics, New Rectangle(0, 0, MaxWidth, MaxHeight))
-                    grafxHeader = context.Allocate(Me.HeaderPanel.CreateGraphics, New Rectangle(0, 0, MaxWidth, 100))
-                    grafxRow = context.Allocate(Me.RowPanel.CreateGraphics, New Rectangle(0, 0, 100, MaxHeight))
+                    If grafxHeader IsNot Nothing Then grafxHeader.Dispose()
+                    If grafxRow IsNot Nothing Then grafxRow.Dispose()
+                    Using gMain As Graphics = Me.MainPanel.CreateGraphics, gHeader As Graphics = Me.HeaderPanel.CreateGraphics, gRow As Graphics = Me.RowPanel.CreateGraphics
+                        grafx = context.Allocate(gMain, New Rectangle(0, 0, MaxWidth, MaxHeight))
+                        grafxHeader = context.Allocate(gHeader, New Rectangle(0, 0, MaxWidth, 100))
+                        grafxRow = context.Allocate(gRow, New Rectangle(0, 0, 100, MaxHeight))
+                    End Using
                 Catch ex As Exception
                     SyteTra.Logging.TraceError(ex)
                     ' Zero sizes force a new allocation attempt on the next Refresh.
@@ -981,6 +985,9 @@ Public Class cTeamView
                 Me.Days = Nothing
                 Me.Hours = Nothing
                 Me._Tasks = Nothing
+                If Me.grafx IsNot Nothing Then Me.grafx.Dispose()
+                If Me.grafxHeader IsNot Nothing Then Me.grafxHeader.Dispose()
+                If Me.grafxRow IsNot Nothing Then Me.grafxRow.Dispose()
                 Me.grafx = Nothing
                 Me.grafxHeader = Nothing
                 Me.grafxRow = Nothing
