@@ -562,7 +562,7 @@ Public Class cTeamView
             Next
             For Each Appointment1 As TELVOVAN.PL.Appointment In Tasks
                 If Appointment1.ShowInPlaner Then
-                    For Idx As Integer = 0 To Appointment1.EndDate.Subtract(Appointment1.StartDate).Days
+                    For Idx As Integer = 0 To Appointment1.EndDate.Date.Subtract(Appointment1.StartDate.Date).Days
                         Me.PersonsColumn(Appointment1.StartDate.AddDays(Idx), Appointment1.Personal_Key, "").AddAppointment(Appointment1)
                     Next
                 End If
