@@ -173,9 +173,10 @@ Public Class CCO_StatusStrip : Implements IDisposable
     End Sub
     Private Delegate Sub DELEGATE_InWrapUp(ByVal TimeOrOFF As Integer)
     Private Sub TK_AgentStatus_InWrapUp(ByVal TimeOrOFF As Integer) Handles TK_AgentStatus.InWrapUp
-        If Form IsNot Nothing Then
-            If Form.Created Then
-                Form.BeginInvoke(New DELEGATE_InWrapUp(AddressOf INVOKE_InWrapUp), TimeOrOFF)
+        Dim CurrentForm As Form = Form
+        If CurrentForm IsNot Nothing Then
+            If CurrentForm.Created Then
+                CurrentForm.BeginInvoke(New DELEGATE_InWrapUp(AddressOf INVOKE_InWrapUp), TimeOrOFF)
             End If
         End If
     End Sub
