@@ -195,9 +195,10 @@ Public Class Agent_StatusStrip
     Private Sub TK_Status_StatusChanged(ByVal Sender As Object, ByVal Status As I_AgentStatus.LineStates) Handles _TK_Status.StatusChanged
         ' Status events can arrive on a non-UI thread. BeginInvoke moves the update onto the
         ' form's thread, and it needs a created handle.
-        If Form Is Nothing Then Exit Sub
-        If Me.Form.Created Then
-            Me.Form.BeginInvoke(New Invoke_StatusChanged(AddressOf Invoked_StatusChanged), Sender, Status)
+        Dim CurrentForm As System.Windows.Forms.Form = Me.Form
+        If CurrentForm Is Nothing Then Exit Sub
+        If CurrentForm.Created Then
+            CurrentForm.BeginInvoke(New Invoke_StatusChanged(AddressOf Invoked_StatusChanged), Sender, Status)
         End If
     End Sub
 
