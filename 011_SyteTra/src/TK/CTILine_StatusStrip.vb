@@ -167,12 +167,13 @@ Public Class CTILine_StatusStrip
                 _Form = _Parent.FindForm
             End If
 
-            If _Form IsNot Nothing AndAlso _Form.Created Then
+            Dim CurrentForm As Form = _Form
+            If CurrentForm IsNot Nothing AndAlso CurrentForm.Created Then
                 ' BeginInvoke runs the refresh on the form's UI thread, since the line can raise
                 ' this event from another thread. Before the form's handle is created (Created =
                 ' False), BeginInvoke cannot be used, so the event is dropped. The VisibleChanged
                 ' handlers redo the refresh once the form is shown.
-                _Form.BeginInvoke(New DELEGATE_CallStateChanged(AddressOf Invoke_CallStateChanged), CTI, _Call)
+                CurrentForm.BeginInvoke(New DELEGATE_CallStateChanged(AddressOf Invoke_CallStateChanged), CTI, _Call)
             End If
         Catch ex As Exception
             Logging.TraceError(ex)
@@ -388,8 +389,9 @@ Public Class CTILine_StatusStrip
             _Form = _Parent.FindForm
         End If
 
-        If _Form IsNot Nothing AndAlso _Form.Created Then
-            _Form.BeginInvoke(New DELEGATE_LineStateChanged(AddressOf Invoke_LineStateChanged), Sender)
+        Dim CurrentForm As Form = _Form
+        If CurrentForm IsNot Nothing AndAlso CurrentForm.Created Then
+            CurrentForm.BeginInvoke(New DELEGATE_LineStateChanged(AddressOf Invoke_LineStateChanged), Sender)
         End If
 
     End Sub
