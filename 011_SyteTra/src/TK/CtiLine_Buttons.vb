@@ -106,8 +106,9 @@ Namespace TK
                 ' The line may raise this event on a thread other than the form's. BeginInvoke
                 ' queues the update on the form's thread and returns without waiting. Created is
                 ' checked first because BeginInvoke needs the form's window handle.
-                If _Form IsNot Nothing AndAlso _Form.Created Then
-                    _Form.BeginInvoke(New DELEGATE_CallStateChanged(AddressOf Invoke_CallStateChanged), New Object() {CTI, _Call})
+                Dim CurrentForm As Form = _Form
+                If CurrentForm IsNot Nothing AndAlso CurrentForm.Created Then
+                    CurrentForm.BeginInvoke(New DELEGATE_CallStateChanged(AddressOf Invoke_CallStateChanged), New Object() {CTI, _Call})
                 End If
             Catch ex As Exception
                 Logging.TraceError(ex)
@@ -203,8 +204,9 @@ Namespace TK
 #End Region
 
         Private Sub TK_CTILine_LineStateChanged(ByVal Sender As Object) Handles TK_CTILine.LineStateChanged
-            If _Form IsNot Nothing AndAlso _Form.Created Then
-                _Form.BeginInvoke(New DELEGATE_LineStateChanged(AddressOf Invoke_LineStateChanged), New Object() {Sender})
+            Dim CurrentForm As Form = _Form
+            If CurrentForm IsNot Nothing AndAlso CurrentForm.Created Then
+                CurrentForm.BeginInvoke(New DELEGATE_LineStateChanged(AddressOf Invoke_LineStateChanged), New Object() {Sender})
             End If
         End Sub
 
