@@ -781,9 +781,9 @@ Partial Public Class c7Days
         '   XXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX
         ''   Colorising the Week-end
         'XXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX
-        Dim speialDay As SpecialDays.SpecialDay
+        Dim SpecialDay As SpecialDays.SpecialDay
         For Each day As cDay In Me.Days
-            speialDay = [Global].mySpecialDayGroup(day.DayDate)
+            SpecialDay = [Global].mySpecialDayGroup(day.DayDate)
 
             ' The per-person width is an Integer, so the remainder of the day width stays outside
             ' the person columns.
@@ -813,24 +813,24 @@ Partial Public Class c7Days
                 End If
             Next
 
-            If Not speialDay Is Nothing Then
+            If Not SpecialDay Is Nothing Then
                 ' DayType 1 tints the whole day. DayType 2 fills a triangle between the 8 and 17
                 ' o'clock rows.
-                If speialDay.DayType = 1 Then
+                If SpecialDay.DayType = 1 Then
                     If Me.UseSimpleGraphics = False Then
-                        Dim XPGradient As New SolidBrush(System.Drawing.Color.FromArgb(100, speialDay.BackColor))
+                        Dim XPGradient As New SolidBrush(System.Drawing.Color.FromArgb(100, SpecialDay.BackColor))
                         g.FillRectangle(XPGradient, DayRect)
                     Else
-                        Dim XPGradient As New SolidBrush(speialDay.BackColor)
+                        Dim XPGradient As New SolidBrush(SpecialDay.BackColor)
                         g.FillRectangle(XPGradient, DayRect)
                     End If
 
-                ElseIf speialDay.DayType = 2 Then
+                ElseIf SpecialDay.DayType = 2 Then
                     If Me.UseSimpleGraphics = False Then
-                        Dim XPGradient As New SolidBrush(speialDay.BackColor)
+                        Dim XPGradient As New SolidBrush(SpecialDay.BackColor)
                         g.FillPolygon(XPGradient, New Point() {New Point(day.Left, Me.Hour(8).Top), New Point(day.Left + day.Width, Me.Hour(17).Top), New Point(day.Left + day.Width, Me.Hour(8).Top)})
                     Else
-                        Dim XPGradient As New SolidBrush(speialDay.BackColor)
+                        Dim XPGradient As New SolidBrush(SpecialDay.BackColor)
                         g.FillPolygon(XPGradient, New Point() {New Point(day.Left, Me.Hour(8).Top), New Point(day.Left + day.Width, Me.Hour(17).Top), New Point(day.Left + day.Width, Me.Hour(8).Top)})
 
                     End If
