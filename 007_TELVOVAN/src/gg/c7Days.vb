@@ -187,7 +187,6 @@ Partial Public Class c7Days
             If Me.Width > Me.MaxWidth Then
                 Me.MaxWidth = Me.Width * 1.5
             End If
-            Dim mt As Object = (Me.MaxHeight * Me.MaxWidth) / (1024 * 1024)
             ' MaximumBuffer is raised to the requested size before Allocate, so the buffers come
             ' from this context.
             If context.MaximumBuffer.Height < Me.MaxHeight Or context.MaximumBuffer.Width < Me.MaxWidth Then
