@@ -1,6 +1,5 @@
 Module Module1
     Public ImageListAppo As ImageList
-    Public ss
 
     Public ReadOnly Property context As BufferedGraphicsContext
         Get
