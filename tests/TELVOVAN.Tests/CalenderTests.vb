@@ -215,6 +215,20 @@ Public Class CalenderTests
     End Sub
 
     <Fact>
+    Public Sub Drag_InTheTeamView_MarksTheTimesOfTheNewAppointment()
+        Form.TeamButton.PerformClick()
+        Pump()
+        Dim Team As cTeamView = Table.Planer
+        Dim Thursday As cDay = Team.Day(Monday.AddDays(3))
+        Dim Y As Integer = Team.Rows(2).Top + 5
+        Dim Front As Panel = FrontPanel(Team.BackPanel)
+        Raise(Front, "OnMouseMove", Mouse(MouseButtons.Left, Thursday.Left + Team.Hour(9).Left * Thursday.WidthFactor + 1, Y))
+        Raise(Front, "OnMouseMove", Mouse(MouseButtons.Left, Thursday.Left + Team.Hour(11).Left * Thursday.WidthFactor + 1, Y))
+        Dim Mark As Label = Front.Controls.OfType(Of Label)().Single(Function(L) L.Text.StartsWith("Termin von:"))
+        Assert.Equal("Termin von: 09:00" & vbNewLine & "bis: 11:00", Mark.Text)
+    End Sub
+
+    <Fact>
     Public Sub Holidays_AreShown_AndTheHostMenuActsOnTheAppointment()
         Dim Week As c7Days = Table.Planer
         Dim Friday As Date = Monday.AddDays(4)
