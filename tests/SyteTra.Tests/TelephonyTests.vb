@@ -198,6 +198,32 @@ Public Class TelephonyTests
     End Sub
 
     <Fact>
+    Public Sub StatusStripWithoutDialButtonShowsTheLinesStateFromTheStart()
+        Dim CTI As I_CTI = Line()
+        Dim CallID As String = Offer(CTI, "030666666")
+        ' A strip without a dial button, as the panel's number box alone would have it.
+        Dim Form As New Form With {.Text = "CTI", .Width = 400, .Height = 80}
+        Dim Strip As New ToolStrip()
+        Dim ReleaseB As New ToolStripButton("Auflegen"), TransferB As New ToolStripButton("Verbinden"), TakeB As New ToolStripButton("Annehmen")
+        Strip.Items.AddRange({ReleaseB, TransferB, TakeB})
+        Dim Number As New TextBox With {.Dock = DockStyle.Bottom}
+        Form.Controls.Add(Strip)
+        Form.Controls.Add(Number)
+        Form.Show()
+        Dim Buttons As CTILine_StatusStrip = Nothing
+        Try
+            Buttons = New CTILine_StatusStrip(Nothing, ReleaseB, TransferB, TakeB, Number, Form, CTI, False)
+            ' No call event follows: the strip shows the ringing call by the refresh it queues itself.
+            WaitFor(Function() TakeB.Visible And Not TransferB.Visible, "take-call button shown")
+        Finally
+            If Buttons IsNot Nothing Then Buttons.Dispose()
+            Form.Close()
+            CTI.ReleaseCall(CallID)
+            WaitFor(Function() CTI.Calls.Count = 0, "dropped call")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub TwoCallsAreTransferredOrConferencedAndAnOfferedCallRedirected()
         Dim CTI As I_CTI = Line()
         ' Transfer: the held caller is joined to the consulted party, both leave the line.
