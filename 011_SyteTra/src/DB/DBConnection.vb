@@ -551,14 +551,15 @@ Public Class DBConnection
                     ' are not returned. Owner and name come from result columns 1 and 2.
                     Dim CMD As DbCommand = GetCommand("sp_tables N'" & TableName.Replace("'", "''") & "', N'%', NULL, N'''TABLE'''")
                     Try
-                        Dim Reader As DbDataReader = CMD.ExecuteReader
-                        Do While Reader.Read
-                            Dim TI As New TableInfo
-                            TI.Owner = Reader.Item(1)
-                            TI.TableName = Reader.Item(2)
-                            Rep.Add(TI)
-                        Loop
-                        Reader.Close()
+                        Using Reader As DbDataReader = CMD.ExecuteReader
+                            Do While Reader.Read
+                                Dim TI As New TableInfo
+                                TI.Owner = Reader.Item(1)
+                                TI.TableName = Reader.Item(2)
+                                Rep.Add(TI)
+                            Loop
+                            Reader.Close()
+                        End Using
                     Catch ex As Exception
                         Logging.TraceError(ex)
                     End Try
@@ -638,11 +639,12 @@ Public Class DBConnection
                     ' reported with Primary False.
                     Dim CMD As DbCommand = GetCommand("sp_pkeys N'" & TableName.Replace("'", "''") & "'")
                     Try
-                        Dim Reader = CMD.ExecuteReader
-                        Do While Reader.Read
-                            PrimaryRows.Add(Reader.Item(3).ToString)
-                        Loop
-                        Reader.Close()
+                        Using Reader = CMD.ExecuteReader
+                            Do While Reader.Read
+                                PrimaryRows.Add(Reader.Item(3).ToString)
+                            Loop
+                            Reader.Close()
+                        End Using
                     Catch ex As Exception
 
                     End Try
@@ -650,29 +652,30 @@ Public Class DBConnection
                     Dim RTi As New List(Of ColumnInfo)
                     CMD = GetCommand("sp_columns N'" & TableName.Replace("'", "''") & "', N'%', NULL, N'" & ColumnName.Replace("'", "''") & "'")
                     Try
-                        Dim Reader As DbDataReader = CMD.ExecuteReader
-                        ' The blank entry is added only when the column query itself succeeded.
-                        If WithEmptyItem Then
-                            Dim TI As New ColumnInfo
-                            TI.ColumnName = ""
-                            RTi.Add(TI)
-                        End If
-                        ' sp_columns result columns: 1 owner, 2 table, 3 column, 4 type code, 5
-                        ' type name, 6 precision, 10 nullable flag. An error ends the loop but
-                        ' keeps the rows read so far.
-                        Do While Reader.Read
-                            Dim TI As New ColumnInfo
-                            TI.Owner = Reader.Item(1).ToString
-                            TI.TableName = Reader.Item(2).ToString
-                            TI.ColumnName = Reader.Item(3).ToString
-                            TI.TypName = Reader.Item(5).ToString
-                            TI.TypNb = Reader.Item(4).ToString
-                            TI.Defined_Lenght = Reader.Item(6).ToString
-                            TI.Nullable = IIf(Reader.Item(10) = 0, False, True)
-                            TI.Primary = PrimaryRows.Contains(TI.ColumnName)
-                            RTi.Add(TI)
-                        Loop
-                        Reader.Close()
+                        Using Reader As DbDataReader = CMD.ExecuteReader
+                            ' The blank entry is added only when the column query itself succeeded.
+                            If WithEmptyItem Then
+                                Dim TI As New ColumnInfo
+                                TI.ColumnName = ""
+                                RTi.Add(TI)
+                            End If
+                            ' sp_columns result columns: 1 owner, 2 table, 3 column, 4 type code, 5
+                            ' type name, 6 precision, 10 nullable flag. An error ends the loop but
+                            ' keeps the rows read so far.
+                            Do While Reader.Read
+                                Dim TI As New ColumnInfo
+                                TI.Owner = Reader.Item(1).ToString
+                                TI.TableName = Reader.Item(2).ToString
+                                TI.ColumnName = Reader.Item(3).ToString
+                                TI.TypName = Reader.Item(5).ToString
+                                TI.TypNb = Reader.Item(4).ToString
+                                TI.Defined_Lenght = Reader.Item(6).ToString
+                                TI.Nullable = IIf(Reader.Item(10) = 0, False, True)
+                                TI.Primary = PrimaryRows.Contains(TI.ColumnName)
+                                RTi.Add(TI)
+                            Loop
+                            Reader.Close()
+                        End Using
                     Catch ex As Exception
                         Logging.TraceError(ex)
                     End Try
@@ -1231,8 +1234,8 @@ Public Class DBConnection
         Dim sqlCmd As DbCommand = Nothing
         sqlCmd = GetCommand(SQL)
         If sqlCmd Is Nothing Then Throw New Exception("Cannot execute DML because DBCommand Is Nothing.")
+        Dim sqlReader As DbDataReader = Nothing
         Try
-            Dim sqlReader As DbDataReader = Nothing
             sqlReader = sqlCmd.ExecuteReader()
             resTable = New DataTable(TableName)
             resTable.Load(sqlReader, LoadOption.PreserveChanges)
@@ -1240,6 +1243,9 @@ Public Class DBConnection
         Catch ex As Exception
             resTable = Nothing
             Throw New Exception("Error executing DML.", ex)
+        Finally
+            If sqlReader Is Nothing = False Then sqlReader.Close()
+            sqlCmd.Dispose()
         End Try
         Return resTable
     End Function
