@@ -194,7 +194,7 @@ Public Class Form_Edit_ControlV5
     ''' <summary>
     ''' With nothing pending, a left drag moves the selected control by the offset from the press
     ''' point, snapped to the grid; the host itself never moves. With no button pressed, only the
-    ''' cursor changes: within 5 pixels of the right edge it shows vertical sizing, and containers
+    ''' cursor changes: within 5 pixels of the right edge it shows horizontal sizing, and containers
     ''' keep the default cursor. With a control pending, the rubber-band panel follows the drag.
     ''' </summary>
     Private Sub _MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
@@ -215,7 +215,7 @@ Public Class Form_Edit_ControlV5
                         If TypeOf ctrl Is TabPage Or TypeOf ctrl Is Panel Or TypeOf ctrl Is Form Or TypeOf ctrl Is GroupBox Then
                             ParentControl.FindForm.Cursor = Cursors.Default
                         Else
-                            ParentControl.FindForm.Cursor = Cursors.SizeNS
+                            ParentControl.FindForm.Cursor = Cursors.SizeWE
                         End If
                         If SizeLabel IsNot Nothing Then
                             SizeLabel.Dispose()
