@@ -651,12 +651,12 @@ Public Class Form_Edit_Control2
                 If ctr Is Me.ParentControl Then
                 Else
 
+                    ParentControl.SelectNextControl(ctr, True, True, False, True)
                     If ControlSelector IsNot Nothing Then
                         For Each item As Control In Me.PropertyGrid1.SelectedObjects
                             item.Dispose()
                         Next
                     End If
-                    ParentControl.SelectNextControl(ctr, True, True, False, True)
 
                     ctr.Dispose()
                     RefreshControls()
