@@ -409,6 +409,16 @@ Public Class ServicesTests
         Dim Saved = Directory.GetFiles(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "EldeTia"), "*.Config.xml", SearchOption.AllDirectories)
         Assert.Contains(Saved, Function(f) File.ReadAllText(f).Contains("2026-03-02"))
     End Sub
+
+    <Fact>
+    Public Sub CalendarWeeksFollowIsoAtTheYearsEndsAndUnixTimeGoesPast2038()
+        ' 30 December 2024 is the Monday of week 1 of 2025; 2021 began on a Friday, so its week 1 starts on 4 January.
+        Assert.Equal(1, DateTime_Functions.GetKW(New Date(2024, 12, 30)))
+        Assert.Equal(New Date(2021, 1, 4), DateTime_Functions.GetKWDatum(1, 2021))
+        Assert.Equal(New Date(2021, 1, 11), DateTime_Functions.GetKWDatum(2, 2021))
+        Dim Later As New Date(2040, 6, 1, 12, 0, 0)
+        Assert.Equal(Later, DateTime_Functions.UnixToDateTime(DateTime_Functions.DateTimeToUnix(Later)))
+    End Sub
 #End Region
 
 #Region "Threads and timers"
