@@ -112,6 +112,27 @@ Public Class DatabaseTests
     End Sub
 
     <Fact>
+    Public Sub ANewRowIsSavedWithItsCreatorAndCreationDate()
+        Dim Con = OpenConnection("Anlage")
+        Dim T = NewTable(Con, "(id integer primary key, name varchar(20), angelegt_von varchar(20), angelegt_am varchar(40))")
+        Dim Creator = DBTableHandler.CurrentPersonalID
+        Try
+            DBTableHandler.CurrentPersonalID = "agent1"
+            Dim Handler As New Kunden With {.TableName = T, .ConnectionName = "Anlage", .CreatePersonKey = "angelegt_von", .CreateDateKey = "angelegt_am"}
+            Dim Row = Handler.Add()
+            Row("id") = 1
+            Row("name") = "Anna"
+            Handler.Adding(Row)
+            Assert.Equal("agent1", Query(Con, "select angelegt_von from " & T & " where id = ?", 1))
+            Assert.IsType(Of String)(Query(Con, "select angelegt_am from " & T & " where id = ?", 1))
+        Finally
+            DBTableHandler.CurrentPersonalID = Creator
+            Con.SqlExecuteNonQuery("drop table " & T)
+            Con.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub RowValuesAreConvertedByTheTypeOfTheirColumn()
         Dim Con = OpenConnection("Werte")
         Dim T = NewTable(Con, "(id integer primary key, name varchar(10), menge integer, rabatt double precision, seit timestamp, aktiv boolean)",
