@@ -313,6 +313,34 @@ Public Class UITests
     End Sub
 
     <Fact>
+    Public Sub DataBindingDialogCancelledKeepsTheBindingItHad()
+        Dim Table As New System.Data.DataTable("Kunden")
+        Table.Columns.Add("Ort")
+        Table.Columns.Add("Name")
+        Dim Source As New BindingSource With {.DataSource = Table}
+        Using F As New Form
+            Dim Box As New TextBox
+            F.Controls.Add(Box)
+            Box.DataBindings.Add("Text", Source, "Name")
+            F.Show()
+            Dim Timer As New Timer With {.Interval = 200}
+            AddHandler Timer.Tick, Sub()
+                                       Dim Dialog = Application.OpenForms.OfType(Of Form_DataBinding).FirstOrDefault
+                                       If Dialog Is Nothing Then Exit Sub
+                                       Timer.Stop()
+                                       Dim Tree = CType(Dialog.Controls.Find("BS_TreeView", True)(0), TreeView)
+                                       Tree.SelectedNode = Tree.Nodes(1).Nodes(0)
+                                       CType(Dialog.Controls.Find("Cancel_Button", True)(0), Button).PerformClick()
+                                   End Sub
+            Timer.Start()
+            Dim Items As New Collection
+            Items.Add(Source)
+            Assert.Equal(DialogResult.Cancel, Form_DataBinding.ShowDialog(F, Box, Items))
+            Assert.Equal("Name", Box.DataBindings("Text").BindingMemberInfo.BindingField)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub FlowPanelLaysItsItemsOutInBalancedColumns()
         Using F As New Form With {.ClientSize = New System.Drawing.Size(400, 300)}
             Dim Flow As New TS_FlowPanel With {.FlowDirection = FlowDirection.TopDown, .PreferredItemSize = New System.Drawing.Size(150, 30), .Bounds = New System.Drawing.Rectangle(0, 0, 310, 200)}
