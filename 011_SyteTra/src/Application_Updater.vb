@@ -120,11 +120,11 @@ Public Class Application_Updater
         Dim UpdateDir As New DirectoryInfo(UpdatePath)
         If UpdateDir.Exists Then
 
-          Dim source_dir As New DirectoryInfo(DestinationPath)
-          If Not source_dir.Exists Then source_dir.Create()
+          Dim destination_dir As New DirectoryInfo(DestinationPath)
+          If Not destination_dir.Exists Then destination_dir.Create()
 
           'Alte Dateien löschen
-          For Each fi As FileInfo In source_dir.GetFiles("*.*_tmp")
+          For Each fi As FileInfo In destination_dir.GetFiles("*.*_tmp")
             Try
               fi.Delete()
             Catch ex As Exception
