@@ -12,10 +12,10 @@ Public Class ESOffice
         If Value Is Nothing Or Value = 0 Then Return DefaultColor
         'konvertieren der Farbwerte für alle COLOR Member.
         Value = CInt(Value)
-        rgbRED = (Value And &HFF0000) / &H10000
+        rgbBLUE = (Value And &HFF0000) / &H10000
         rgbGREEN = (Value And &HFF00) / &H100
-        rgbBLUE = Value And &HFF
-        Return Color.FromArgb(rgbBLUE, rgbGREEN, rgbRED)
+        rgbRED = Value And &HFF
+        Return Color.FromArgb(rgbRED, rgbGREEN, rgbBLUE)
     End Function
 
     ''' <summary>
@@ -25,8 +25,7 @@ Public Class ESOffice
     ''' <returns>Integer Farbe</returns>
     ''' <remarks></remarks>
     Public Shared Function ColorToES(ByVal SystemColor As Color) As Integer
-        Dim Colort As Integer = (((SystemColor.B * (&H10000)) + (SystemColor.G * (&H100))) + (SystemColor.R))
-        Return Colort
+        Return (((SystemColor.B * (&H10000)) + (SystemColor.G * (&H100))) + (SystemColor.R))
     End Function
 
     ''' <summary>
