@@ -39,7 +39,6 @@ Public Class DateTime_Functions
         If _Date = "00:00:00" Then
             Return 0
         End If
-        Dim Min As Long = CLng(_Date.Subtract(CDate("01.01.1970")).TotalSeconds - DateTime_Functions.TZ)
         Dim UnixDate As Long = CLng(_Date.ToUniversalTime.Subtract(UnixBase).TotalSeconds)
         Return UnixDate
     End Function
@@ -121,7 +120,7 @@ Public Class DateTime_Functions
     ''' <returns>Datum für die abgefragte KW</returns>
     ''' <remarks></remarks>
     Public Shared Function GetKWDatum(ByVal KW As Short, ByVal Jahr As Short) As Date
-        Dim Datum As Date = CDate("01.01." & CInt(Jahr))
+        Dim Datum As Date = CDate("01.01." & Jahr)
         Dim Tag1Nummer As Short = Weekday(Datum, FirstDayOfWeek.Monday) - 1
         If Tag1Nummer > 3 Then
             Tag1Nummer = CShort(Tag1Nummer - 7)
