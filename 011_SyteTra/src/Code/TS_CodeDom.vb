@@ -28,9 +28,9 @@ Public Class TS_CodeDom
         If SourceCode.Trim = "" Then Return Nothing
         Dim Filename As String = ""
         If AssemblyName <> "" Then
-            Dim DirLIC As New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\EldeTia\" & My.Application.Info.ProductName & "\Assembly")
-            If Not DirLIC.Exists Then DirLIC.Create()
-            Filename = DirLIC.FullName & "\" & AssemblyName
+            Dim AssemblyDir As New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\EldeTia\" & My.Application.Info.ProductName & "\Assembly")
+            If Not AssemblyDir.Exists Then AssemblyDir.Create()
+            Filename = AssemblyDir.FullName & "\" & AssemblyName
             If File.Exists(Filename) Then
                 'Assembly aus Datei starten
                 Logging.TraceInformation("Lade vohandene Assembly: " & Filename)
