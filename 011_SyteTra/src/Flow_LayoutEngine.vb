@@ -38,7 +38,6 @@ Friend Class Flow_LayoutEngine
         If NumberOfColumns < 1 Then NumberOfColumns = 1
         If NumberOfColumns > numVisiableControls Then NumberOfColumns = numVisiableControls
 
-        Dim spacing As Double = Fix(3.6)
         ' Balances the rows. 5 items in 4 columns need 2 rows, which fill only 3 columns, so the
         ' width is split by 3.
         Dim VerticalItems As Double = RoundUp(numVisiableControls / NumberOfColumns)
