@@ -489,7 +489,6 @@ Public Class Control_Serializer
                     ElseIf P.PropertyType Is GetType(System.Windows.Forms.FlatButtonAppearance) Then
 
                     Else
-                        Dim pName As String = P.PropertyType.ToString.ToUpper()
 
 
                         Logging.TraceWarning("NOT FOUND " & c.Name & " " & P.PropertyType.ToString(), Nothing, Log.TraceMessage.DisplayTypes.Log_Only)
