@@ -67,12 +67,13 @@ Public Class Registry
     ''' <returns>value from registry</returns>
     ''' <remarks></remarks>
     Public Shared Function GetLocalKey(ByVal AddFolderName As String, ByVal Name As String, ByVal DefaultValue As Object) As Object
-        Dim rk As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(Base_KeyName & AddFolderName)
-        If Not rk Is Nothing Then
-            Return rk.GetValue(Name, DefaultValue)
-        Else
-            Return DefaultValue
-        End If
+        Using rk As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(Base_KeyName & AddFolderName)
+            If Not rk Is Nothing Then
+                Return rk.GetValue(Name, DefaultValue)
+            Else
+                Return DefaultValue
+            End If
+        End Using
     End Function
     ''' <summary>
     ''' Sets a Registry Key to the specified value
@@ -82,18 +83,20 @@ Public Class Registry
     ''' <param name="Value">Value of key</param>
     ''' <remarks></remarks>
     Public Shared Sub SetLocalKey(ByVal AddFolderName As String, ByVal Name As String, ByVal Value As Object)
-        Dim rk As RegistryKey
+        Dim rk As RegistryKey = Nothing
         Try
             rk = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(Base_KeyName & AddFolderName, True)
             If Not rk Is Nothing Then
                 rk.SetValue(Name, Value)
             Else
-                Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Base_KeyName & AddFolderName, RegistryKeyPermissionCheck.ReadWriteSubTree)
+                Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Base_KeyName & AddFolderName, RegistryKeyPermissionCheck.ReadWriteSubTree).Close()
                 rk = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(Base_KeyName & AddFolderName, True)
                 rk.SetValue(Name, Value)
             End If
         Catch ex As Exception
             Logging.TraceError("Error in Reg Key-Setting ", AddFolderName & " " & Name, ex)
+        Finally
+            If Not rk Is Nothing Then rk.Close()
         End Try
     End Sub
     ''' <summary>
@@ -139,21 +142,24 @@ Public Class Registry
             If Not rk Is Nothing Then
                 rk.SetValue(Name, Value, ValueKind)
             Else
-                Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(FolderName, RegistryKeyPermissionCheck.ReadWriteSubTree)
+                Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(FolderName, RegistryKeyPermissionCheck.ReadWriteSubTree).Close()
                 rk = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(FolderName, True)
                 rk.SetValue(Name, Value, ValueKind)
             End If
         Catch ex As Exception
             Logging.TraceError("Error in Reg SetClassRootKey ", FolderName & " " & Name, ex)
+        Finally
+            If Not rk Is Nothing Then rk.Close()
         End Try
     End Sub
     Public Shared Function GetClassesRootKey(ByVal FolderName As String, ByVal Name As String, ByVal DefaultValue As Object) As Object
-        Dim rk As RegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(FolderName)
-        If Not rk Is Nothing Then
-            Return rk.GetValue(Name, DefaultValue)
-        Else
-            Return DefaultValue
-        End If
+        Using rk As RegistryKey = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(FolderName)
+            If Not rk Is Nothing Then
+                Return rk.GetValue(Name, DefaultValue)
+            Else
+                Return DefaultValue
+            End If
+        End Using
     End Function
 #End Region
 
