@@ -558,14 +558,15 @@ Public Class xml_Serializer
     ''' <returns>String im Hardcodierten</returns>
     ''' <remarks>der Objekttyp muss [Serializable()] besitzen </remarks>
     Public Shared Function SerializeSoap(ByVal obj As Object) As String
-        If SerializeSoap(obj, "C:\Temp\tt.txt") = True Then
-            Dim fi As New IO.FileInfo("C:\Temp\tt.txt")
+        Dim fi As New IO.FileInfo(My.Computer.FileSystem.GetTempFileName)
+        If SerializeSoap(obj, fi.FullName) = True Then
             If fi.Exists Then
                 Dim Sr As IO.StreamReader
                 Dim tts As String
                 Sr = fi.OpenText
                 tts = Sr.ReadToEnd
                 Sr.Close()
+                fi.Delete()
                 Return tts
             Else
                 Return Nothing
