@@ -263,6 +263,20 @@ Public Class ServicesTests2
         Assert.Equal(9002, State("PORT"))
         Call New Setup.CustomSetupAction With {.Context = New System.Configuration.Install.InstallContext()}.Uninstall(State)
     End Sub
+
+    <Fact>
+    Public Sub SetupWithoutAConnectionStringIsUninstalled()
+        NewLogWriter()
+        Dim Action As New Setup.CustomSetupAction With {.Context = New System.Configuration.Install.InstallContext()}
+        For Each P In {"ARTICLENR=28575", "TARGETDIR=" & NewProgramFolder(), "CID=ABCDEFGH", "SERVER=tsserver:9002", "LOGONTYPE=1"}
+            Action.Context.Parameters.Add(P.Split("="c)(0), P.Substring(P.IndexOf("="c) + 1))
+        Next
+        Dim State As New Hashtable
+        Action.Install(State)
+        ' The state keeps the missing connection string as Nothing; the uninstall reads it back.
+        Assert.True(State.Contains("CONNECTIONSTRING"))
+        Call New Setup.CustomSetupAction With {.Context = New System.Configuration.Install.InstallContext()}.Uninstall(State)
+    End Sub
 #End Region
 
 #Region "Hosts that can't be had"
