@@ -207,7 +207,9 @@ Public Class TS_TreeView
                             ' through that gap, so the node looks like it has no check box.
                             bnd.Offset(-ItemHeight, 0)
                             e.Graphics.FillRectangle(Brushes.White, bnd)
-                            e.Graphics.DrawLine(New Pen(Me.LineColor, 1), bnd.Left - Me.Indent + 12, bnd.Top + bnd.Height \ 2, bnd.Left + bnd.Width, bnd.Top + bnd.Height \ 2)
+                            Using LinePen As New Pen(Me.LineColor, 1)
+                                e.Graphics.DrawLine(LinePen, bnd.Left - Me.Indent + 12, bnd.Top + bnd.Height \ 2, bnd.Left + bnd.Width, bnd.Top + bnd.Height \ 2)
+                            End Using
 
                     End Select
                     '
@@ -239,7 +241,9 @@ Public Class TS_TreeView
                         If tn.Inactive Then
                             ' A white layer at alpha 160 fades the 16x16 icon to the left of the
                             ' text.
-                            e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(160, Color.White)), e.Bounds.X - 16, e.Bounds.Y, 16, 16)
+                            Using VeilBrush As New SolidBrush(Color.FromArgb(160, Color.White))
+                                e.Graphics.FillRectangle(VeilBrush, e.Bounds.X - 16, e.Bounds.Y, 16, 16)
+                            End Using
                         End If
                     End If
                     If TypeOf tn.Tag Is SyteTra.Tree.I_TreeNodeBindable Then
