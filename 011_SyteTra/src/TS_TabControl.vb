@@ -71,7 +71,7 @@ Public Class TS_TabControl
                 e.Graphics.DrawImage(img1, imgLocation)
             End If
 
-            If e.State = DrawItemState.Focus Then e.DrawFocusRectangle()
+            If (e.State And DrawItemState.Focus) = DrawItemState.Focus Then e.DrawFocusRectangle()
 
             '..Draw as Text
             TextRenderer.DrawText(DirectCast(e.Graphics, IDeviceContext), tb1.Text, e.Font, tpBounds, ts1.ForeColor)
