@@ -72,7 +72,7 @@ Public Class TS_List(Of T)
 
     Public Shadows Sub Insert(index As Integer, item As T)
         If Me.EnableListLimit = True Then
-            If Me.Count = _ListLimit Then
+            If Me.Count >= _ListLimit Then
                 RaiseEvent ListLimit_Exceeded(Me, New AnzahlEventArgs(Me.Count))
                 Exit Sub
             End If
@@ -85,8 +85,8 @@ Public Class TS_List(Of T)
     Public Shadows Sub InsertRange(index As Integer, collection As IEnumerable(Of T))
         If Me.EnableListLimit = True Then
             ' The collection must implement ICollection(Of T). The whole range is refused once the
-            ' sum reaches the limit, so nothing is partly added.
-            If Me.Count + DirectCast(collection, ICollection(Of T)).Count >= _ListLimit Then
+            ' sum exceeds the limit, so nothing is partly added.
+            If Me.Count + DirectCast(collection, ICollection(Of T)).Count > _ListLimit Then
                 RaiseEvent ListLimit_Exceeded(Me, New AnzahlEventArgs(Me.Count))
                 Exit Sub
             End If
