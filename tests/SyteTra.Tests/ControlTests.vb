@@ -150,6 +150,18 @@ Public Class ControlTests
     End Sub
 
     <Fact>
+    Public Sub TextBoxBoundStraightToATableTakesTyping()
+        Dim Table = NewTable("Name", GetType(String), "Meier")
+        Dim Box As New TS_TextBox
+        Box.DataBindings.Add("Text", Table, "Name")
+        Using F = NewForm(Box)
+            Box.Text = "Meierhof"
+            Box.DataBindings("Text").WriteValue()
+            Assert.Equal("Meierhof", Table.Rows(0)("Name"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TextBoxShowsItsCaptionOnlyWhileEmpty()
         Dim Box As New TS_TextBox With {.Caption = "Suchbegriff"}
         Using F = NewForm(Box)
