@@ -225,6 +225,19 @@ Public Class ControlTests
     End Sub
 
     <Fact>
+    Public Sub DateSelectorTurnedToEndDatesOffersTheLastDayOfTheWeek()
+        Dim Selector As New TS_DateSelector
+        Using F = NewForm(Selector)
+            Selector.TheDateIs = TS_DateSelector.DateIsType.EndDate
+            Selector.InitSelector()
+            Find(Of ComboBox)(Selector, "Type_ComboBox").SelectedIndex = 4
+            Assert.Equal("Diese Woche", Selector.Value.Name)
+            ' Day 7 of the week counted from its Sunday.
+            Assert.Equal(Today.AddDays(-Today.DayOfWeek + 7), Find(Of DateTimePicker)(Selector, "Date_DateTimePicker").Value.Date)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ColorSelectShowsAndReturnsTheColourPickedInItsDialog()
         Dim Select1 As New TS_ColorSelect With {.SelectedColor = Color.Orange}
         Using F = NewForm(Select1)
