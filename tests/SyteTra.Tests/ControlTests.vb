@@ -339,6 +339,33 @@ Public Class ControlTests
     End Sub
 
     <Fact>
+    Public Sub DropLeavesOutTheRowOfAKeyNoLongerListed()
+        Dim Agents As New List(Of Agent)
+        Dim Selector = NewListSelector(Agents)
+        Selector.SelectedList.Add("9", "9")
+        Selector.Reload()
+        Selector.EndUpdate()
+        Using F = NewForm(Selector)
+            Dim B = Selector.ListView_B
+            Assert.Equal({"Schulz", "9"}, B.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+
+            ' Schulz is dropped onto itself.
+            Dim ItemsType = GetType(DragAndDropListView).GetNestedType("DragItems", Reflection.BindingFlags.NonPublic)
+            Dim Dragged = Activator.CreateInstance(ItemsType)
+            CType(ItemsType.GetField("Items").GetValue(Dragged), List(Of ListViewItem)).Add(B.Items(0))
+            Dim Target = B.PointToScreen(New Point(10, B.Items(0).Bounds.Top + 2))
+            Dim Drop As New DragEventArgs(New DataObject(Dragged), 0, Target.X, Target.Y, DragDropEffects.Move, DragDropEffects.Move)
+            Raise(B, "OnDragOver", Drop)
+            Raise(B, "OnDragDrop", Drop)
+
+            Dim Chosen As New List(Of Agent)
+            Selector.GetObjectList(Chosen)
+            Assert.Equal({Agents(2)}, Chosen)
+            Assert.Equal({"Schulz"}, B.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ListRefusesItemsBeyondItsLimit()
         Dim Calls As New TS_List(Of String) With {.ListLimit = 2, .EnableListLimit = True}
         Dim Exceeded = 0, LastCount = 0
