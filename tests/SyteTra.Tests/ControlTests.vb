@@ -439,6 +439,18 @@ Public Class ControlTests
     End Sub
 
     <Fact>
+    Public Sub GroupPanelCollapsedBeforeItsButtonShowsOpensToItsFullHeight()
+        Dim Group As New TS_GroupPanel With {.Text = "Kunde", .Size = New Size(239, 192)}
+        Group.Collapsed = True
+        Group.Size_ButtonVisible = True
+        Using F = NewForm(Group)
+            Find(Of Button)(Group, "Size_Button").PerformClick()
+            Assert.False(Group.Collapsed)
+            Assert.Equal(192, Group.Height)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub HeaderPanelsShowTheImagesSetWhileShown()
         Dim Panel1 As New TS_HeaderPanel With {.Size = New Size(300, 80)}
         Dim Panel2 As New TS_HeaderPanel2 With {.Size = New Size(300, 80)}
