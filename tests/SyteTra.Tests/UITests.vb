@@ -41,6 +41,19 @@ Public Class UITests
     End Sub
 
     <Fact>
+    Public Sub TickedRootWithoutChildrenStaysTicked()
+        Using F As New Form
+            Dim Tree As New TS_TreeView With {.Dock = DockStyle.Fill, .CheckBoxes = True}
+            F.Controls.Add(Tree)
+            Dim Leaf As New TS_TreeNode("Nord")
+            Tree.Nodes.Add(Leaf)
+            F.Show()
+            Leaf.Checked = True
+            Assert.True(Leaf.Checked)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ContextMenuOfATreeNodeAddsAChildObject()
         Dim Root As New Folder("Kunden", New Folder("Nord"))
         Using F As New Form
