@@ -490,6 +490,20 @@ Public Class UITests
     End Sub
 
     <Fact>
+    Public Sub WizardBackOnItsFirstPageStaysThereAndKeepsItsHistory()
+        Using F As New Wizard
+            F.Show()
+            F.Wiz_Control = F.Pages
+            F.WIZ_Start()
+            F.WIZ_PrePage_Click()
+            Assert.Same(F.Pages.TabPages(0), F.Pages.SelectedTab)
+
+            F.WIZ_NextPage_Click()
+            Assert.Equal(TS_Dialog_Form.ButtonStyles.Finished, F.ButtonsVisible)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DiagramBarPaintsEachValueAsItsShareOfTheWidth()
         Dim Bar As New DiagramBar With {.MaxValue = 100, .Orientation = Orientation.Horizontal}
         Bar.Add("Frei", System.Drawing.Color.Green)
