@@ -106,8 +106,6 @@ Public Class TS_DateSelector
         Else
             Dim A As DateSelector = CType(Type_ComboBox.SelectedItem, DateSelector)
             If (Not (A.SubTypes Is Nothing)) Then
-                Dim B As Object = SubValue_ComboBox.SelectedValue
-
                 ' The sub value is stored as a string.
                 A.SelectedSubValue = CStr(SubValue_ComboBox.SelectedValue)
             End If

@@ -91,7 +91,6 @@ Public Class TS_HeaderPanel
         If MaxHeight < Me.Height Or MaxWidth < Me.Width Or grafx Is Nothing Then
             If Me.Height > MaxHeight Then MaxHeight = Me.Height * 1.2
             If Me.Width > MaxWidth Then MaxWidth = Me.Width * 1.2
-            Dim w = MaxHeight * MaxWidth / 1024 / 1024
 
             ' Enlarges the shared context's maximum buffer so the allocation below fits within it.
             If context.MaximumBuffer.Height < MaxHeight Or context.MaximumBuffer.Width < MaxWidth Then

@@ -85,8 +85,6 @@ Public Class TS_HeaderPanel2 : Inherits Panel
             If MyBase.Height > MaxHeight Then MaxHeight = CInt(MyBase.Height * 1.2)
             If MyBase.Width > MaxWidth Then MaxWidth = CInt(MyBase.Width * 1.2)
 
-            Dim MBarea As Object = MaxHeight * MaxWidth / (1024 * 1024)
-
             ' The shared context is raised to at least the buffer size so Allocate can serve the
             ' request.
             If context.MaximumBuffer.Height < MaxHeight Or context.MaximumBuffer.Width < MaxWidth Then

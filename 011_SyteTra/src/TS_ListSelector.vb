@@ -467,9 +467,7 @@ Public Class TS_ListSelector
                 Else
                     ForeColor = e.Item.ForeColor
                 End If
-                Dim fnt As Font = e.Item.Font
                 Using StrFormat As New StringFormat(StringFormatFlags.NoWrap)
-                Dim TxtFlags As TextFormatFlags = TextFormatFlags.EndEllipsis
                 Dim O As Tree.I_TreeNodeBindable = CType(e.Item.Tag, Tree.I_TreeNodeBindable)
                 If e.ColumnIndex = 0 Then
                     Try
