@@ -74,7 +74,7 @@ Public Class TS_TabControl
             If (e.State And DrawItemState.Focus) = DrawItemState.Focus Then e.DrawFocusRectangle()
 
             '..Draw as Text
-            TextRenderer.DrawText(DirectCast(e.Graphics, IDeviceContext), tb1.Text, e.Font, tpBounds, ts1.ForeColor)
+            TextRenderer.DrawText(e.Graphics, tb1.Text, e.Font, tpBounds, ts1.ForeColor)
         End If
 
     End Sub

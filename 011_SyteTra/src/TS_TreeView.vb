@@ -159,7 +159,7 @@ Public Class TS_TreeView
             ' An unlimited measuring area keeps the text on one line. The 4 extra pixels leave
             ' room after the last character.
             Dim sz As Size = New Size(Integer.MaxValue, Integer.MaxValue)
-            Dim bnd As Rectangle = New Rectangle(e.Bounds.X + 1, e.Bounds.Y, CInt(TextRenderer.MeasureText(e.Graphics, s, Me.Font, sz, tf).Width + 4), e.Bounds.Height)
+            Dim bnd As Rectangle = New Rectangle(e.Bounds.X + 1, e.Bounds.Y, TextRenderer.MeasureText(e.Graphics, s, Me.Font, sz, tf).Width + 4, e.Bounds.Height)
 
             If e.Node.IsVisible Then
 
