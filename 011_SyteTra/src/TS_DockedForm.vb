@@ -871,7 +871,7 @@ Public Class TS_DockedForm
             If _AutoHideIsVisible Then
                 ' Hides only once the cursor leaves a wider margin, so small moves near the bar do
                 ' not make it flicker.
-                InflateRect(rc, GetSystemMetrics(WM_GETMINMAXINFO), GetSystemMetrics(SM_CYDOUBLECLK))
+                InflateRect(rc, GetSystemMetrics(SM_CXDOUBLECLK), GetSystemMetrics(SM_CYDOUBLECLK))
                 If Not PtInRect(rc, pt) Then Me.ShowHiddenAppBar(False)
             End If
         End If
@@ -942,7 +942,7 @@ Public Class TS_DockedForm
 
         ' While floating, a zero size increment on one axis turns off resizing on that axis. Sides
         ' become HTBORDER, and corners fall back to the remaining side.
-        If Edge = TAppBarEdge.abeFloat And HITTEST.HTSIZEFIRST <= htResult And htResult <= VK_CONTROL Then
+        If Edge = TAppBarEdge.abeFloat And HITTEST.HTSIZEFIRST <= htResult And htResult <= HITTEST.HTSIZELAST Then
             Select Case htResult
                 Case HITTEST.HTLEFT, HITTEST.HTRIGHT
                     If FABS.szSizeInc.Width = 0 Then htResult = HITTEST.HTBORDER
@@ -1002,7 +1002,7 @@ Public Class TS_DockedForm
         ' When docked, only the side facing the screen interior resizes; for a left-docked bar
         ' that is only HTRIGHT. A zero increment across the bar's thickness turns off resizing
         ' completely.
-        If (Edge <> TAppBarEdge.abeFloat) And (Edge <> TAppBarEdge.abeUnknown) And HITTEST.HTSIZEFIRST <= htResult And htResult <= VK_CONTROL Then
+        If (Edge <> TAppBarEdge.abeFloat) And (Edge <> TAppBarEdge.abeUnknown) And HITTEST.HTSIZEFIRST <= htResult And htResult <= HITTEST.HTSIZELAST Then
             If ((Me.IsEdgeLeftOrRight(Edge) And FABS.szSizeInc.Width = 0) Or (Not Me.IsEdgeLeftOrRight(Edge) And FABS.szSizeInc.Height = 0)) Then
                 htResult = HITTEST.HTBORDER
             Else
