@@ -74,6 +74,14 @@ Public Class CubeTests
     End Sub
 
     <Fact>
+    Public Sub Value_filter_with_an_empty_value_list_gives_a_valid_SQL_expression()
+        Dim none = SyteTra.bin_Serializer.SerializeHashTableToString(New Hashtable)
+        Dim f As New TS_OlapCubeFilter With {.FieldExpression = "Agent", .FilterType = enTS_OlapCubeFilterType.ByValue, .ExcludedValues = none, .IncludedValues = none}
+        Assert.Equal("1=1 ", f.GetSQLFilterExpression())                                ' nothing excluded: every row
+        Assert.Equal("1=0 ", f.GetSQLFilterExpression(enTS_FilterByValType.Included))    ' nothing included: no row
+    End Sub
+
+    <Fact>
     Public Sub Layout_changed_in_the_grid_is_saved_and_loads_in_another_cube()
         Dim ctl As New TS_OLAPCubeControl
         ctl.CubeLayouts.Add("Agents", Layout("<DataCube><Field Area=""Y"" Expression=""Agent"" /><Field Area=""Fact"" Expression=""Calls"" /></DataCube>"))
