@@ -51,6 +51,19 @@ Public Class OutlookContactSearchTests
     End Sub
 
     <Fact>
+    Public Sub APrefixSearchWithACachedHitStillScansTheUncachedFolders()
+        AddContact(folder, "Jan Vogel", business:="+49 89 100-1")
+        Dim partner = folder.Folders.Add("Partner")
+        AddContact(partner, "Eva Roth", business:="+49 89 100-2")
+        search.AddOutlookFolder(New OutlookFolder(folder.EntryID, False, True))
+        search.AddOutlookFolder(New OutlookFolder(partner.EntryID, False, False))
+
+        search.BuildCache()
+        Assert.True(WaitFor(Function() search.SearchPhonenumber("+49891001").Length = 1))
+        Assert.Equal({"Jan Vogel", "Eva Roth"}, Names(search.SearchPhonenumber("+4989100*")))
+    End Sub
+
+    <Fact>
     Public Sub ContactsAreFoundByTextInTheSubjectOrByPositionalParts()
         AddContact(folder, "Hans Meier", company:="Meier GmbH", postalCode:="70173", city:="Stuttgart")
         AddContact(folder, "Eva Meier", company:="Roth AG", postalCode:="10115", city:="Berlin")
