@@ -73,7 +73,7 @@ Public Class OutlookContactSearch : Implements IDisposable
     ''' searched twice.
     ''' </summary>
     Public Function AddOutlookFolder(outlookFolder As OutlookFolder) As Boolean
-        Dim tempOutlookFolder = False
+        Dim added = False
         Try
             If Not Me.initialized Then
                 Throw New Exception("Outlook connection is not initialized")
@@ -87,10 +87,10 @@ Public Class OutlookContactSearch : Implements IDisposable
                 Throw New Exception("Outlook folder has no entryID - abort")
             End If
 
-            Dim tempOution As Outlook.MAPIFolder = Me.GetFolder(outlookFolder.EntryID)
+            Dim folder As Outlook.MAPIFolder = Me.GetFolder(outlookFolder.EntryID)
 
-            If tempOution IsNot Nothing Then
-                outlookFolder.Name = tempOution.FolderPath
+            If folder IsNot Nothing Then
+                outlookFolder.Name = folder.FolderPath
 
                 If Me.outlookFolders Is Nothing Then
                     Me.outlookFolders = New List(Of OutlookFolder)
@@ -98,13 +98,13 @@ Public Class OutlookContactSearch : Implements IDisposable
 
                 Me.outlookFolders.Add(outlookFolder)
                 Logging.TraceInformation(String.Format("ContactSearch::AddOutlookFolder | Folder {0}: {1} added; Recursive: {2}; Cached: {3}", outlookFolder.EntryID, outlookFolder.Name, outlookFolder.Recursive, outlookFolder.Cached))
-                tempOutlookFolder = True
+                added = True
             End If
 
         Catch ex As Exception
             Logging.TraceError(ex)
         End Try
-        Return tempOutlookFolder
+        Return added
     End Function
 
     ''' <summary>
@@ -151,12 +151,12 @@ Public Class OutlookContactSearch : Implements IDisposable
                 Throw New Exception("Outlook connection is not initialized")
             End If
 
-            Dim tempOution As Outlook.MAPIFolder = Me.appOutlook.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts)
+            Dim folder As Outlook.MAPIFolder = Me.appOutlook.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts)
 
-            If tempOution Is Nothing Then
+            If folder Is Nothing Then
                 Throw New Exception("Cannot get default contact folder")
             Else
-                defaultFolder = New OutlookFolder(tempOution.EntryID, False, False)
+                defaultFolder = New OutlookFolder(folder.EntryID, False, False)
             End If
 
         Catch ex As Exception
@@ -255,10 +255,9 @@ Public Class OutlookContactSearch : Implements IDisposable
         For Each outlookFolder In Me.outlookFolders
             Try
 
-                Dim tempOution = Me.GetFolder(outlookFolder.EntryID)
-                Dim tempRecursive = outlookFolder.Recursive
+                Dim folder = Me.GetFolder(outlookFolder.EntryID)
 
-                For Each eineordner In Me.GetMAPIFolders(tempOution, tempRecursive, Nothing).Values
+                For Each eineordner In Me.GetMAPIFolders(folder, outlookFolder.Recursive, Nothing).Values
                     Dim xOutlookTable As Outlook.Table
                     xOutlookTable = eineordner.GetTable()
                     xOutlookTable = xOutlookTable.Restrict("@SQL=""http://schemas.microsoft.com/mapi/proptag/0x3A08001E"" Like '" & SearchText & "' OR ""http://schemas.microsoft.com/mapi/proptag/0x3A08001E"" Like '+49 (711%' ")
@@ -412,9 +411,9 @@ Public Class OutlookContactSearch : Implements IDisposable
             ' others.
             Try
 
-                Dim tempOution = Me.GetFolder(outlookFolder.EntryID)
+                Dim folder = Me.GetFolder(outlookFolder.EntryID)
 
-                For Each eineordner In Me.GetMAPIFolders(tempOution, outlookFolder.Recursive, Nothing).Values
+                For Each eineordner In Me.GetMAPIFolders(folder, outlookFolder.Recursive, Nothing).Values
                     Dim Items As Outlook.Items
 
                     Items = eineordner.Items.Restrict(filter)
