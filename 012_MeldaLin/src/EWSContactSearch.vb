@@ -63,29 +63,29 @@ Public Class EWSContactSearch
             SearchFilter.Add(New Microsoft.Exchange.WebServices.Data.SearchFilter.IsNotEqualTo(Microsoft.Exchange.WebServices.Data.ContactSchema.BusinessPhone, ""))
 
             Dim offset As Integer = 0
-            Dim mycount As Integer = Int32.MaxValue
-            Dim mmore As Boolean = True
-            While mmore
-                Dim MyView As New ItemView(mycount, offset)
+            Dim pageSize As Integer = Int32.MaxValue
+            Dim moreAvailable As Boolean = True
+            While moreAvailable
+                Dim MyView As New ItemView(pageSize, offset)
                 MyView.OrderBy.Add(Microsoft.Exchange.WebServices.Data.ContactSchema.DisplayName, Microsoft.Exchange.WebServices.Data.SortDirection.Ascending)
                 ' FindItems fetches only ids. The contact fields are then loaded for the whole
                 ' page in one LoadPropertiesForItems call.
                 MyView.PropertySet = New PropertySet(BasePropertySet.IdOnly)
 
-                Dim i As FindItemsResults(Of Microsoft.Exchange.WebServices.Data.Item) = service.FindItems(WellKnownFolderName.Contacts, MyView)
+                Dim results As FindItemsResults(Of Microsoft.Exchange.WebServices.Data.Item) = service.FindItems(WellKnownFolderName.Contacts, MyView)
 
                 ' An empty or missing result ends paging. Otherwise the loop ends when
                 ' MoreAvailable is false.
-                If i Is Nothing OrElse i.Count = 0 Then
+                If results Is Nothing OrElse results.Count = 0 Then
                     Exit While
                 End If
 
 
-                service.LoadPropertiesForItems(i, New PropertySet(ContactSchema.DisplayName, ContactSchema.CompanyName, ContactSchema.BusinessPhone, ContactSchema.CompanyMainPhone, ContactSchema.BusinessFax,
+                service.LoadPropertiesForItems(results, New PropertySet(ContactSchema.DisplayName, ContactSchema.CompanyName, ContactSchema.BusinessPhone, ContactSchema.CompanyMainPhone, ContactSchema.BusinessFax,
                     ContactSchema.MobilePhone, ContactSchema.HomePhone, ContactSchema.HomePhone2, ContactSchema.EmailAddress1,
                     ContactSchema.BusinessAddressCity, ContactSchema.BusinessAddressPostalCode, ContactSchema.BusinessAddressStreet))
 
-                For Each item As Microsoft.Exchange.WebServices.Data.Item In i.Items
+                For Each item As Microsoft.Exchange.WebServices.Data.Item In results.Items
                     ' Each item has its own handler, so one bad item is logged and skipped
                     ' without aborting the page.
                     Try
@@ -108,9 +108,9 @@ Public Class EWSContactSearch
                         SyteTra.Logging.TraceError(ex)
                     End Try
                 Next
-                mmore = i.MoreAvailable
-                If mmore Then
-                    offset += i.Items.Count
+                moreAvailable = results.MoreAvailable
+                If moreAvailable Then
+                    offset += results.Items.Count
                 End If
             End While
             ContactList = temp
