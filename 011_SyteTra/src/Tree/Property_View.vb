@@ -196,6 +196,7 @@ Public Class Property_View
             PropertyGrid_Default.SelectedObject = _SelectetNode.Tag
             ActivePropertyControl = PropertyGrid_Default
             NoPropertyControl_Label.BringToFront()
+            CreateToolStrip(Nothing)
 
           End If
 
