@@ -271,6 +271,7 @@ Public Class Detail_View
         Dim Nodes As List(Of NodeBindable_ObjectList) = SelectedObject.GetSubNodeClasses
         If Not Nodes Is Nothing Then
             For Each NodeList As NodeBindable_ObjectList In Nodes
+                If NodeList Is Nothing Then Continue For
                 If Not NodeList.ObjectList Is Nothing Then
                     ' An item is added when ObjectList is a generic-type instance or a Type. Any
                     ' other ObjectList adds nothing.
