@@ -72,6 +72,7 @@ Partial Public Class Tree_ContextMenue
                 Dim SubNodes As List(Of Tree.NodeBindable_ObjectList) = nb.GetSubNodeClasses
                 If Not SubNodes Is Nothing Then
                     For Each sn In SubNodes
+                        If sn Is Nothing Then Continue For
                         ' Each sub-node descriptor records the target node before its menu item is
                         ' built.
                         sn.ClickedNode = Me.TreeView.ClickedNode
