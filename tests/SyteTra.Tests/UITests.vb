@@ -77,6 +77,39 @@ Public Class UITests
         End Using
     End Sub
 
+    ''' <summary>A folder whose sub-node list starts with an empty entry, which the list may hold.</summary>
+    Public Class FolderWithEmptyEntry
+        Inherits Folder
+        Public Sub New(Name As String, ParamArray Children As Folder())
+            MyBase.New(Name, Children)
+        End Sub
+        Public Overrides Function GetSubNodeClasses() As List(Of NodeBindable_ObjectList)
+            Return New List(Of NodeBindable_ObjectList) From {Nothing, New NodeBindable_ObjectList(Children, "Ordner hinzufügen", Nothing)}
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub ContextMenuAddsAChildPastAnEmptyEntryOfTheSubNodeList()
+        Dim Root As New FolderWithEmptyEntry("Kunden", New Folder("Nord"))
+        Using F As New Form
+            Dim Tree As New TS_TreeView With {.Dock = DockStyle.Fill}
+            F.Controls.Add(Tree)
+            Dim Node As New TS_TreeNode(Root)
+            Node.CreateSubNodes(2)
+            Tree.Nodes.Add(Node)
+            F.Show()
+            Tree.SelectedNode = Node
+            Dim Menu As New Tree_ContextMenue With {.TreeView = Tree}
+
+            Dim Add = Menu.GetContextMenuList().OfType(Of ToolStripMenuItem).First(Function(i) i.Text = "Ordner hinzufügen")
+            Add.PerformClick()
+            Pump(200)
+
+            Assert.Equal(2, Root.Children.Count)
+            Assert.Equal(2, Node.Nodes.Count)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub SearchDialogSelectsTheObjectNamedAndReturnsThePickedAndTheTickedOnes()
         Dim List As New List(Of Folder) From {New Folder("Nord"), New Folder("Süd")}
