@@ -349,6 +349,18 @@ Public Class ServicesTests
         Assert.Equal("+4930123456", Back.BusinessPhone)
         Assert.Equal("Berlin", Back.BusinessAddress.City)
     End Sub
+
+    <Fact>
+    Public Sub VCardJoinsFoldedLinesAndKeepsTheNameFromLaterFields()
+        Dim Text = "BEGIN:VCARD" & vbLf & "VERSION:2.1" & vbLf & "N:Müller;Hans" & vbLf & "FN:Hans" & vbLf & " Müller" & vbLf &
+                   "ORG:Müller" & vbLf & " GmbH: Berlin" & vbLf & "NOTE:Rückruf;erbeten" & vbLf & "END:VCARD" & vbLf
+        Dim Card As New vCard.Card
+        Card.Load(New MemoryStream(System.Text.Encoding.UTF8.GetBytes(Text)))
+        Assert.Equal("Müller", Card.Surname)
+        Assert.Equal("Hans", Card.GivenName)
+        Assert.Equal("Hans Müller", Card.DisplayName)
+        Assert.Equal("Müller GmbH: Berlin", Card.CompanyName)
+    End Sub
 #End Region
 
 #Region "Utilities"
