@@ -13,7 +13,7 @@ Public Class Control_Handler
 
     Private WithEvents mListView As System.Windows.Forms.ListView
 
-    Private isReverseSorted As Boolean
+    Private isSortedAscending As Boolean
     Private TreeHandler As TS_TreeHandler2
 
     Public Property ListView As ListView
@@ -70,12 +70,12 @@ Public Class Control_Handler
         With ListView
             ' One flag serves every column, so the first click on any column sorts ascending and
             ' each later click flips the direction.
-            If isReverseSorted = False Then
+            If isSortedAscending = False Then
                 .ListViewItemSorter = New ListViewItemComparer(e.Column, ListViewItemComparer.Directions.ASC)
-                isReverseSorted = True
+                isSortedAscending = True
             Else
                 .ListViewItemSorter = New ListViewItemComparer(e.Column, ListViewItemComparer.Directions.DESC)
-                isReverseSorted = False
+                isSortedAscending = False
             End If
             .Sort()
             .Sorting = System.Windows.Forms.SortOrder.Ascending
