@@ -214,9 +214,9 @@ Namespace Tree
                     RaiseEvent Removed()
                     Return True
                 End If
-                Dim RessourceAccountList As List(Of NodeBindable_ObjectList) = Me.GetSubNodeClasses()
-                If Not RessourceAccountList Is Nothing Then
-                    For Each ObjList As NodeBindable_ObjectList In RessourceAccountList
+                Dim SubNodeLists As List(Of NodeBindable_ObjectList) = Me.GetSubNodeClasses()
+                If Not SubNodeLists Is Nothing Then
+                    For Each ObjList As NodeBindable_ObjectList In SubNodeLists
                         Try
                             If Not ObjList Is Nothing Then
                                 If TypeOf ObjList.ObjectList Is I_TreeNodeBindable Then
@@ -570,10 +570,10 @@ Namespace Tree
         ''' parent. This overload never calls AfterInsert.
         ''' </summary>
         Public Function Paste(ByVal ClassType As Type, ByVal ChildClass As I_TreeNodeBindable) As I_TreeNodeBindable Implements I_TreeNodeBindable.Paste
-            Dim RessourceAccountList As List(Of NodeBindable_ObjectList) = Me.GetSubNodeClasses
+            Dim SubNodeLists As List(Of NodeBindable_ObjectList) = Me.GetSubNodeClasses
 
-            If Not RessourceAccountList Is Nothing Then
-                For Each ObjList As NodeBindable_ObjectList In RessourceAccountList
+            If Not SubNodeLists Is Nothing Then
+                For Each ObjList As NodeBindable_ObjectList In SubNodeLists
 
                     If ObjList IsNot Nothing AndAlso Not ObjList.ObjectList Is Nothing Then
                         If ObjList.ObjectList.GetType.IsGenericType AndAlso ObjList.ObjectList.GetType.GetGenericArguments()(0).FullName = ClassType.FullName Then
@@ -608,9 +608,9 @@ Namespace Tree
         ''' without trying the parent.
         ''' </summary>
         Public Function Paste(ByVal TypeName As String, ByVal SerialationText As String, ByVal ChildClass As I_TreeNodeBindable) As I_TreeNodeBindable Implements I_TreeNodeBindable.Paste
-            Dim RessourceAccountList As List(Of NodeBindable_ObjectList) = Me.GetSubNodeClasses
-            If Not RessourceAccountList Is Nothing Then
-                For Each ObjList As NodeBindable_ObjectList In RessourceAccountList
+            Dim SubNodeLists As List(Of NodeBindable_ObjectList) = Me.GetSubNodeClasses
+            If Not SubNodeLists Is Nothing Then
+                For Each ObjList As NodeBindable_ObjectList In SubNodeLists
                     If ObjList IsNot Nothing AndAlso Not ObjList.ObjectList Is Nothing Then
                         If ObjList.ObjectList.GetType.IsGenericType AndAlso ObjList.ClassType.FullName.ToUpper = TypeName.ToUpper Then
 
