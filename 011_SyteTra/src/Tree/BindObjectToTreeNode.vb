@@ -221,7 +221,6 @@ Namespace Tree
                             If Not ObjList Is Nothing Then
                                 If TypeOf ObjList.ObjectList Is I_TreeNodeBindable Then
                                     If ObjList.ObjectList Is ObjectToDelete Then
-                                        Dim ChildObject As I_TreeNodeBindable = ObjList.ObjectList
                                         Return False
                                     End If
                                 Else
@@ -345,16 +344,6 @@ Namespace Tree
             End If
             Dim a = List.GetType.GetGenericArguments
 
-            If List.GetType.IsGenericType Then
-                If Not RelatedObject Is Nothing Then
-                    If Not List.GetType.GetGenericArguments()(0) Is RelatedObject.GetType Then
-                        Dim aaa As Type
-                        For Each aa As Type In List.GetType.GetGenericArguments
-                            aaa = aa
-                        Next
-                    End If
-                End If
-            End If
             ' Insert is called on the node that owns List, so this is the flat start of List among
             ' that node's children. It is computed before List changes, and the in-list index is
             ' added to it below. Example: List starts at 4 and the new item goes after index 1, so
@@ -626,7 +615,6 @@ Namespace Tree
                             End If
                             Return Nothing
                         ElseIf ObjList.ObjectList.GetType.IsGenericType AndAlso ObjList.ClassType.FullName.ToUpper = "SyteTra.Tree.BindObjectToTreeNode".ToUpper Then
-                            Dim b = ObjList.ClassType.FullName.ToUpper
                             ' GetType is not virtual, so MyBase.GetType is still the runtime type.
                             ' TypeName is resolved only in that type's assembly, and the lookup
                             ' gives Nothing for a type defined elsewhere.
@@ -656,8 +644,6 @@ Namespace Tree
                             Catch ex As Exception
 
                             End Try
-                        Else
-                            Dim u = ObjList.ObjectList.GetType.FullName.ToUpper
                         End If
                     Else
 
