@@ -132,6 +132,16 @@ Public Class UITests
     End Sub
 
     <Fact>
+    Public Sub ListViewSortOrdersNumbersThatDifferByLittleOrByMuch()
+        Dim Values = {5000000000.0, 0.4, 1, 0.2}
+        Dim Rows = Values.Select(Function(v) New ListViewItem(v.ToString)).ToArray
+        Array.Sort(Rows, New ListViewItemComparer(0, ListViewItemComparer.Directions.ASC))
+        Assert.Equal(Values.OrderBy(Function(v) v).Select(Function(v) v.ToString), Rows.Select(Function(r) r.Text))
+        Array.Sort(Rows, New ListViewItemComparer(0, ListViewItemComparer.Directions.DESC))
+        Assert.Equal(Values.OrderByDescending(Function(v) v).Select(Function(v) v.ToString), Rows.Select(Function(r) r.Text))
+    End Sub
+
+    <Fact>
     Public Sub FilterJoinsItsActiveItems()
         Dim Filter As New TS_Filter
         Filter.Add("Name", "Name", "Meier", "=", True, "'")
