@@ -194,6 +194,7 @@ Public Class TS_TreeNode
             Dim TMP As New List(Of NodeBindable_ObjectList)
             ' ObjectList is read late bound through Object.
             For Each O_LC As Object In FullList
+                If O_LC Is Nothing Then Continue For
                 If TypeOf O_LC.ObjectList Is I_TreeNodeBindable Then
                     Dim O_OL As I_TreeNodeBindable = O_LC.ObjectList
                     Dim T_OL As Type = O_OL.GetType
