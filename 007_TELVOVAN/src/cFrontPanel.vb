@@ -104,8 +104,6 @@ Public Class cFrontPanel
             Dim fSize As Single = DT.Width / DT.WidthFactor / 12
             If fSize > 40 Then fSize = 40
 
-            Dim font As New System.Drawing.Font("Arial", fSize, FontStyle.Bold)
-            font.Dispose()
 
         Next
         fSB.Dispose()

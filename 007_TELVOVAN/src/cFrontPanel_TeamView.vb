@@ -43,8 +43,6 @@ Public Class cFrontPanel_TeamView
         Row = MainClass.RowFrom(e.Y)
         If NOT Row Is Nothing Then
             If NOT Row Is Nothing Then
-                Dim Region As New Region
-                Region.Dispose()
                 Beep()
             End If
         End If
