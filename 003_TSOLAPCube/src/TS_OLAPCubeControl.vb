@@ -641,10 +641,10 @@ Public Class TS_OLAPCubeControl
         Dim hshInclVal As New Hashtable
         hshInclVal.Clear()
         If Not enumerable Is Nothing Then
-            ' Any exception during the scan ends it, and the values collected up to that point are
-            ' returned.
-            Try
-                For Each row As Object In enumerable
+            ' An exception for one row, such as a value of Nothing, which a Hashtable cannot take as
+            ' a key, skips only that row, and the scan goes on with the next one.
+            For Each row As Object In enumerable
+                Try
 
                     'Запись для расчетов
                     expr.Record = row
@@ -673,9 +673,9 @@ Public Class TS_OLAPCubeControl
 
                     End If
 
-                Next
-            Catch
-            End Try
+                Catch
+                End Try
+            Next
 
         End If
         Return hshInclVal

@@ -73,6 +73,26 @@ Public Class CubeTests
         Assert.Equal(15.0, Grid(ctl).Result.GetValue(-1, -1))
     End Sub
 
+    Public Class CallRow
+        Public Property Agent As String
+        Public Property Calls As Integer
+    End Class
+
+    <Fact>
+    Public Sub Saved_value_filter_keeps_the_values_of_rows_after_a_row_without_a_value()
+        Dim rows As New List(Of CallRow) From {New CallRow With {.Agent = "Alice", .Calls = 3}, New CallRow With {.Agent = Nothing, .Calls = 1},
+                                               New CallRow With {.Agent = "Bob", .Calls = 5}, New CallRow With {.Agent = "Carl", .Calls = 2}}
+        Dim lay = Layout("<DataCube><Field Area=""Y"" Expression=""Agent"" /><Field Area=""Fact"" Expression=""Calls"" /></DataCube>")
+        lay.OlapFilters.Add(New TS_OlapCubeFilter With {.FieldExpression = "Agent", .FieldType = enTS_OlapCubeFieldType.YDimension, .FilterType = enTS_OlapCubeFilterType.ByValue,
+                            .ExcludedValues = SyteTra.bin_Serializer.SerializeHashTableToString(New Hashtable From {{"Bob", "Bob"}})})
+        Dim ctl As New TS_OLAPCubeControl
+        ctl.CubeLayouts.Add("Agents", lay)
+        ctl.CreateControl(rows, True)
+
+        ClickToolbar(ctl, "btnSave")
+        Assert.Matches("^Agent IN \('(Alice|Carl)','(Alice|Carl)'\) $", ctl.CubeLayouts("Agents").OlapFilters(0).GetSQLFilterExpression(enTS_FilterByValType.Included))
+    End Sub
+
     <Fact>
     Public Sub Value_filter_with_an_empty_value_list_gives_a_valid_SQL_expression()
         Dim none = SyteTra.bin_Serializer.SerializeHashTableToString(New Hashtable)
