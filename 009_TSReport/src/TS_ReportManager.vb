@@ -459,7 +459,7 @@ Public Class TS_ReportManager
     End Sub
 
     ''' <summary>
-    ''' Druckt den Report und sendet die Ausgabe direkt an den Printport (immer mit Druckdialog)
+    ''' Druckt den Report und sendet die Ausgabe direkt an den Printport
     ''' </summary>
     ''' <param name="ReportName">Name des Reports</param>
     ''' <param name="ShowDialog">Wenn True wird das Druckdialogfenster vor dem Drucken angezeigt</param> 
@@ -475,7 +475,7 @@ Public Class TS_ReportManager
             pd2.Source = ReportManager1.Reports(ReportName)
             pd2.Document.DoublePass = DoublePass
 
-            Dim Result As DialogResult
+            Dim Result As DialogResult = Windows.Forms.DialogResult.OK
             If ShowDialog Then
                 Dim pd As New PrintDialog
                 Dim ps As New Printing.PrinterSettings
@@ -492,8 +492,8 @@ Public Class TS_ReportManager
                 Result = pd.ShowDialog
                 pd2.PrinterSettings = pd.PrinterSettings
             End If
-            ' Result is set only when the dialog is shown, so with ShowDialog False it stays
-            ' DialogResult.None and nothing is printed.
+            ' Without the dialog Result stays OK, so with ShowDialog False the report is printed
+            ' on the default printer.
             If (Result = Windows.Forms.DialogResult.OK) Then
                 pd2.Print()
             End If

@@ -75,6 +75,21 @@ Public Class ReportTests
     End Sub
 
     <Fact>
+    Public Sub Printing_without_the_dialog_sends_the_report_to_the_printer()
+        ' No printer is installed here, so the job sent to the default printer fails and the
+        ' manager logs that failure; a report that is not sent logs nothing.
+        Dim log As New StringWriter
+        Dim listener As New System.Diagnostics.TextWriterTraceListener(log)
+        System.Diagnostics.Trace.Listeners.Add(listener)
+        Try
+            Manager().PrintReport("Calls", False)
+        Finally
+            System.Diagnostics.Trace.Listeners.Remove(listener)
+        End Try
+        Assert.Contains("Fehler beim Drucken des Reports Calls.(No printers are installed.)", log.ToString())
+    End Sub
+
+    <Fact>
     Public Sub Rendering_error_is_reported_once_and_the_report_still_renders()
         Dim m = Manager(Template.Replace("[Calls]", "[Unknown]"))
         Dim errors = 0
@@ -128,4 +143,5 @@ Public Class ReportTests
         Assert.Equal({"Sales", "Support"}, chart.Data.Categories.ToArray())
         Assert.Equal({4.0, 8.0}, chart.Data.Series.Single().Value)
     End Sub
+
 End Class
