@@ -19,9 +19,9 @@ Public Class TS_ChartViewer
             Return ChartDataSource1.DataSource
         End Get
         Set(ByVal Value As Object)
-            ' The designer source ChartDataSource1 is not reused, so the getter keeps reading that
-            ' source rather than this new one.
-            Dim MyDataSource As New ChartDataSource()
+            ' The designer source ChartDataSource1 takes the new data, so the getter and DataMember
+            ' work on the source the chart shows.
+            Dim MyDataSource As ChartDataSource = ChartDataSource1
             MyDataSource.DataSource = Value
             ' The source name comes from Value.ToString, so Value must not be Nothing.
             MyDataSource.DataSourceName = Value.ToString
@@ -58,7 +58,7 @@ Public Class TS_ChartViewer
             Return (ChartDataSource1.DataMember)
         End Get
         Set(ByVal Value As String)
-            ' Affects only ChartDataSource1, not sources added through DataSource or
+            ' Affects only ChartDataSource1, the source DataSource sets, not sources added through
             ' DataSources_Add.
             ChartDataSource1.DataMember = Value
         End Set
