@@ -68,7 +68,8 @@ namespace ENetCLRLib
 
 		public void Dispose()
 		{
-			lock (this._syncroot)
+			// The map's SyncRoot is taken before _syncroot, in the order of the other methods.
+			lock (((ICollection)PendingOperations).SyncRoot)
 			{
 				if (this.m_AsnPendingOperations != null)
 				{
@@ -76,7 +77,7 @@ namespace ENetCLRLib
 					{
 						// The getter enters _syncroot again on this thread. Monitor is reentrant,
 						// so this does not block.
-						lock (((ICollection)PendingOperations).SyncRoot)
+						lock (this._syncroot)
 						{
 							PendingOperations.Clear();
 							this.m_AsnPendingOperations = null;
