@@ -226,8 +226,8 @@ namespace ENetCLRLib
 					{
 						PendingOperations.Remove(id);
 					}
+					PendingOperations.Clear();
 				}
-				PendingOperations.Clear();
 			}
 			catch (Exception exc)
 			{
