@@ -42,6 +42,23 @@ namespace UCServerConnector.Tests
         }
 
         [Fact]
+        public void BuddyListIsEditedOnceTheServerAnswersAgain()
+        {
+            UCUser quin = NewUser("quin");
+            User quinUser = LogOn(quin);
+
+            // The server fails to read the stored content once (its handler meets no content).
+            var stored = quin.Content;
+            quin.Content = null;
+            Assert.Null(quinUser.ClientContent.GetGroupLists());
+            quin.Content = stored;
+
+            var team = new ContactGroup { GroupName = "Team" };
+            Assert.True(quinUser.ClientContent.AddGroup(new ContactGroupList("100", "Favorites"), ref team), quinUser.LastError?.sError);
+            Assert.Contains("Team", Encoding.UTF8.GetString(quin.Content.osXMLContent.mValue));
+        }
+
+        [Fact]
         public void TasksAppointmentsAndActivitiesAreStored()
         {
             UCUser kai = NewUser("kai"), lou = NewUser("lou");

@@ -689,7 +689,7 @@ namespace UCServerConnector.Controller
         internal bool ModifyContact(NetDatabaseContact contact, out ErrorInfo error4User)
         {
             bool bResult = false;
-            lock (m_XmlContent)
+            lock (m_asnXMLGetSetObject)
             {
                 error4User = null;
                 var xmlContentDoc = GetXmlContent(out error4User);
@@ -723,7 +723,7 @@ namespace UCServerConnector.Controller
         internal bool ModifyGroup(ContactGroupList contactGroupList, ContactGroup contactGroup, out ErrorInfo error4User)
         {
             bool bResult = false;
-            lock (m_XmlContent)
+            lock (m_asnXMLGetSetObject)
             {
                 error4User = null;
                 var xmlContentDoc = GetXmlContent(out error4User);
@@ -752,7 +752,7 @@ namespace UCServerConnector.Controller
         internal bool RemoveGroup(ContactGroupList groupList, ContactGroup contactGroup, out ErrorInfo error4User)
         {
             bool bResult = false;
-            lock (m_XmlContent)
+            lock (m_asnXMLGetSetObject)
             {
                 error4User = null;
                 var xmlContentDoc = GetXmlContent(out error4User);
@@ -785,7 +785,7 @@ namespace UCServerConnector.Controller
             int iMaxGroupID = 0;
             int iGroupID = 0;
             bool bGroupIDGiven = false;
-            lock (m_XmlContent)
+            lock (m_asnXMLGetSetObject)
             {
                 error4User = null;
                 var xmlContentDoc = GetXmlContent(out error4User);
@@ -1048,11 +1048,11 @@ namespace UCServerConnector.Controller
                 return null;
             }
 
-            lock (m_XmlContent)
+            lock (m_asnXMLGetSetObject)
             {
                 bool groupIdIsUsed = true;
 
-                // Unlike AddContact, this runs under the m_XmlContent lock for the whole batch.
+                // Unlike AddContact, this runs under the m_asnXMLGetSetObject lock for the whole batch.
                 XDocument xmlContentDoc = GetXmlContent(out error4User);
 
                 if (error4User != null)
@@ -1215,7 +1215,7 @@ namespace UCServerConnector.Controller
             bool bResult = false;
             string storeID = "";
 
-            lock (m_XmlContent)
+            lock (m_asnXMLGetSetObject)
             {
                 bool bModifyResult = true;
                 error4User = null;
@@ -1307,7 +1307,7 @@ namespace UCServerConnector.Controller
         internal bool RemoveContacts(List<ClientContentContact> contacts, List<ContactGroup> contactGroups, out ErrorInfo error4User)
         {
             bool bResult = false;
-            lock (m_XmlContent)
+            lock (m_asnXMLGetSetObject)
             {
                 var xmlContentDoc = GetXmlContent(out error4User);
                 if (error4User != null)
