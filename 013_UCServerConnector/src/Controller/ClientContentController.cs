@@ -415,8 +415,7 @@ namespace UCServerConnector.Controller
                 {
                     m_Log.Debug("Init");
                 }
-                // CleanFavoriteCache sets the dictionary to null, so it is recreated here before
-                // it is filled.
+                // The dictionary is created here if it is missing, before it is filled.
                 if (m_CachedFavorites == null)
                 {
                     m_CachedFavorites = new Dictionary<string, ClientContentContact>();
@@ -504,9 +503,9 @@ namespace UCServerConnector.Controller
                 // Setting m_reloadXML forces the next GetXmlContent to fetch from the server
                 // instead of returning the cached document.
                 m_reloadXML = true;
-                // CleanFavoriteCache also sets m_XmlContent and m_CachedFavorites to null. Init
-                // recreates the dictionary and FillFavoriteCache refetches the document, so Init
-                // must follow directly.
+                // CleanFavoriteCache empties m_CachedFavorites and sets m_XmlContent to null.
+                // FillFavoriteCache, run by Init, refetches the document and refills the
+                // dictionary, so Init must follow directly.
                 CleanFavoriteCache();
                 //re-init cashedFavorites
                 bInitDone = false;
@@ -2278,7 +2277,6 @@ namespace UCServerConnector.Controller
                     this.m_CachedFavorites.Clear();
                     m_XmlContent = null; 
                 }
-                this.m_CachedFavorites = null;
                 if (m_Log.IsDebugEnabled)
                 {
                     m_Log.Debug("FavoriteCache geleert und zurückgesetzt.");
