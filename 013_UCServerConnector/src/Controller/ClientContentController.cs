@@ -1238,15 +1238,15 @@ namespace UCServerConnector.Controller
                 {
                     storeID = xmlContact.Attribute("id").Value;
                     // The inner ModifyContact already writes to the server and runs the refresh.
-                    // The refresh reloads m_XmlContent, so the rest of this method works on the
-                    // xmlContentDoc captured before that.
+                    // The refresh reloads m_XmlContent, so the group item below goes into the
+                    // reloaded document, the one SetClientXmlContent sends.
                     bModifyResult = ModifyContact(contact, out error4User);
                     bResult = true;
                 }
 
                 if (bModifyResult && GetItemInGroup(contactGroup.GroupClusterId, contactGroup.GroupId, storeID, out error4User) == null)
                 {
-                    var groupElement = xmlContentDoc.Descendants("content").Descendants("grouplist").Descendants("group")
+                    var groupElement = m_XmlContent.Descendants("content").Descendants("grouplist").Descendants("group")
                         .Where(favoritGroup => favoritGroup.Attribute("id").Value == contactGroup.GroupId).SingleOrDefault();
                     if (groupElement != null)
                     {
