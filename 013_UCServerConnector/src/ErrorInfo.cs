@@ -92,15 +92,16 @@ namespace UCServerConnector
             }
 
             m_lError = (long)protocolError;
-            // The detail is reset to 0 here, so only a caller-supplied detail or the default
-            // branch can make it non-zero; such timeouts never match IsRoseProtocolTimeout, which
-            // expects -1.
+            // The detail is reset to 0 here. A timeout sets it to -1, which IsRoseProtocolTimeout
+            // expects; otherwise only a caller-supplied detail or the default branch can make it
+            // non-zero.
             m_lErrorDetail = (long)0;
             m_eErrorSource = E_ERRORSOURCE.ERRORSOURCE_PROTOCOL;
 
             switch (protocolError)
             {
                 case E_PROTOCOLERROR.E_PROTOCOLERROR_TIMEOUT:
+                    m_lErrorDetail = (long)-1;
                     m_sError = "Protocol Time out";
                     break;
                 case E_PROTOCOLERROR.E_PROTOCOLERROR_USER_SHUTDOWN:
