@@ -1074,9 +1074,8 @@ namespace UCServerConnector
 
     /// <summary>
     /// Stores every login parameter first, because ClientManager reads them from this user when it
-    /// looks up or creates a client. Returns true only when LastError is null at the end. An
-    /// earlier error left in LastError therefore makes this call return false, even if the
-    /// connection succeeds.
+    /// looks up or creates a client. An earlier error left in LastError is cleared first, so this
+    /// call returns true only when it records no error of its own.
     /// </summary>
     public bool Login(String sLogin, String sPassword,
                       String sAnonymousHintData,
@@ -1094,6 +1093,7 @@ namespace UCServerConnector
       _eAuthentificationType = authentificationType;
       _TlsSecurityOption = tlsSecurityOption;
       this.bAutoLogoffUser = autoLogoffUser;
+      ClearLastError();
 
       if (m_Log.IsDebugEnabled)
         m_Log.Debug("UserLogin Start {0}", this.ToLogString());

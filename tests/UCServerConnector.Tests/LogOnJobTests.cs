@@ -47,6 +47,16 @@ namespace UCServerConnector.Tests
         }
 
         [Fact]
+        public void LogOnAfterARefusalNeedsNoClearing()
+        {
+            UCUser account = NewUser("dave");
+            var user = new User(Guid.NewGuid(), "dev", E_CLIENTAPPID.MOBILE_SDK, "");
+            Assert.False(user.Login(account.Name, "wrong", "127.0.0.1", Server.Port));
+            Assert.True(user.Login(account.Name, account.Password, "127.0.0.1", Server.Port), user.LastError?.sError);
+            Assert.Equal(account.ContactId, user.GetMyContact().sContactId);
+        }
+
+        [Fact]
         public void AnonymousLogOnGetsAUserFromTheServer()
         {
             var guest = new User(Guid.NewGuid(), "kiosk", E_CLIENTAPPID.MOBILE_SDK, "");
