@@ -338,7 +338,7 @@ namespace UCServerConnector
             lock (_synroot)
             {
                 var rights1 = this._DynamicGlobalUserRights;
-                var rights2 = rightsProviderData2._DynamicGlobalUserRights;
+                var rights2 = rightsProviderData2.m_userGlobalRights;
 
                 if (rights1 != null)
                     return rights1.Equals(rights2);
