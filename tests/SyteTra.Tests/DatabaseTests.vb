@@ -170,6 +170,20 @@ Public Class DatabaseTests
     End Sub
 
     <Fact>
+    Public Sub ReadingARowValueTellsWhetherTheColumnWasRead()
+        NewLogWriter()
+        Dim Table As New System.Data.DataTable
+        Table.Columns.Add("name", GetType(String))
+        Table.Columns.Add("aktiv", GetType(String))
+        Dim Row = Table.Rows.Add("Anna", DBNull.Value)
+        Dim Name As Object = "", Kunde As New Kunde With {.Aktiv = True}
+        Assert.True(DBFunctions.ReadRowValue(Row, "name", Name))
+        Assert.True(DBFunctions.ReadRowValue(Row, "aktiv", Kunde, "aktiv"))
+        Assert.False(DBFunctions.ReadRowValue(Row, "fehlt", Name))
+        Assert.Equal({"Anna", False}, {Name, Kunde.Aktiv})
+    End Sub
+
+    <Fact>
     Public Sub SqlIdentifiersAreCheckedAndCleaned()
         Assert.Equal("", DBFunctions.CheckValidSQLIdentifier("Kunden"))
         Assert.Equal("Identifier contains Spaces - This may result in unexpected behaviour!" & vbCrLf &

@@ -464,6 +464,7 @@ Public Class DBFunctions
                         Else
                             ObjectToSet = Value
                         End If
+                        Return True
                     Catch ex As Exception
                         Logging.TraceError(ex)
                     End Try
@@ -489,6 +490,7 @@ Public Class DBFunctions
                             End If
 
                         End If
+                        Return True
                     Catch ex As Exception
                         Logging.TraceError(ex)
                     End Try
@@ -547,6 +549,7 @@ Public Class DBFunctions
 
                                 End If
                             End If
+                            Return True
                         Catch ex As Exception
                             Logging.TraceError(ex)
                         End Try
@@ -571,6 +574,7 @@ Public Class DBFunctions
                                     End If
                                 End If
                             End If
+                            Return True
                         Catch ex As Exception
                             Logging.TraceError(ex)
                         End Try
