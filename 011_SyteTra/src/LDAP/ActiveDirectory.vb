@@ -414,7 +414,7 @@ Namespace LDAP
 					results += 1
 					Trace.TraceInformation(results & ":" & entry.DistinguishedName)
 					res.Add(New LDAPObject(entry))
-                    If (results > SizeLimit) Then
+                    If (SizeLimit > 0 AndAlso results > SizeLimit) Then
                         Exit For
                     End If
 
