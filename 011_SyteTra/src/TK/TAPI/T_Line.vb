@@ -1174,7 +1174,7 @@ Public Class T_Line
         Return theCall
     End Function
 
-    Friend Shared _CommandQueue As New Queue
+    Friend Shared _CommandQueue As Queue = Queue.Synchronized(New Queue)
 
     Public Shared Function InitializeTAPI() As Exception
         Dim aError As Exception = Nothing
@@ -1282,7 +1282,7 @@ Public Class T_Line
     End Sub
 
 
-    Private Shared _MessageQueue As New Queue
+    Private Shared _MessageQueue As Queue = Queue.Synchronized(New Queue)
     Private Shared Sub CS_Start()
         ThreadTracker.AddThread("CTI CS_Start")
         Do While _ShutDown = False
