@@ -346,8 +346,11 @@ Public Class TS_ValueSplitPanel
 
     Public Function Clone() As Object Implements ICloneable.Clone
 
-        ' Shallow copy: the clone refers to the same labels, panel and split container as this
-        ' instance.
-        Return Me.MemberwiseClone()
+        ' A new tile with its own labels, panel and split container, set up like this one.
+        Return New TS_ValueSplitPanel With {.Size = Size, .LabelText = LabelText, .LabelText_ToCalculate = LabelText_ToCalculate,
+            .LabelBackColor = LabelBackColor, .LabelForeColor = LabelForeColor, .LabelFont = LabelFont, .LabelHeight = LabelHeight,
+            .ValueText = ValueText, .ValueText_ToCalculate = ValueText_ToCalculate, .ValueBackColor = ValueBackColor,
+            .ValueForeColor = ValueForeColor, .ValueFont = ValueFont, .ValuePadding = ValuePadding,
+            .BackgroundImageLayout = BackgroundImageLayout, .IconPath_ToCalculate = IconPath_ToCalculate, .IconBase64 = IconBase64, .IconPath = IconPath}
     End Function
 End Class

@@ -491,6 +491,19 @@ Public Class ControlTests
             Assert.Equal(8, IconPanel.BackgroundImage.Width)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub AClonedValueTileHasItsOwnControlsAndOutlivesTheOriginal()
+        Dim Tile As New TS_ValueSplitPanel With {.LabelText = "Wartende", .ValueText = "12", .ValueBackColor = Color.SteelBlue}
+        Dim Copy = CType(Tile.Clone(), TS_ValueSplitPanel)
+        Assert.NotSame(Find(Of Label)(Tile, "lblValue"), Find(Of Label)(Copy, "lblValue"))
+        Tile.Dispose()
+        Using F = NewForm(Copy)
+            Assert.False(Find(Of Label)(Copy, "lblValue").IsDisposed)
+            Assert.Equal({"Wartende", "12"}, {Copy.LabelText, Copy.ValueText})
+            Assert.Equal(Color.SteelBlue, Copy.ValueBackColor)
+        End Using
+    End Sub
 #End Region
 
 #Region "Regular expressions"
