@@ -229,6 +229,25 @@ Public Class CalenderTests
     End Sub
 
     <Fact>
+    Public Sub TeamView_WithAnOrder_FindsItsRowsBelowTheSeparatorAsDrawn()
+        Using Main As New Panel With {.Size = New Size(900, 600)}, Header As New Panel, RowHeader As New Panel
+            Dim Team As New cTeamView(Main, Header, RowHeader, False)
+            Team.Persons.Add(New cPerson("P1", "Anna Berger", Nothing, Color.Khaki), "P1")
+            Dim Order As New cAuftrag("O1", "Auftrag 1", Nothing, Color.Plum)
+            Order.Persons.Add(New cPerson("P2", "Carl Dietz", Nothing, Color.Khaki), "P2")
+            Team.Aufträge.Add(Order, "O1")
+            Team.SetDays(Monday, 7)
+            Team.Refresh()
+            ' Anna's row, the 10-pixel separator, the order's header and Carl's row.
+            Dim Bottom As Integer = Team.oneHeigth + 10 + 25 + 25
+            Assert.Equal(Bottom, Team.Height)
+            Assert.Same(Order, Team.RowFrom(Bottom - 2).Auftrag)
+            Assert.Null(Team.RowFrom(Team.oneHeigth + 5))
+            Team.Dispose()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Holidays_AreShown_AndTheHostMenuActsOnTheAppointment()
         Dim Week As c7Days = Table.Planer
         Dim Friday As Date = Monday.AddDays(4)

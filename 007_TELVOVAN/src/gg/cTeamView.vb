@@ -209,7 +209,8 @@ Public Class cTeamView
             Me.Rows.Add(New cRow(Position, oneHeigth, Person1, Nothing))
             Position += oneHeigth
         Next
-        If ShowTaskList Then Position += 10
+        ' The 10-pixel separator is always drawn, so it takes its room once orders follow it.
+        If ShowTaskList OrElse Aufträge.Count > 0 Then Position += 10
 
         For Each Auftrag1 As cAuftrag In Aufträge
             Position += AuftragHeaderHeight
