@@ -158,7 +158,7 @@ Public Class cTask
         ' cursor's hour and person.
         With MainClass.Cursor
             .SetCursor(DayOfThisTask)
-            MainClass.SendSelectionChanged(DayOfThisTask, CInt(.SelectedHour), 0, .SelectedPerson, False)
+            MainClass.SendSelectionChanged(DayOfThisTask, CInt(.SelectedHour), 0, .PersonNb, False)
         End With
     End Sub
 

@@ -16,11 +16,12 @@ Public Class c_Cursor
     End Sub
 
     ''' <summary>
-    ''' The team view counts rows, and only its first rows are persons; an order row sends 0,
-    ''' which the team view reports without a person.
+    ''' The calendar takes the column counted from 0. The team view counts rows from 0 but
+    ''' persons from 1, and only its first rows are persons; an order row sends 0, which the team
+    ''' view reports without a person.
     ''' </summary>
-    Private Function PersonNb() As Integer
-        If SelectedPerson < MainClass.Persons.Count Then Return SelectedPerson
+    Friend Function PersonNb() As Integer
+        If SelectedPerson < MainClass.Persons.Count Then Return SelectedPerson + If(TypeOf MainClass Is gg.cTeamView, 1, 0)
         Return 0
     End Function
 

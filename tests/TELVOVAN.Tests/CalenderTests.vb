@@ -229,6 +229,28 @@ Public Class CalenderTests
     End Sub
 
     <Fact>
+    Public Sub TeamView_ReportsThePersonOfTheSelectedRow()
+        Form.TeamButton.PerformClick()
+        Pump()
+        Dim Team As cTeamView = Table.Planer
+        Dim Selected As Person = Nothing
+        AddHandler Form.Calender.SelectionChanged, Sub(Day, Hour, Minute, P, OnBackground) Selected = P
+        Dim Front As Panel = FrontPanel(Team.BackPanel)
+        Raise(Front, "OnMouseClick", Mouse(MouseButtons.Left, Team.Day(Monday.AddDays(1)).Left + 5, Team.Rows(0).Top + 5))
+        Dim Cursor As Label = Front.Controls.OfType(Of Label)().Single(Function(L) L.Name = "Cursor")
+        Raise(Cursor, "OnClick", EventArgs.Empty)
+        Assert.Equal("P1", Selected.DB_Key)
+        Raise(Cursor, "OnPreviewKeyDown", New PreviewKeyDownEventArgs(Keys.Down))
+        Raise(Cursor, "OnPreviewKeyDown", New PreviewKeyDownEventArgs(Keys.Down))
+        Assert.Equal("P3", Selected.DB_Key)
+        ' A tile click keeps the cursor's row, the last one.
+        Dim A4 As Appointment = Form.Appointments.Single(Function(x) x.DB_Key = "A4")
+        Selected = Nothing
+        Raise(Team.PersonsColumn(A4.StartDate, "P3", "").Tasks("A4").Control, "OnClick", EventArgs.Empty)
+        Assert.Equal("P3", Selected.DB_Key)
+    End Sub
+
+    <Fact>
     Public Sub TeamView_WithAnOrder_FindsItsRowsBelowTheSeparatorAsDrawn()
         Using Main As New Panel With {.Size = New Size(900, 600)}, Header As New Panel, RowHeader As New Panel
             Dim Team As New cTeamView(Main, Header, RowHeader, False)

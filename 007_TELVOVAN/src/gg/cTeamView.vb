@@ -957,9 +957,10 @@ Public Class cTeamView
     End Sub
 
     Friend Sub SendSelectionChanged(ByVal Day As Date, ByVal Hour As Integer, ByVal Minute As Integer, ByVal PersonNb As Integer, ByVal OnBackground As Boolean) Implements IPlanerView.SendSelectionChanged
-        ' A PersonNb of 0 or less sends the event without a person.
+        ' PersonNb counts from 1, as Persons does. A PersonNb of 0 or less sends the event
+        ' without a person.
         If PersonNb > 0 Then
-            Dim Person1 = CType(Persons(PersonNb + 1), cPerson)
+            Dim Person1 = CType(Persons(PersonNb), cPerson)
             RaiseEvent SelectionChanged(Day, Hour, Minute, Person1.DBObject, OnBackground)
         Else
             RaiseEvent SelectionChanged(Day, Hour, Minute, Nothing, OnBackground)
