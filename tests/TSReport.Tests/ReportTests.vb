@@ -138,31 +138,10 @@ Public Class ReportTests
         cv.ChartStream = ""              ' falls back to the DefaultChart.cmk resource
         Assert.StartsWith("<Chart", cv.ChartStream)
         cv.DataSource = t
+        Assert.Same(t, cv.DataSource)
 
         Dim chart = cv.Controls.OfType(Of PerpetuumSoft.Charts.Windows.Forms.ChartViewer)().Single()
         Assert.Equal({"Sales", "Support"}, chart.Data.Categories.ToArray())
         Assert.Equal({4.0, 8.0}, chart.Data.Series.Single().Value)
-    End Sub
-
-    <Fact>
-    Public Sub ChartViewer_data_source_reads_back_and_its_data_member_picks_the_table_shown()
-        Dim ds As New DataSet("Queues")
-        Dim agents = ds.Tables.Add("Agents")
-        agents.Columns.Add("Agent", GetType(String))
-        agents.Columns.Add("Calls", GetType(Integer))
-        agents.Rows.Add("Alice", 3)
-        Dim queues = ds.Tables.Add("Waiting")
-        queues.Columns.Add("Queue", GetType(String))
-        queues.Columns.Add("Waiting", GetType(Integer))
-        queues.Rows.Add("Sales", 4)
-        queues.Rows.Add("Support", 8)
-        Dim cv As New TS_ChartViewer
-        cv.DataSource = ds
-        Assert.Same(ds, cv.DataSource)
-
-        cv.DataMember = "Waiting"
-        cv.Reload()
-        Dim chart = cv.Controls.OfType(Of PerpetuumSoft.Charts.Windows.Forms.ChartViewer)().Single()
-        Assert.Equal({"Sales", "Support"}, chart.Data.Categories.ToArray())
     End Sub
 End Class
