@@ -183,19 +183,21 @@ Public Class T_Line
             Dim form As New List(Of I_Call)
             If ListOfAllCalls IsNot Nothing Then
                 Try
-                    For Each _Call As T_CALL In ListOfAllCalls.Values
-                        Try
-                            If _Call.Call_Status Is Nothing Then Continue For
+                    SyncLock ListOfAllCalls
+                        For Each _Call As T_CALL In ListOfAllCalls.Values
+                            Try
+                                If _Call.Call_Status Is Nothing Then Continue For
 
-                            'Abfangen der 4-Sekunden Abweiser
-                            If _Call.State = I_CTI.CallStates.BLOCKED Then
-                            Else
-                                If _Call.LineId = LineID And _Call.State <> I_CTI.CallStates.IDLE Then form.Add(_Call)
-                            End If
-                        Catch ex As Exception
-                            Logging.TraceError(ex)
-                        End Try
-                    Next
+                                'Abfangen der 4-Sekunden Abweiser
+                                If _Call.State = I_CTI.CallStates.BLOCKED Then
+                                Else
+                                    If _Call.LineId = LineID And _Call.State <> I_CTI.CallStates.IDLE Then form.Add(_Call)
+                                End If
+                            Catch ex As Exception
+                                Logging.TraceError(ex)
+                            End Try
+                        Next
+                    End SyncLock
                 Catch ex As Exception
                     Logging.TraceError(ex)
                 End Try
@@ -1137,7 +1139,9 @@ Public Class T_Line
             If theCall Is Nothing Then
                 theCall = New T_CALL(theline, CallId, LineId)
                 Try
-                    ListOfAllCalls.Add(CallId.ToString, theCall)
+                    SyncLock ListOfAllCalls
+                        ListOfAllCalls.Add(CallId.ToString, theCall)
+                    End SyncLock
                 Catch ex As Exception
                     Logging.TraceError(ex)
                 End Try
@@ -1165,7 +1169,9 @@ Public Class T_Line
                 theCall.Line = theLine
             End If
             Try
-                ListOfAllCalls.Add(CallId.ToString, theCall)
+                SyncLock ListOfAllCalls
+                    ListOfAllCalls.Add(CallId.ToString, theCall)
+                End SyncLock
             Catch ex As Exception
                 Logging.TraceError(ex)
             End Try
@@ -1444,7 +1450,9 @@ Public Class T_Line
                             End If
                             If _call.CallId.ToString <> "" Then
                                 Logging.TraceInformation("Remove CallId: " & _call.CallId)
-                                _ListOfAllCalls.Remove(_call.CallId.ToString)
+                                SyncLock _ListOfAllCalls
+                                    _ListOfAllCalls.Remove(_call.CallId.ToString)
+                                End SyncLock
 
                             Else
                                 Logging.TraceInformation("Cannot remove CallId =''")
