@@ -159,9 +159,8 @@ Namespace LDAP
 		''' <param name="EmptyValue">the value to return, if the attribute was not found</param>
 		''' <returns>the attributes value, EmptyValue if the attribute was not found</returns>
 		Public Function GetAttribute(ByVal name As String, Optional ByVal EmptyValue As String = "") As String
-			' EmptyValue is returned only for an empty name or an empty collection. An attribute
-			' that is simply missing yields Nothing, e.g. GetAttribute("mail", "-") returns
-			' Nothing when there is no mail.
+			' EmptyValue is returned for an empty name, an empty collection or a missing attribute,
+			' e.g. GetAttribute("mail", "-") returns "-" when there is no mail.
 			Dim result As String = EmptyValue
 
 			If String.IsNullOrEmpty(name) Then
@@ -173,7 +172,7 @@ Namespace LDAP
 			End If
 
 			Try
-				result = Me._attributes(name.ToLower())
+				result = If(Me._attributes(name.ToLower()), EmptyValue)
 			Catch ex As Exception
 				Trace.TraceError("LDAPContact::GetAttribute: " & ex.Message)
 			End Try
@@ -371,7 +370,7 @@ Namespace LDAP
 			Me.CreateConnection()
 
 			' Create a page control
-			Dim pagedControlRequest As New PageResultRequestControl(Me._pageSize)
+			Dim pagedControlRequest As New PageResultRequestControl(Me._pageSize) With {.IsCritical = False}
 
 			Dim resp As SearchResponse = Nothing
 			' An empty TargetOU argument falls back to the searcher's own TargetOU as search base.
