@@ -155,6 +155,25 @@ Public Class ServicesTests2
             Server.Dispose()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ClientSendsEveryByteOfABuffer()
+        NewLogWriter()
+        Dim Listener As New TcpListener(IPAddress.Loopback, 0)
+        Listener.Start()
+        Dim Client As New TCP.TCP_Client
+        Try
+            Client.ConnectTCPClient("127.0.0.1", CType(Listener.LocalEndpoint, IPEndPoint).Port, 1000)
+            Using Server = Listener.AcceptTcpClient(), Stream = Server.GetStream
+                Dim Received As New Text.StringBuilder
+                Client.SendData(Encoding_.GetBytes("DIAL 0301234567;"))
+                Assert.True(ReadUntil(Stream, Received, "DIAL 0301234567;", 1))
+            End Using
+        Finally
+            Client.Dispose()
+            Listener.Stop()
+        End Try
+    End Sub
 #End Region
 
 #Region "Progress window of long work"

@@ -393,7 +393,7 @@ Public Class TCP_Client
         Try
             If myStream Is Nothing Then Exit Sub
             If IsConnected Then
-                Dim size As Int32 = CInt(Data.Length - 1)
+                Dim size As Int32 = CInt(Data.Length)
                 myStream.Write(Data, 0, size)
             End If
         Catch ex As Exception
