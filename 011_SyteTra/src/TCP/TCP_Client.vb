@@ -193,6 +193,7 @@ Public Class TCP_Client
     Private mReconnectTimer As Integer
     Private mReconnectTimerOrg As Integer
     Private SendQueue As Queue(Of String)
+    Private SendQueue_Lock As New Object
 #End Region
 
 
@@ -334,9 +335,9 @@ Public Class TCP_Client
 
     Sub SendInQueue(Data As String)
         If Me.IsConnected Then
-            If SendQueue Is Nothing Then SendQueue = New Queue(Of String)
-            SyncLock SendQueue
+            SyncLock SendQueue_Lock
                 Try
+                    If SendQueue Is Nothing Then SendQueue = New Queue(Of String)
                     If SendQueue.Count = 0 Then SendQueue.Clear()
                     SendQueue.Enqueue(Data)
                 Catch ex As Exception
@@ -473,10 +474,12 @@ Public Class TCP_Client
         Try
             SyncLock Close_Lock
                 ClearWatchdog()
-                If SendQueue IsNot Nothing Then
-                    SendQueue.Clear()
-                    SendQueue = Nothing
-                End If
+                SyncLock SendQueue_Lock
+                    If SendQueue IsNot Nothing Then
+                        SendQueue.Clear()
+                        SendQueue = Nothing
+                    End If
+                End SyncLock
                 If mySocket IsNot Nothing Then
                     mySocket.Disconnect(False)
                     mySocket.Close()
@@ -764,14 +767,15 @@ Public Class TCP_Client
                     Try
                         If SendQueue IsNot Nothing Then
                             Dim ToSend As String = Nothing
-
-                            For cc = 0 To 50
-                                If SendQueue.Count = 0 Or cc > 20 Then
-                                    Exit For
-                                Else
-                                    ToSend &= SendQueue.Dequeue & vbCrLf & LineEndChar
-                                End If
-                            Next
+                            SyncLock SendQueue_Lock
+                                For cc = 0 To 50
+                                    If SendQueue Is Nothing OrElse SendQueue.Count = 0 Or cc > 20 Then
+                                        Exit For
+                                    Else
+                                        ToSend &= SendQueue.Dequeue & vbCrLf & LineEndChar
+                                    End If
+                                Next
+                            End SyncLock
                             If ToSend IsNot Nothing Then Me.Send(ToSend)
                         End If
                     Catch ex As Exception
@@ -844,8 +848,8 @@ Public Class TCP_Client
                     If SendQueue IsNot Nothing Then
                         Dim ToSend As String = Nothing
                         Dim cc As Int32 = 0
-                        SyncLock (SendQueue)
-                            While Not (SendQueue.Count = 0 Or cc > 20)
+                        SyncLock SendQueue_Lock
+                            While SendQueue IsNot Nothing AndAlso Not (SendQueue.Count = 0 Or cc > 20)
                                 ToSend &= SendQueue.Dequeue & vbCrLf & LineEndChar
                                 cc += 1
                             End While
