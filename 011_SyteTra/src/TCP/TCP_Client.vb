@@ -225,6 +225,7 @@ Public Class TCP_Client
                     Thread_Watchdog = New System.Threading.Thread(AddressOf Watchdog, 262144)
                     Thread_Watchdog.Name = "<" & mID & "> Watchdog"
                     Thread_Watchdog.Priority = System.Threading.ThreadPriority.Normal
+                    Thread_Watchdog.IsBackground = True
                     ' << BACKGROUND THREAD STARTS
                     _StopWatchdog = False
                     Thread_Watchdog.Start()
@@ -250,6 +251,7 @@ Public Class TCP_Client
                     Thread_Recieve = New System.Threading.Thread(AddressOf RevieveData, 262144)
                     Thread_Recieve.Name = "<" & mID & "> Receive"
                     Thread_Recieve.Priority = System.Threading.ThreadPriority.Normal
+                    Thread_Recieve.IsBackground = True
                     ' << BACKGROUND THREAD STARTS
                     Thread_Recieve.Start()
                 End If
