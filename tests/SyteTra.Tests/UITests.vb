@@ -496,6 +496,34 @@ Public Class UITests
         End Using
         Assert.NotNull(New TS_Help.Mapping().FindMapItemById("Form_Main.Button1"))
     End Sub
+
+    <Fact>
+    Public Sub F1OnATreeNodeWithoutTagOpensTheEditorForTheTreesPath()
+        NewHelpFolder()
+        TS_Help.Helper.EditMode = True
+        Try
+            Using F As New Form With {.Name = "Form_Main"}
+                Dim Tree As New TreeView With {.Name = "Baum"}
+                Tree.Nodes.Add("Nord")
+                F.Controls.Add(Tree)
+                Dim HelpHandler As New TS_Help.Helper(F)
+                F.Show()
+                F.ActiveControl = Tree
+                Tree.SelectedNode = Tree.Nodes(0)
+                GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(F, {New KeyEventArgs(Keys.F1)})
+                Pump(100)
+                Using Editor = Application.OpenForms.OfType(Of Form_EditHelpMapping).Single
+                    Dim Bar = Editor.Controls.OfType(Of ToolStrip).Concat(Editor.Controls.Cast(Of Control).SelectMany(Function(c) c.Controls.OfType(Of ToolStrip))).First(Function(t) t.Items.ContainsKey("ToolStripButtonSave"))
+                    Bar.Items("ToolStripButtonSave").PerformClick()
+                End Using
+            End Using
+        Finally
+            TS_Help.Helper.EditMode = False
+        End Try
+        Dim Loaded As New TS_Help.Mapping
+        Loaded.Load()
+        Assert.Contains("Form_Main.Baum", Loaded.Cast(Of TS_Help.MapItem).Select(Function(i) i.ID))
+    End Sub
 #End Region
 
 #Region "Dialogs and controls"

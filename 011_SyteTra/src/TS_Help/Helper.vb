@@ -95,7 +95,7 @@ Public Class Helper
                     End While
                     If TypeOf ActiveCtrl Is TreeView Then
                         Dim tv As TreeView = ActiveCtrl
-                        key = tv.SelectedNode.Tag.ToString
+                        If tv.SelectedNode IsNot Nothing AndAlso tv.SelectedNode.Tag IsNot Nothing Then key = tv.SelectedNode.Tag.ToString
                     End If
 
                     If TypeOf ActiveCtrl Is DataGridView Then
