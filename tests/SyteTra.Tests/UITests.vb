@@ -498,6 +498,19 @@ Public Class UITests
     End Sub
 
     <Fact>
+    Public Sub HelpMappingEditorOnAnEmptyMappingFileSavesTheEntry()
+        NewHelpFolder()
+        File.WriteAllText(TS_Help.Helper.DefaultHelpMapping, "")
+        Using F As New Form_EditHelpMapping("Form_Main.Button1")
+            F.Show()
+            Pump(100)
+            Dim Bar = F.Controls.OfType(Of ToolStrip).Concat(F.Controls.Cast(Of Control).SelectMany(Function(c) c.Controls.OfType(Of ToolStrip))).First(Function(t) t.Items.ContainsKey("ToolStripButtonSave"))
+            Bar.Items("ToolStripButtonSave").PerformClick()
+        End Using
+        Assert.NotNull(New TS_Help.Mapping().FindMapItemById("Form_Main.Button1"))
+    End Sub
+
+    <Fact>
     Public Sub F1OnATreeNodeWithoutTagOpensTheEditorForTheTreesPath()
         NewHelpFolder()
         TS_Help.Helper.EditMode = True

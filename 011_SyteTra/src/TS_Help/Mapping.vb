@@ -55,7 +55,7 @@ Public Class Mapping
     Public Sub Load()
         Try
             If IO.File.Exists(Filename) Then
-                m_list = xml_Serializer.Deserializer(m_list.GetType, Filename, False, "")
+                m_list = If(xml_Serializer.Deserializer(m_list.GetType, Filename, False, ""), m_list)
                 For Each h As MapItem In m_list
                     h.Parent = Me
                 Next
