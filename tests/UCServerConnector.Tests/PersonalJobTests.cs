@@ -58,6 +58,32 @@ namespace UCServerConnector.Tests
             Assert.Contains("Team", Encoding.UTF8.GetString(quin.Content.osXMLContent.mValue));
         }
 
+        /// <summary>The directory card of another user of the stand-in, as the buddy list stores it.</summary>
+        private static NetDatabaseContact Card(User user, UCUser of)
+        {
+            return user.Contacts.Find(of.DisplayName.Split(' ')[1]).Cast<NetDatabaseContact>().Single(c => c.sSIPAddress == of.ContactId);
+        }
+
+        [Fact]
+        public void BatchAddAfterAStoredContactGivesTheNewContactItsOwnEntry()
+        {
+            UCUser rex = NewUser("rex"), sam = NewUser("sam"), tom = NewUser("tom");
+            User rexUser = LogOn(rex);
+            var team = new ContactGroup { GroupName = "Team" };
+            Assert.True(rexUser.ClientContent.AddGroup(new ContactGroupList("100", "Favorites"), ref team), rexUser.LastError?.sError);
+            NetDatabaseContact samCard = Card(rexUser, sam), tomCard = Card(rexUser, tom);
+            Assert.NotNull(rexUser.ClientContent.AddContact(rexUser.ClientContent.GetGroups().Single(g => g.GroupId == "g:G780"), samCard));
+
+            // Sam is stored already, Tom is new: both go into Team, each under an id of its own.
+            Assert.NotNull(rexUser.ClientContent.AddContacts(rexUser.ClientContent.GetGroups().Single(g => g.GroupName == "Team"), new List<NetDatabaseContact> { samCard, tomCard }));
+            XDocument stored = XDocument.Parse(Encoding.UTF8.GetString(rex.Content.osXMLContent.mValue));
+            List<string> ids = stored.Descendants("contact").Select(c => c.Attribute("id").Value).ToList();
+            Assert.Equal(2, ids.Distinct().Count());
+            Assert.Contains(tom.ContactId, stored.ToString());
+            XElement teamGroup = stored.Descendants("group").Single(g => g.Attribute("name").Value == "Team");
+            Assert.Equal(ids.OrderBy(i => i), teamGroup.Elements("item").Select(i => i.Attribute("id").Value).OrderBy(i => i));
+        }
+
         [Fact]
         public void TasksAppointmentsAndActivitiesAreStored()
         {

@@ -1098,6 +1098,9 @@ namespace UCServerConnector.Controller
 
                 foreach (NetDatabaseContact contact in contactList)
                 {
+                    // Each contact starts without a store id, so a new contact after an existing
+                    // one gets an id of its own from GetXmlContent, which receives it by ref.
+                    sStoreID = "";
                     //check contact with same entryid exist
                     var contactElement = GetContactElement(xmlContentDoc, contact);
                     if (contactElement != null)
@@ -1105,9 +1108,6 @@ namespace UCServerConnector.Controller
                         var attr = contactElement.Attribute("id");
                         if (attr != null)
                         {
-                            // sStoreID is not reset between contacts, so a new contact after an
-                            // existing one starts with the previous contact's id. GetXmlContent
-                            // receives it by ref.
                             sStoreID = attr.Value;
                         }
                         contactElement.Remove(); //delete old contact ...we are change the contact
