@@ -85,6 +85,20 @@ namespace UCServerConnector.Tests
         }
 
         [Fact]
+        public void BatchAddReturnsEachContactUnderItsOwnStoreId()
+        {
+            UCUser uma = NewUser("uma"), val = NewUser("val"), wes = NewUser("wes");
+            User umaUser = LogOn(uma);
+            NetDatabaseContact valCard = Card(umaUser, val), wesCard = Card(umaUser, wes);
+
+            List<ClientContentContact> added = umaUser.ClientContent.AddContacts(umaUser.ClientContent.GetGroups().Single(g => g.GroupId == "g:G780"), new List<NetDatabaseContact> { valCard, wesCard });
+            Assert.NotNull(added);
+            XDocument stored = XDocument.Parse(Encoding.UTF8.GetString(uma.Content.osXMLContent.mValue));
+            Func<UCUser, string> storeId = u => stored.Descendants("contact").Single(c => c.Element("SIPAddress").Value == u.ContactId).Attribute("id").Value;
+            Assert.Equal(new[] { storeId(val), storeId(wes) }, added.Select(c => c.sContactId));
+        }
+
+        [Fact]
         public void TasksAppointmentsAndActivitiesAreStored()
         {
             UCUser kai = NewUser("kai"), lou = NewUser("lou");

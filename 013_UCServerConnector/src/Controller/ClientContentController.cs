@@ -1031,6 +1031,7 @@ namespace UCServerConnector.Controller
         {
             bool bResult = false;
             string sStoreID = "";
+            List<string> storeIDs = new List<string>();
             error4User = null;
             List<ClientContentContact> result = new List<ClientContentContact>();
             if (contactGroup != null && !contactGroup.IsEditable)
@@ -1119,6 +1120,7 @@ namespace UCServerConnector.Controller
                         contentNode.Add(contact.GetXmlContent(ref sStoreID));
                         bResult = true;
                     }
+                    storeIDs.Add(sStoreID);
 
                     if (groupIdIsUsed)
                     {
@@ -1172,19 +1174,20 @@ namespace UCServerConnector.Controller
                 }
                 if (SetClientXmlContent(bResult, out error4User))
                 {
-                    ClientContentContact cachedContact = null;
-                    lock (((ICollection)this.m_CachedFavorites).SyncRoot)
-                    {
-                        if (this.m_CachedFavorites.ContainsKey(sStoreID))
-                        {
-                            cachedContact = (ClientContentContact)this.m_CachedFavorites[sStoreID].Clone();
-                        }
-                    }
-
+                    int iContact = 0;
                     foreach (NetDatabaseContact contact in contactList)
                     {
-                        // Every returned entry uses the last sStoreID and the cached groups of
-                        // that one contact, not a per-contact lookup.
+                        // Each returned entry uses the store id written for its own contact and
+                        // the cached groups of that contact.
+                        sStoreID = storeIDs[iContact++];
+                        ClientContentContact cachedContact = null;
+                        lock (((ICollection)this.m_CachedFavorites).SyncRoot)
+                        {
+                            if (this.m_CachedFavorites.ContainsKey(sStoreID))
+                            {
+                                cachedContact = (ClientContentContact)this.m_CachedFavorites[sStoreID].Clone();
+                            }
+                        }
                         var quickResult = new ClientContentContact(sStoreID, (NetDatabaseContact)contact.Clone());
                         if (cachedContact != null)
                         {
