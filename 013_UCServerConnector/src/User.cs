@@ -89,17 +89,20 @@ namespace UCServerConnector
 
     /// <summary>
     /// Marks the object stopped and makes it due for destruction in one second. It then detaches
-    /// from the client's events, so the client no longer calls back into this user. This throws if
-    /// _Client is null, that is, if the user never logged in.
+    /// from the client's events, if it has one, so the client no longer calls back into this user.
+    /// A user that never logged in has no client to detach from.
     /// </summary>
     public void Dispose()
     {
       bObjectStopped = true;
       UpdateUserLifeTime(1);
-      _Client.ConnectionLost        -= ServerConnectionLost;
-      _Client.ConnectionEstablish   -= ServerConnectionEstablish;
+      if (_Client != null)
+      {
+        _Client.ConnectionLost        -= ServerConnectionLost;
+        _Client.ConnectionEstablish   -= ServerConnectionEstablish;
+      }
 
-      if (_Client._MyContactController != null)
+      if (_Client != null && _Client._MyContactController != null)
       {
         _Client._MyContactController.MyContactChangesEvent -= MyContactChangesEvent;
       }

@@ -47,6 +47,14 @@ namespace UCServerConnector.Tests
         }
 
         [Fact]
+        public void RefusedUserIsDisposedAtTheEndOfItsUsingBlock()
+        {
+            UCUser account = NewUser("erin");
+            using (var user = new User(Guid.NewGuid(), "dev", E_CLIENTAPPID.MOBILE_SDK, ""))
+                Assert.False(user.Login(account.Name, "wrong", "127.0.0.1", Server.Port));
+        }
+
+        [Fact]
         public void LogOnAfterARefusalNeedsNoClearing()
         {
             UCUser account = NewUser("dave");
