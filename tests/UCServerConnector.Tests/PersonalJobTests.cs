@@ -3,6 +3,9 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Text;
 using System.Xml.Linq;
+using Com.Garlabex.Asn1.Runtime;
+using ENetASNLibV4;
+using ENetCLRLib;
 using UCServerConnector.EventingArgs;
 using UCServerConnector.Model;
 using UCServerStandIn;
@@ -96,6 +99,25 @@ namespace UCServerConnector.Tests
             XDocument stored = XDocument.Parse(Encoding.UTF8.GetString(uma.Content.osXMLContent.mValue));
             Func<UCUser, string> storeId = u => stored.Descendants("contact").Single(c => c.Element("SIPAddress").Value == u.ContactId).Attribute("id").Value;
             Assert.Equal(new[] { storeId(val), storeId(wes) }, added.Select(c => c.sContactId));
+        }
+
+        [Fact]
+        public void ContentChangeFromTheServerIsTakenWhileTheContentCannotBeRead()
+        {
+            UCUser yan = NewUser("yan");
+            User yanUser = LogOn(yan);
+            Assert.NotNull(yanUser.ClientContent.GetGroupLists());
+
+            // Another device changed the content; this one cannot read it back just then.
+            var stored = yan.Content;
+            yan.Content = null;
+            var changed = new AsnMyUpdateClientContentArgument { u8sNewRevision = new Asn1UTF8String("2") };
+            var encoded = new Asn1BerEncodeBuffer();
+            changed.Encode(encoded, true);
+            var message = new InvokePDU(1, 0, (long)ENetUCOperation.MyUpdateClientContent, new Asn1OpenType(encoded));
+            Assert.Null(Record.Exception(() => yanUser._Client._Connection.protocol.OnInvoke(message)));
+            yan.Content = stored;
+            Assert.NotNull(yanUser.ClientContent.GetGroupLists());
         }
 
         [Fact]

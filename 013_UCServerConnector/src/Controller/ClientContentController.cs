@@ -580,14 +580,18 @@ namespace UCServerConnector.Controller
             List<ContactGroupCluster> contactGroupClusters = new List<ContactGroupCluster>();
             List<ContactGroup> contactGroups = new List<ContactGroup>();
             List<ContactGroupList> contactGroupLists = GetGroupList(out errorReadClientXML);
-            foreach (ContactGroupList groupList in contactGroupLists)
+            // A failed read gives no group lists, and the data then has no groups.
+            if (contactGroupLists != null)
             {
-                ContactGroupCluster contactGroupCluster = new ContactGroupCluster(groupList.ID, groupList.Name);
-                contactGroupClusters.Add(contactGroupCluster);
-                List<ContactGroup> groups = GetGroups(groupList, out errorReadClientXML);
-                foreach (ContactGroup group in groups)
+                foreach (ContactGroupList groupList in contactGroupLists)
                 {
-                    contactGroups.Add((ContactGroup)group.Clone());
+                    ContactGroupCluster contactGroupCluster = new ContactGroupCluster(groupList.ID, groupList.Name);
+                    contactGroupClusters.Add(contactGroupCluster);
+                    List<ContactGroup> groups = GetGroups(groupList, out errorReadClientXML);
+                    foreach (ContactGroup group in groups)
+                    {
+                        contactGroups.Add((ContactGroup)group.Clone());
+                    }
                 }
             }
 
@@ -609,14 +613,18 @@ namespace UCServerConnector.Controller
             List<ContactGroupCluster> contactGroupClusters = new List<ContactGroupCluster>();
             List<ContactGroup> contactGroups = new List<ContactGroup>();
             List<ContactGroupList> contactGroupLists = GetGroupList(out errorReadClientXML);
-            foreach (ContactGroupList groupList in contactGroupLists)
+            // A failed read gives no group lists, and the data then has no groups.
+            if (contactGroupLists != null)
             {
-                ContactGroupCluster contactGroupCluster = new ContactGroupCluster(groupList.ID, groupList.Name);
-                contactGroupClusters.Add(contactGroupCluster);
-                List<ContactGroup> groups = GetGroups(groupList, out errorReadClientXML);
-                foreach (ContactGroup group in groups)
+                foreach (ContactGroupList groupList in contactGroupLists)
                 {
-                    contactGroups.Add((ContactGroup) group.Clone());
+                    ContactGroupCluster contactGroupCluster = new ContactGroupCluster(groupList.ID, groupList.Name);
+                    contactGroupClusters.Add(contactGroupCluster);
+                    List<ContactGroup> groups = GetGroups(groupList, out errorReadClientXML);
+                    foreach (ContactGroup group in groups)
+                    {
+                        contactGroups.Add((ContactGroup) group.Clone());
+                    }
                 }
             }
             ClientContentGroupData contentGroupData = new ClientContentGroupData(contactGroupClusters, contactGroups);
