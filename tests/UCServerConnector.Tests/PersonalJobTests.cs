@@ -121,6 +121,25 @@ namespace UCServerConnector.Tests
         }
 
         [Fact]
+        public void FavouritesAreLoadedOnceTheServerAnswersAgain()
+        {
+            UCUser zoe = NewUser("zoe"), abe = NewUser("abe");
+            User zoeUser = LogOn(zoe);
+            Assert.NotNull(zoeUser.ClientContent.AddContact(zoeUser.ClientContent.GetGroups().Single(g => g.GroupId == "g:G780"), Card(zoeUser, abe)));
+
+            // Another device of the same user starts while the server cannot read the content.
+            User zoeTablet = LogOn(zoe);
+            var stored = zoe.Content;
+            zoe.Content = null;
+            Assert.Null(zoeTablet.ClientContent.GetGroupLists());
+            zoe.Content = stored;
+
+            List<ClientContentContact> favourites = zoeTablet.ClientContent.GetClientContacts(new ClientContactsFindExtendedOptions());
+            Assert.NotNull(favourites);
+            Assert.Equal(abe.ContactId, favourites.Single().sPresenceId);
+        }
+
+        [Fact]
         public void TasksAppointmentsAndActivitiesAreStored()
         {
             UCUser kai = NewUser("kai"), lou = NewUser("lou");

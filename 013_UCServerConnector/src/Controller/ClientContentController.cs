@@ -404,7 +404,8 @@ namespace UCServerConnector.Controller
         /// <summary>
         /// Builds the favorite cache once per load. The check and the build both happen under
         /// m_favoriteCacheLockObject, so concurrent first callers do not build it twice. If
-        /// FillFavoriteCache throws, bInitDone stays false and the next public call tries again.
+        /// FillFavoriteCache throws or cannot load the content, bInitDone stays false and the next
+        /// public call tries again.
         /// </summary>
         private void Init()
         {
@@ -424,7 +425,7 @@ namespace UCServerConnector.Controller
                 try
                 {
                     FillFavoriteCache(out error4User);
-                    bInitDone = true;
+                    bInitDone = (error4User == null);
                 }
                 catch (Exception ex)
                 {
@@ -1656,8 +1657,8 @@ namespace UCServerConnector.Controller
                 m_Client._MyContactController.GetDynamicRights(ref usedRights, out error4User);
 
                 XDocument xmlContentDoc = GetXmlContent(out error4User);
-                // Returning here leaves the cache as it was, without clearing it. Init still marks
-                // itself done.
+                // Returning here leaves the cache as it was, without clearing it. The load error
+                // stays in error4User, so Init does not mark itself done.
                 if (xmlContentDoc == null)
                 {
                     return;
