@@ -140,6 +140,23 @@ namespace UCServerConnector.Tests
         }
 
         [Fact]
+        public void ContactRemovedWithoutGroupsLeavesEveryGroup()
+        {
+            UCUser bea = NewUser("bea"), cal = NewUser("cal");
+            User beaUser = LogOn(bea);
+            var team = new ContactGroup { GroupName = "Team" };
+            Assert.True(beaUser.ClientContent.AddGroup(new ContactGroupList("100", "Favorites"), ref team), beaUser.LastError?.sError);
+            NetDatabaseContact calCard = Card(beaUser, cal);
+            ClientContentContact favourite = beaUser.ClientContent.AddContact(beaUser.ClientContent.GetGroups().Single(g => g.GroupId == "g:G780"), calCard);
+            Assert.NotNull(beaUser.ClientContent.AddContact(beaUser.ClientContent.GetGroups().Single(g => g.GroupName == "Team"), calCard));
+
+            Assert.True(beaUser.ClientContent.RemoveContact((List<ContactGroup>)null, favourite), beaUser.LastError?.sError);
+            XDocument stored = XDocument.Parse(Encoding.UTF8.GetString(bea.Content.osXMLContent.mValue));
+            Assert.Empty(stored.Descendants("contact"));
+            Assert.Empty(stored.Descendants("item"));
+        }
+
+        [Fact]
         public void TasksAppointmentsAndActivitiesAreStored()
         {
             UCUser kai = NewUser("kai"), lou = NewUser("lou");

@@ -1323,6 +1323,11 @@ namespace UCServerConnector.Controller
                 var xmlContentDoc = GetXmlContent(out error4User);
                 if (error4User != null)
                     return false;
+                // Without given groups the contact is removed from all groups.
+                if (contactGroups == null)
+                {
+                    contactGroups = GetGroups(out error4User);
+                }
                 
                 foreach (ClientContentContact contact in contacts)
                 {
