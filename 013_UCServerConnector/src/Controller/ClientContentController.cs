@@ -920,108 +920,113 @@ namespace UCServerConnector.Controller
             }
             
             
-            bool groupIdIsUsed = true;
-
-            error4User = null;
-            XDocument xmlContentDoc = GetXmlContent(out error4User);
-
-            if (error4User != null)
+            // The edit runs under m_asnXMLGetSetObject, like the other edits, so a refresh
+            // cannot replace or clear the document between the read and the write.
+            lock (m_asnXMLGetSetObject)
             {
-                return null;
-            }
-            //check contact with same entryid exist
-            var contactElement = GetContactElement(xmlContentDoc, contact);
-            if (contactElement != null)
-            {
-                var attr = contactElement.Attribute("id");
-                if (attr != null)
+                bool groupIdIsUsed = true;
+
+                error4User = null;
+                XDocument xmlContentDoc = GetXmlContent(out error4User);
+
+                if (error4User != null)
                 {
-                    sStoreID = attr.Value;
+                    return null;
                 }
-                // The old element is removed before the new one is added, and sStoreID carries the
-                // old id into GetXmlContent so the group items that refer to it stay valid. When
-                // the contact is new, sStoreID is still empty at this point and the call through
-                // ref assigns one.
-                contactElement.Remove(); //delete old contact ...we are change the contact
-            }
-
-            var contentNode = xmlContentDoc.Descendants("content").Descendants("contactlist").Descendants("contactdata").Select(xmlcontact => xmlcontact).SingleOrDefault(); //root
-            if (contentNode != null)
-            {
-                contentNode.Add(contact.GetXmlContent(ref sStoreID));
-                bResult = true;
-            }
-
-            if (groupIdIsUsed)
-            {
-                // This lookup runs against the edited in-memory document, which now contains the
-                // re-added contact.
-                var group = GetItemInGroup(contactGroup.GroupClusterId, contactGroup.GroupId, sStoreID, out error4User);
-                if (group == null)
+                //check contact with same entryid exist
+                var contactElement = GetContactElement(xmlContentDoc, contact);
+                if (contactElement != null)
                 {
-                    var groups = xmlContentDoc.Descendants("content").Descendants("grouplist").Descendants("group").Select(
-                            favoritGroup => new { favoritGroup, attribute = favoritGroup.Attribute("id") });
-                    var groupElement = groups.Where(a => a.attribute != null && a.attribute.Value == contactGroup.GroupId).Select(a => a.favoritGroup).FirstOrDefault();
-                    if (groupElement != null)
+                    var attr = contactElement.Attribute("id");
+                    if (attr != null)
                     {
-                        //search for group and add user
-                        var favorite = new XElement("item");
-                        favorite.SetAttributeValue("id", sStoreID);
-                        groupElement.Add(favorite);
-                        bResult = true; //store update for groupID
+                        sStoreID = attr.Value;
+                    }
+                    // The old element is removed before the new one is added, and sStoreID carries the
+                    // old id into GetXmlContent so the group items that refer to it stay valid. When
+                    // the contact is new, sStoreID is still empty at this point and the call through
+                    // ref assigns one.
+                    contactElement.Remove(); //delete old contact ...we are change the contact
+                }
+
+                var contentNode = xmlContentDoc.Descendants("content").Descendants("contactlist").Descendants("contactdata").Select(xmlcontact => xmlcontact).SingleOrDefault(); //root
+                if (contentNode != null)
+                {
+                    contentNode.Add(contact.GetXmlContent(ref sStoreID));
+                    bResult = true;
+                }
+
+                if (groupIdIsUsed)
+                {
+                    // This lookup runs against the edited in-memory document, which now contains the
+                    // re-added contact.
+                    var group = GetItemInGroup(contactGroup.GroupClusterId, contactGroup.GroupId, sStoreID, out error4User);
+                    if (group == null)
+                    {
+                        var groups = xmlContentDoc.Descendants("content").Descendants("grouplist").Descendants("group").Select(
+                                favoritGroup => new { favoritGroup, attribute = favoritGroup.Attribute("id") });
+                        var groupElement = groups.Where(a => a.attribute != null && a.attribute.Value == contactGroup.GroupId).Select(a => a.favoritGroup).FirstOrDefault();
+                        if (groupElement != null)
+                        {
+                            //search for group and add user
+                            var favorite = new XElement("item");
+                            favorite.SetAttributeValue("id", sStoreID);
+                            groupElement.Add(favorite);
+                            bResult = true; //store update for groupID
+                        }
+                        else
+                        {
+                            error4User = new ErrorInfo(-11L, -2408L, "Die Gruppe konnte nicht gefunden werden!");
+                            if (m_Log.IsDebugEnabled)
+                            {
+                                m_Log.Debug(error4User.GetError4Log());
+                            }
+                            return null;
+                        }
                     }
                     else
                     {
-                        error4User = new ErrorInfo(-11L, -2408L, "Die Gruppe konnte nicht gefunden werden!");
+                        error4User = new ErrorInfo(-11L, -2406L, "User bereits vorhanden");
                         if (m_Log.IsDebugEnabled)
                         {
                             m_Log.Debug(error4User.GetError4Log());
                         }
+                        lock (((ICollection)this.m_CachedFavorites).SyncRoot)
+                        {
+                            if (this.m_CachedFavorites.ContainsKey(sStoreID))
+                            {
+                                return ((ClientContentContact)this.m_CachedFavorites[sStoreID].Clone());
+                            }
+                        }
                         return null;
                     }
                 }
-                else
+
+                if (SetClientXmlContent(bResult, out error4User))
                 {
-                    error4User = new ErrorInfo(-11L, -2406L, "User bereits vorhanden");
-                    if (m_Log.IsDebugEnabled)
-                    {
-                        m_Log.Debug(error4User.GetError4Log());
-                    }
+                    ClientContentContact cachedContact = null;
                     lock (((ICollection)this.m_CachedFavorites).SyncRoot)
                     {
                         if (this.m_CachedFavorites.ContainsKey(sStoreID))
                         {
-                            return ((ClientContentContact)this.m_CachedFavorites[sStoreID].Clone());
+                            cachedContact = (ClientContentContact)this.m_CachedFavorites[sStoreID].Clone();
                         }
                     }
-                    return null;
-                }
-            }
 
-            if (SetClientXmlContent(bResult, out error4User))
-            {
-                ClientContentContact cachedContact = null;
-                lock (((ICollection)this.m_CachedFavorites).SyncRoot)
-                {
-                    if (this.m_CachedFavorites.ContainsKey(sStoreID))
+                    // The result is built locally instead of being read back from the server. The
+                    // cache was already rebuilt by the refresh after the write, so cached group
+                    // memberships are taken from there when the contact is present.
+                    var quickResult = new ClientContentContact(sStoreID, (NetDatabaseContact)contact.Clone());
+                    if (cachedContact != null)
                     {
-                        cachedContact = (ClientContentContact)this.m_CachedFavorites[sStoreID].Clone();
+                        quickResult.groupIDs.AddRange(cachedContact.groupIDs);
                     }
+                    else
+                    {
+                        quickResult.groupIDs.Add(contactGroup);
+                    }
+                    return quickResult;
                 }
-
-                // The result is built locally instead of being read back from the server. The
-                // cache was already rebuilt by the refresh after the write, so cached group
-                // memberships are taken from there when the contact is present.
-                var quickResult = new ClientContentContact(sStoreID, (NetDatabaseContact)contact.Clone());
-                if (cachedContact != null)
-                {
-                    quickResult.groupIDs.AddRange(cachedContact.groupIDs);
-                }
-                else
-                {
-                    quickResult.groupIDs.Add(contactGroup);
-                }
-                return quickResult;
             }
 
             return null;
@@ -1061,7 +1066,7 @@ namespace UCServerConnector.Controller
             {
                 bool groupIdIsUsed = true;
 
-                // Unlike AddContact, this runs under the m_asnXMLGetSetObject lock for the whole batch.
+                // Like AddContact, this runs under the m_asnXMLGetSetObject lock, here for the whole batch.
                 XDocument xmlContentDoc = GetXmlContent(out error4User);
 
                 if (error4User != null)
