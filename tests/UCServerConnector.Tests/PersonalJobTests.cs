@@ -148,7 +148,8 @@ namespace UCServerConnector.Tests
             Assert.True(beaUser.ClientContent.AddGroup(new ContactGroupList("100", "Favorites"), ref team), beaUser.LastError?.sError);
             NetDatabaseContact calCard = Card(beaUser, cal);
             ClientContentContact favourite = beaUser.ClientContent.AddContact(beaUser.ClientContent.GetGroups().Single(g => g.GroupId == "g:G780"), calCard);
-            Assert.NotNull(beaUser.ClientContent.AddContact(beaUser.ClientContent.GetGroups().Single(g => g.GroupName == "Team"), calCard));
+            ClientContentContact inBoth = beaUser.ClientContent.AddContact(beaUser.ClientContent.GetGroups().Single(g => g.GroupName == "Team"), calCard);
+            Assert.Equal(2, inBoth.groupIDs.Count);
 
             Assert.True(beaUser.ClientContent.RemoveContact((List<ContactGroup>)null, favourite), beaUser.LastError?.sError);
             XDocument stored = XDocument.Parse(Encoding.UTF8.GetString(bea.Content.osXMLContent.mValue));

@@ -43,7 +43,7 @@ namespace UCServerConnector.Controller
         private Dictionary<string, ClientContentContact> m_ContactDatas = new Dictionary<string, ClientContentContact>();
         private XDocument m_XmlContent = new XDocument();
 
-        private Dictionary<string, ClientContentContact> m_CachedFavorites = new Dictionary<string, ClientContentContact>();
+        private Dictionary<string, ClientContentContact> m_CachedFavorites = new Dictionary<string, ClientContentContact>(StringComparer.OrdinalIgnoreCase);
         private object m_favoriteCacheLockObject = new object();
         private object m_asnXMLGetSetObject;
         private bool bInitDone;
@@ -419,7 +419,7 @@ namespace UCServerConnector.Controller
                 // The dictionary is created here if it is missing, before it is filled.
                 if (m_CachedFavorites == null)
                 {
-                    m_CachedFavorites = new Dictionary<string, ClientContentContact>();
+                    m_CachedFavorites = new Dictionary<string, ClientContentContact>(StringComparer.OrdinalIgnoreCase);
                 }
                 ErrorInfo error4User = null;
                 try
@@ -670,7 +670,7 @@ namespace UCServerConnector.Controller
         #endregion
 
         /// <summary>
-        /// The lookup uses the store id exactly as given, while cache keys are lower-cased.
+        /// Cache keys are lower-cased and compared ignoring case, so the store id matches as given.
         /// </summary>
         internal byte[] GetImageData(string sStoreId)
         {
@@ -1619,9 +1619,8 @@ namespace UCServerConnector.Controller
                             {
                                 if (this.m_CachedFavorites.ContainsKey(sSip))
                                 {
-                                    // Looks up the favorite cache with the contact id as given,
-                                    // while the cache keys are lower-cased, so only already
-                                    // lower-case ids match.
+                                    // Looks up the favorite cache with the contact id as given;
+                                    // the cache compares its lower-cased keys ignoring case.
                                     contact.DynamicRights = (DynamicRights)m_CachedFavorites[sSip].DynamicRights.Clone();
                                 }
                             }
