@@ -180,7 +180,8 @@ Public Class ServicesTests
         AddHandler Client.Disconnected, Sub(s) Disconnects += 1
         Try
             Client.ConnectTCPClient("127.0.0.1", Port, 1000)
-            Assert.True(WaitFor(Function() Server.NbOfClients = 1, 10))
+            ' The server lists a client before binding its socket, so the test waits for the bind.
+            Assert.True(WaitFor(Function() Server.NbOfClients = 1 AndAlso Server.Clients(0).IsConnected, 10))
             Server.SendToAll("Agent.SETSTATUS Pause;Mittag")
             Assert.True(Panel.Received.WaitOne(10000))
             Assert.Equal({"Pause/Mittag"}, Panel.Calls.ToArray)
@@ -197,7 +198,7 @@ Public Class ServicesTests
             Server = New TCP.TCP_Server("127.0.0.1", Port)
             AddHandler Server.NewClient, Sub(ByRef Interpreter As Object) Interpreter = New SyteTraTests.EchoInterpreter
             Server.Start()
-            Assert.True(WaitFor(Function() Client.IsConnected AndAlso Server.NbOfClients = 1, 30))
+            Assert.True(WaitFor(Function() Client.IsConnected AndAlso Server.NbOfClients = 1 AndAlso Server.Clients(0).IsConnected, 30))
             Server.SendToAll("Agent.SETSTATUS Bereit;")
             Assert.True(Panel.Received.WaitOne(10000))
             Assert.Equal("Bereit/", Panel.Calls.Last)

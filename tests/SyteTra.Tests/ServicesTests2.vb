@@ -136,7 +136,7 @@ Public Class ServicesTests2
                     End Function, 10)
             Using Panel
                 Dim Stream = Panel.GetStream
-                Assert.True(WaitFor(Function() Server.NbOfClients = 1, 10))
+                Assert.True(WaitFor(Function() Server.NbOfClients = 1 AndAlso Server.Clients(0).IsConnected, 10))
                 Dim Client = Server.Clients(0)
                 Dim LastMessage = GetType(TCP.TCP_Client).GetField("_WatchDog_LastTime", BindingFlags.NonPublic Or BindingFlags.Instance)
                 Dim Received As New Text.StringBuilder
