@@ -86,6 +86,9 @@ Public Class ServicesTests2
                 ' Queued messages go out with the watchdog.
                 Client.SendInQueue("AGENTSTATE Pause")
                 Assert.True(ReadUntil(Stream, Received, "AGENTSTATE Pause", 1))
+                ' A byte buffer goes out whole.
+                Client.SendData(Encoding_.GetBytes("DIAL 0301234567;"))
+                Assert.True(ReadUntil(Stream, Received, "DIAL 0301234567;", 1))
 
                 ' A minute of silence: HELLO; an answer resets the count, so the line stays.
                 Silence(61)
@@ -153,25 +156,6 @@ Public Class ServicesTests2
             End Using
         Finally
             Server.Dispose()
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub ClientSendsEveryByteOfABuffer()
-        NewLogWriter()
-        Dim Listener As New TcpListener(IPAddress.Loopback, 0)
-        Listener.Start()
-        Dim Client As New TCP.TCP_Client
-        Try
-            Client.ConnectTCPClient("127.0.0.1", CType(Listener.LocalEndpoint, IPEndPoint).Port, 1000)
-            Using Server = Listener.AcceptTcpClient(), Stream = Server.GetStream
-                Dim Received As New Text.StringBuilder
-                Client.SendData(Encoding_.GetBytes("DIAL 0301234567;"))
-                Assert.True(ReadUntil(Stream, Received, "DIAL 0301234567;", 1))
-            End Using
-        Finally
-            Client.Dispose()
-            Listener.Stop()
         End Try
     End Sub
 #End Region

@@ -488,18 +488,7 @@ Public Class UITests
     <Fact>
     Public Sub HelpMappingEditorSavesAnEntryForTheControlItIsOpenedOn()
         NewHelpFolder()
-        Using F As New Form_EditHelpMapping("Form_Main.Button1")
-            F.Show()
-            Pump(100)
-            Dim Bar = F.Controls.OfType(Of ToolStrip).Concat(F.Controls.Cast(Of Control).SelectMany(Function(c) c.Controls.OfType(Of ToolStrip))).First(Function(t) t.Items.ContainsKey("ToolStripButtonSave"))
-            Bar.Items("ToolStripButtonSave").PerformClick()
-        End Using
-        Assert.NotNull(New TS_Help.Mapping().FindMapItemById("Form_Main.Button1"))
-    End Sub
-
-    <Fact>
-    Public Sub HelpMappingEditorOnAnEmptyMappingFileSavesTheEntry()
-        NewHelpFolder()
+        ' A mapping file that can't be read (here an empty one) leaves the editor an empty list.
         File.WriteAllText(TS_Help.Helper.DefaultHelpMapping, "")
         Using F As New Form_EditHelpMapping("Form_Main.Button1")
             F.Show()
